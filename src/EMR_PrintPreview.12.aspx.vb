@@ -20,7 +20,7 @@ Partial Class EMR_PrintPreview
     ''' </summary>
     Private Function LoadPostOPOrderSchedule() As String
         Dim InnerHTML As String
-        Dim PrescClass As New Cylaza.Mediware.CAS.Domain.IPPrescriptionBLL
+        Dim PrescClass As New Cylaza.Sysatro.CAS.Domain.IPPrescriptionBLL
         Dim dtprescription As New DataTable
         Dim strReplace As String = ""
         Dim objGenFunction As New GenFunction

@@ -471,15 +471,6 @@ Partial Public Class EMR_PrintPreview
         End Try
 
     End Function
-
-    ''' <summary>
-    ''' Convert.ToString turns DBNull and Nothing into an empty string. Null cells passed straight
-    ''' in therefore print blank, and the result is HTML-encoded.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
 #End Region
 
 End Class

@@ -21,7 +21,7 @@ Partial Public Class EMR_PrintPreview
         Dim objBLLDoctor As DoctorBLL
         Dim appointmentInstance As AppointmentBLL
         doctorCriteria = New Criteria()
-        objDoctor = New Cylaza.Mediware.CAS.Core.DoctorDto()
+        objDoctor = New Cylaza.Sysatro.CAS.Core.DoctorDto()
         objBLLDoctor = New DoctorBLL()
 
         appointmentInstance = New AppointmentBLL()

@@ -8,7 +8,7 @@ Imports Cylaza.Mediware.CAS.Domain.ValueTypes
 Imports System.IO
 Imports System.Linq
 Imports System.Web.UI
-Imports Cylaza.Mediware.PdfGenerator
+Imports Cylaza.Sysatro.PdfGenerator
 
 Partial Class EMR_PrintPreview
     Inherits System.Web.UI.Page

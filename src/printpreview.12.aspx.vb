@@ -394,7 +394,7 @@ Partial Class EMR_PrintPreview
             Dim strFolderPath As String
             Dim Index As Integer = 0
             Dim oPhyFile As New PhyFileBLL
-            Dim objHosSett As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+            Dim objHosSett As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
             Dim oSet As New SettingsBLL
             Dim oDoct As New DoctorDto
 

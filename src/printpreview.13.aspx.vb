@@ -20,7 +20,7 @@ Partial Class EMR_PrintPreview
     ''' </summary>
     Private Sub LoadPhysioTherapyResultPreview()
 
-        Dim objDB As New Cylaza.Mediware.CAS.Domain.PhysiotherapyBLL
+        Dim objDB As New Cylaza.Sysatro.CAS.Domain.PhysiotherapyBLL
         Dim dtTmp As New DataTable
         Dim objGen As New GenFunction
         Dim dtData As New DataTable
@@ -323,7 +323,7 @@ Partial Class EMR_PrintPreview
     ''' </summary>
     Private Sub LoadPhysioTherapyPreviousResult()
 
-        Dim objDB As New Cylaza.Mediware.CAS.Domain.PhysiotherapyBLL
+        Dim objDB As New Cylaza.Sysatro.CAS.Domain.PhysiotherapyBLL
         Dim dtTmp As New DataTable
         Dim dtPresults As New DataTable
         Dim objGen As New GenFunction

@@ -750,7 +750,7 @@ Partial Class EMR_PrintPreview
 
             If sTemp = "Y" Then
                 Dim sPDFFile As String
-                Dim PdfGenerator As Cylaza.Mediware.PdfGenerator.PDFGenerator = New Cylaza.Mediware.PdfGenerator.PDFGenerator
+                Dim PdfGenerator As Cylaza.Sysatro.PdfGenerator.PDFGenerator = New Cylaza.Sysatro.PdfGenerator.PDFGenerator
                 PdfGenerator.SourceHtmlString = sGrid
 
                 ' The download name is built from the patient number, so every record for a

@@ -18,7 +18,7 @@ Partial Public Class EMR_PrintPreview
         Dim strCommonMethod As New GenFunction
 
         Dim strpdf As String
-        Dim DoctorSettings As New Cylaza.Mediware.CAS.Core.DoctorSettingsDto
+        Dim DoctorSettings As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto
         Dim fi As System.IO.FileInfo
         Dim reader As System.IO.StreamReader
         Dim PrintFieldslst As PrintField
@@ -51,16 +51,16 @@ Partial Public Class EMR_PrintPreview
                 strPdfStatus = "Y"
             End If
 
-            Dim OpConsult As New Cylaza.Mediware.CAS.Core.OpConsultDto
-            Dim BLLOpConsult As New Cylaza.Mediware.CAS.Domain.OpConsultBLL
-            Dim Doctor As New Cylaza.Mediware.CAS.Core.DoctorDto
-            Dim BLLDoctor As New Cylaza.Mediware.CAS.Domain.DoctorBLL
-            Dim criteria As New Cylaza.Mediware.CAS.Core.Criteria
+            Dim OpConsult As New Cylaza.Sysatro.CAS.Core.OpConsultDto
+            Dim BLLOpConsult As New Cylaza.Sysatro.CAS.Domain.OpConsultBLL
+            Dim Doctor As New Cylaza.Sysatro.CAS.Core.DoctorDto
+            Dim BLLDoctor As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
+            Dim criteria As New Cylaza.Sysatro.CAS.Core.Criteria
             OpConsult = BLLOpConsult.GetOpConsultation(Request("OpnKey"))
             If OpConsult.InsuranceSlNo.Length > 0 Then
 
-                Dim InsuranceBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
-                Dim InsuranceDto As New Cylaza.Mediware.CAS.Core.InsuranceDto
+                Dim InsuranceBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+                Dim InsuranceDto As New Cylaza.Sysatro.CAS.Core.InsuranceDto
 
                 InsuranceDto = InsuranceBLL.GetInsurancesByInsSlNo(OpConsult.InsuranceSlNo)
                 If InsuranceDto.InsuranceMemberID.Trim().Length = 0 Then
@@ -88,7 +88,7 @@ Partial Public Class EMR_PrintPreview
                     strScreenText = strScreenText.Replace("[Height]", "0")
                 End If
             End If
-            Dim BLLSettings As New Cylaza.Mediware.CAS.Domain.SettingsBLL
+            Dim BLLSettings As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
             DoctorSettings = BLLSettings.GetDoctorSettings(Request("DoCode"))
             If DoctorSettings.HidePrescHospitalHead = "Y" Then
                 strScreenText = strScreenText.Replace("[DispHospHead]", "0")
@@ -156,7 +156,7 @@ Partial Public Class EMR_PrintPreview
             End If
             strScreenText = strScreenText.Replace("[OtherAdvices]", strScreenHTML.ToString)
             strScreenHTML.Clear()
-            Dim HSetting As New Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+            Dim HSetting As New Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
             Dim objStringWriter As New System.IO.StringWriter() ' StringWriter object for catching the control's html as string 
             Dim objHtmlTextWriter As New System.Web.UI.HtmlTextWriter(objStringWriter)
 
@@ -532,7 +532,7 @@ Partial Public Class EMR_PrintPreview
 
             Dim IsDiagnosis As Boolean = False
             If Request("ShowDiag") = "Y" Then
-                Dim Diagnose As New Cylaza.Mediware.CAS.Domain.DiagnosisBLL
+                Dim Diagnose As New Cylaza.Sysatro.CAS.Domain.DiagnosisBLL
                 Dim blnCheck As Boolean = False
                 Dim blnICD_LEVEL As Boolean = False
                 If Request("OpnKey") <> 0 Then
@@ -597,7 +597,7 @@ Partial Public Class EMR_PrintPreview
 
             End If
 
-            Dim ALog As New Cylaza.Mediware.CAS.Domain.AllergiesBLL
+            Dim ALog As New Cylaza.Sysatro.CAS.Domain.AllergiesBLL
             Dim dtScreen1 As New Data.DataTable
             strScreenHTML.Clear()
             strScreenHTML.Append("")
@@ -650,7 +650,7 @@ Partial Public Class EMR_PrintPreview
 
             If OpConsult.SignAuthorized = "Y" Then
                 strScreenText = strScreenText.Replace("[SignDoCode]", Request("DoCode"))
-                Dim sigdoc As New Cylaza.Mediware.CAS.Domain.DoctorBLL
+                Dim sigdoc As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
                 Dim dt As New Data.DataTable
                 Dim bytSig() As Byte
                 Dim imgstr1 As String = ""
@@ -685,7 +685,7 @@ Partial Public Class EMR_PrintPreview
                 strScreenText = strScreenText.Replace("[PoweredBy]", "Powered By Brarenor")
 
                 Dim strVisitDate As String = strCommonMethod.GetDateString(OpConsult.VisitDate, "dd/MM/yyyy")
-                Dim PDFGenerator As New Cylaza.Mediware.PdfGenerator.PDFGenerator
+                Dim PDFGenerator As New Cylaza.Sysatro.PdfGenerator.PDFGenerator
                 PDFGenerator.SourceHtmlString = strScreenText
                 Dim strFileName = "Prescription_" & Request("pt_no") & ".pdf"
 
@@ -725,7 +725,7 @@ Partial Public Class EMR_PrintPreview
                 PrintAreaDiv.InnerHtml = strScreenText
                 If strPdfStatus = "Y" Then
 
-                    Dim PDFGenerator As New Cylaza.Mediware.PdfGenerator.PDFGenerator
+                    Dim PDFGenerator As New Cylaza.Sysatro.PdfGenerator.PDFGenerator
                     PDFGenerator.SourceHtmlString = strScreenText
                     Dim strFileName = "Prescription_" & Request("pt_no") & ".pdf"
 

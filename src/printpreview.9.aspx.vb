@@ -10,13 +10,13 @@ Partial Class EMR_PrintPreview
     Inherits System.Web.UI.Page
 
     Private Sub LoadRadiologyPrint()
-        Dim objPT As New Cylaza.Mediware.CAS.Domain.PatientBLL
-        Dim objHsp As New Cylaza.Mediware.CAS.Domain.HospitalBLL
+        Dim objPT As New Cylaza.Sysatro.CAS.Domain.PatientBLL
+        Dim objHsp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         Dim dt As New DataTable
         Dim strText As String = ""
         Dim strDOB As String
         Dim DrDoc As DataTable = New DataTable
-        Dim objDoc As New Cylaza.Mediware.CAS.Domain.DoctorBLL
+        Dim objDoc As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
         Dim genFunc As New GenFunction
         Try
 
@@ -65,8 +65,8 @@ Partial Class EMR_PrintPreview
             End If
             Dim strWrite As StringWriter = New StringWriter()
             Dim htmlWrite As HtmlTextWriter = New HtmlTextWriter(strWrite)
-            Dim objOpCon As New Cylaza.Mediware.CAS.Domain.OpConsultBLL
-            Dim dtOpCon As New Cylaza.Mediware.CAS.Core.OpConsultDto
+            Dim objOpCon As New Cylaza.Sysatro.CAS.Domain.OpConsultBLL
+            Dim dtOpCon As New Cylaza.Sysatro.CAS.Core.OpConsultDto
             Dim PTdiag As String = ""
             Dim strLab As String = ""
             strText = strText.Replace("[Details]", "")
@@ -93,14 +93,14 @@ Partial Class EMR_PrintPreview
 
     Private Sub AccidentCumWoundCertificatePrint(ByVal _ptno As String, ByVal _vscslno As String, ByVal _docode As String, ByVal _pttype As String)
         Dim dtHsp As DataTable = New DataTable
-        Dim objHsp As New Cylaza.Mediware.CAS.Domain.HospitalBLL
+        Dim objHsp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         Dim DrDoc As DataTable = New DataTable
         Dim strText As String = ""
         Dim _paidby As String = ""
 
-        Dim objAccCumWound As New Cylaza.Mediware.CAS.Core.AccidentRegWoundCertificateDto
-        Dim objDtl As New Cylaza.Mediware.CAS.Domain.AccidentRegWoundCertificateBLL
-        Dim objSettings As New Cylaza.Mediware.CAS.Domain.SettingsBLL
+        Dim objAccCumWound As New Cylaza.Sysatro.CAS.Core.AccidentRegWoundCertificateDto
+        Dim objDtl As New Cylaza.Sysatro.CAS.Domain.AccidentRegWoundCertificateBLL
+        Dim objSettings As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
         Dim _sbHtmlStr As New Text.StringBuilder
         Dim _strPath, _htmlpage As String
         Dim _printCount As Integer = 0
@@ -256,12 +256,12 @@ Partial Class EMR_PrintPreview
     End Sub
 
     Private Sub PoliceIntimationForm(ByVal _ptno As String, ByVal _vscslno As String, ByVal _docode As String)
-        Dim objHsp As New Cylaza.Mediware.CAS.Domain.HospitalBLL
+        Dim objHsp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         Dim DrDoc As DataTable = New DataTable
         Dim strText As String = ""
-        Dim objDtl As New Cylaza.Mediware.CAS.Domain.AccidentRegWoundCertificateBLL
-        Dim objPI As New Cylaza.Mediware.CAS.Core.PoliceIntimationDto
-        Dim objSettings As New Cylaza.Mediware.CAS.Domain.SettingsBLL
+        Dim objDtl As New Cylaza.Sysatro.CAS.Domain.AccidentRegWoundCertificateBLL
+        Dim objPI As New Cylaza.Sysatro.CAS.Core.PoliceIntimationDto
+        Dim objSettings As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
         Dim _sbHtmlStr As New Text.StringBuilder
         Dim _strPath, _htmlpage As String
         Dim _storeCode As String = ""

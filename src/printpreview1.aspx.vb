@@ -155,7 +155,7 @@ Partial Public Class EMR_PrintPreview
 
             If strPdfSplit = "Y" Then
                 Dim strFileName As String
-                Dim generator As New Cylaza.Mediware.PdfGenerator.PDFGenerator()
+                Dim generator As New Cylaza.Sysatro.PdfGenerator.PDFGenerator()
                 generator.SourceHtmlString = strEMR
                 strFileName = "InformedConsent_" & Request("pt_no") & ".pdf"
                 generator.GenerateAndDownloadPdf(strFileName, False, False)
@@ -307,7 +307,7 @@ Partial Public Class EMR_PrintPreview
 
             If strPdfSplit = "Y" Then
                 Dim strFileName As String
-                Dim generator As New Cylaza.Mediware.PdfGenerator.PDFGenerator()
+                Dim generator As New Cylaza.Sysatro.PdfGenerator.PDFGenerator()
                 generator.SourceHtmlString = strEMR
                 strFileName = "ConsultationRequest_" & Request("pt_no") & ".pdf"
                 generator.GenerateAndDownloadPdf(strFileName, False, False)

@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS.Core
+
+    Public Class CareDeskSettingsDto
+
+    End Class
+
+End Namespace

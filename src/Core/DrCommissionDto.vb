@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS.Core
+
+    Public Class DrCommissionDto
+
+    End Class
+
+End Namespace

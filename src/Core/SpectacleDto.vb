@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS.Core
+
+    Public Class SpectacleDto
+
+    End Class
+
+End Namespace

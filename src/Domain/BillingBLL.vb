@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+
+    Public Class BillingBLL
+
+    End Class
+
+End Namespace

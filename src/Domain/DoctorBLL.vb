@@ -1,0 +1,54 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+
+    Public Class DoctorBLL
+
+        Private Shared ReadOnly Columns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"DoCode", "DO_CODE"}}
+
+        Public Function GetDatatable(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String) As DataTable
+            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+        End Function
+
+        Public Function GetDoctorSignature(ByVal doCode As String) As DataTable
+            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+        End Function
+
+        Public Function GetLaserTreatmentDetails(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal opnkey As String) As DataTable
+            Throw New NotImplementedException("Specialty clinics (issue 7)")
+        End Function
+
+        Public Function GetMedicineTaken(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal value5 As String) As DataTable
+            Throw New NotImplementedException("Specialty clinics (issue 7)")
+        End Function
+
+        Public Function GetOpnKey(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String) As DataTable
+            Throw New NotImplementedException("Inpatient prints (issue 5)")
+        End Function
+
+        Public Function GetTreatmentDetails(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal value5 As String) As DataTable
+            Throw New NotImplementedException("Specialty clinics (issue 7)")
+        End Function
+
+        ''' <summary>
+        ''' The doctors matching the criteria (field "DoCode"), each as a DoctorDto.
+        ''' </summary>
+        Public Function Retrieve(ByVal objCriteria As Criteria) As List(Of DoctorDto)
+            Dim lstValues As New List(Of Object)
+            Dim strWhere As String = objCriteria.ToWhereClause(Columns, lstValues)
+            Dim objDb As New DatabaseManager
+            Dim lstDoctors As New List(Of DoctorDto)
+            For Each drDoctor As DataRow In objDb.GetDataTable("SELECT * FROM DOCTOR" & strWhere, lstValues.ToArray()).Rows
+                lstDoctors.Add(New DoctorDto With {
+                    .DoCode = drDoctor("DO_CODE") & "",
+                    .Salutation = drDoctor("DOC_SALUTATION") & "",
+                    .DocName = drDoctor("DOC_NAME") & "",
+                    .DocQualification = drDoctor("DOC_QUALIFICATION") & "",
+                    .Speciality = drDoctor("DOC_SPECIALITY") & "",
+                    .DepartmentName = drDoctor("DEPT_NAME") & "",
+                    .DocRegNo = drDoctor("DOC_REGNO") & ""})
+            Next
+            Return lstDoctors
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,7 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+
+    Public Class IPInvestigationBLL
+
+    End Class
+
+End Namespace
