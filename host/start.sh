@@ -1,0 +1,44 @@
+#!/usr/bin/env bash
+# Builds the site and starts it on loopback: nginx in front of fastcgi-mono-server4, on a fresh
+# SQLite database made from db/schema.sql and the rows of $EMR_DATA (default: the sample data).
+# Prints the URL. host/stop.sh stops it.
+set -euo pipefail
+root=$(cd "$(dirname "$0")/.." && pwd)
+run="$root/.run"
+port=${EMR_PORT:-8471}
+fcgi=${EMR_FCGI_PORT:-9471}
+data=${EMR_DATA:-$root/stubs/sample-data.sql}
+"$root/host/stop.sh" >/dev/null 2>&1 || true
+mkdir -p "$run"
+
+# jQuery from the npm registry (1.9.1, the served release nearest the 1.9.0 the page links).
+jq="$root/src/jqueryui/js/jquery-1.9.0.js"
+if [ ! -f "$jq" ]; then
+    mkdir -p "$(dirname "$jq")"
+    (cd "$run" && npm install --silent --no-audit --no-fund --prefix "$run/npm" jquery@1.9.1 >/dev/null)
+    cp "$run/npm/node_modules/jquery/jquery.js" "$jq"
+fi
+
+dotnet build "$root/src/App.vbproj" -nologo -v quiet -clp:ErrorsOnly
+
+mkdir -p "$root/src/App_Data"
+rm -f "$root/src/App_Data/emr.db" "$root/src/App_Data/emr.log"
+sqlite3 "$root/src/App_Data/emr.db" < "$root/db/schema.sql"
+sqlite3 "$root/src/App_Data/emr.db" < "$data"
+
+cd "$root/src"
+MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:$fcgi \
+    /printlog=false > "$run/fastcgi.log" 2>&1 &
+echo $! > "$run/fastcgi.pid"
+
+sed -e "s#@RUN@#$run#g" -e "s#@PORT@#$port#g" -e "s#@FCGI@#$fcgi#g" "$root/host/nginx.conf" > "$run/nginx.conf"
+sed -i "s#^    server {#    server {\n        root $root/src;#" "$run/nginx.conf"
+nginx -c "$run/nginx.conf" -p "$run"
+
+url="http://127.0.0.1:$port/EMR/PrintPreview.aspx"
+for i in $(seq 1 120); do
+    code=$(curl -s -o /dev/null -w '%{http_code}' "$url?Page=PATIENTINFO" || true)
+    [ "$code" != "000" ] && [ "$code" != "502" ] && break
+    sleep 1
+done
+echo "Site: $url?Page=PATIENTINFO&PT_NO=P1001&DoCode=D01 (sign in at http://127.0.0.1:$port/SignIn.aspx)"
