@@ -1,0 +1,1 @@
+// Shared page helpers: none are needed by the print preview (its helpers are inline in the page).
