@@ -3,6 +3,7 @@
 # tests/test-data.sql), runs the tests through it, stops the host and prints "N passed, N failed".
 set -uo pipefail
 root=$(cd "$(dirname "$0")/.." && pwd)
+export EMR_URL="http://127.0.0.1:${EMR_PORT:-8471}"
 EMR_DATA="$root/tests/test-data.sql" "$root/host/start.sh" || exit 1
 trap '"$root/host/stop.sh"' EXIT
 dotnet build "$root/tests/App.Tests.vbproj" -nologo -v quiet -clp:ErrorsOnly || exit 1
