@@ -18,8 +18,12 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return dtPatient
         End Function
 
+        ''' <summary>
+        ''' The patient's inpatient admissions (IP_NO, IPD_DATE, ...), the newest first.
+        ''' </summary>
         Public Function GetPatientIPDetails(ByVal strPtNo As String) As DataTable
-            Throw New NotImplementedException("Physiotherapy and dynamic forms (issue 8)")
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT * FROM IP_ADMISSION WHERE PT_NO = @p0 ORDER BY IPD_DATE DESC", strPtNo)
         End Function
 
     End Class
