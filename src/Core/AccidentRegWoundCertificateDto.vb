@@ -11,7 +11,7 @@ Namespace Cylaza.Sysatro.CAS.Core
         Public Property DisDate As Date
         Public Property DOI As Date
         Public Property DTExam As Date
-        Public Property Dying As String
+        Public Property Dying As Boolean
         Public Property HowPoliceInformed As String
         Public Property Idf1 As String
         Public Property Idf2 As String

@@ -4,7 +4,7 @@ Namespace Cylaza.Sysatro.CAS.Core
 
         Public Property PIdata1 As String
         Public Property PIdata2 As String
-        Public Property PIdate As String
+        Public Property PIdate As Date
         Public Property PIoption As String
         Public Property PIPtAddr1 As String
         Public Property PIPtAddr2 As String

@@ -4,8 +4,17 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         Private Shared ReadOnly Columns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"DoCode", "DO_CODE"}}
 
-        Public Function GetDatatable(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+        ''' <summary>
+        ''' The doctors (table alias A) matching a condition written by the caller, e.g.
+        ''' "A.DO_CODE = 'D01'", as DoCode, SalutAlias, DocName, DocQualification, DocSpeciality,
+        ''' DEPT_NAME and DOC_REGNO, sorted by an order when one is given. No caller passes the
+        ''' last two values.
+        ''' </summary>
+        Public Function GetDatatable(ByVal strCondition As String, Optional ByVal strOrderBy As String = "", Optional ByVal strValue3 As String = "", Optional ByVal strValue4 As String = "") As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT A.DO_CODE AS DoCode, A.DOC_SALUTATION AS SalutAlias, A.DOC_NAME AS DocName, A.DOC_QUALIFICATION AS DocQualification, " &
+                                      "A.DOC_SPECIALITY AS DocSpeciality, A.DEPT_NAME, A.DOC_REGNO FROM DOCTOR A" &
+                                      If(strCondition <> "", " WHERE " & strCondition, "") & If(strOrderBy <> "", " ORDER BY " & strOrderBy, ""))
         End Function
 
         Public Function GetDoctorSignature(ByVal doCode As String) As DataTable

@@ -10,20 +10,41 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
         End Function
 
-        Public Function LoadConsent(ByVal pT_NO As String, ByVal visitNo As String, ByVal docode As String, ByVal consentcode As Object) As DataTable
-            Throw New NotImplementedException("Certificates and request forms (issue 6)")
+        ''' <summary>
+        ''' An informed consent of the patient with the surgeon's name (doc_name). A visit or
+        ''' admission and a doctor, when given, must match.
+        ''' </summary>
+        Public Function LoadConsent(ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strDoCode As String, ByVal dblConsentCode As Double) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT C.*, D.DOC_NAME AS doc_name FROM INFORMED_CONSENT C LEFT JOIN DOCTOR D ON D.DO_CODE = C.SURGEON_CODE " &
+                                      "WHERE C.PT_NO = @p0 AND (@p1 = '' OR C.VISIT_NO = @p1) AND (@p2 = '' OR C.DO_CODE = @p2) AND C.CONSENT_CODE = @p3",
+                                      strPtNo & "", strVisitNo & "", strDoCode & "", dblConsentCode)
         End Function
 
-        Public Function LoadConsentProcedures(ByVal consentcode As Object, ByVal type2 As String) As DataTable
-            Throw New NotImplementedException("Certificates and request forms (issue 6)")
+        ''' <summary>
+        ''' The procedures (description) of an informed consent; a procedure type, when given, keeps
+        ''' only those.
+        ''' </summary>
+        Public Function LoadConsentProcedures(ByVal dblConsentCode As Double, ByVal strType As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT CP_SLNO, CONSENT_CODE, CP_TYPE, description FROM CONSENT_PROCEDURE " &
+                                      "WHERE CONSENT_CODE = @p0 AND (@p1 = '' OR CP_TYPE = @p1) ORDER BY CP_SLNO", dblConsentCode, strType & "")
         End Function
 
         Public Function LoadDischargeInvgst(ByVal iPNo As String, ByVal doCode As String) As DataTable
             Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
         End Function
 
-        Public Function LoadElectroNeurophysiology(ByVal pT_NO As String, ByVal strvisitno As String, ByVal dOCODE As String, ByVal encode As String) As DataTable
-            Throw New NotImplementedException("Certificates and request forms (issue 6)")
+        ''' <summary>
+        ''' The patient's electro-neurophysiology requests of a visit or admission, the newest first,
+        ''' with the consultant's name (doc_name). A requesting doctor and a request code, when
+        ''' given, keep only those.
+        ''' </summary>
+        Public Function LoadElectroNeurophysiology(ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strDoCode As String, ByVal strEnCode As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT E.*, D.DOC_NAME AS doc_name FROM ELECTRO_NEURO_REQUEST E LEFT JOIN DOCTOR D ON D.DO_CODE = E.CONSULTANT_CODE " &
+                                      "WHERE E.PT_NO = @p0 AND E.VISIT_NO = @p1 AND (@p2 = '' OR E.DO_CODE = @p2) AND (@p3 = '' OR E.EN_CODE = @p3) ORDER BY E.EN_SLNO DESC",
+                                      strPtNo & "", strVisitNo & "", strDoCode & "", strEnCode & "")
         End Function
 
         Public Function LoadInvestigations(ByVal value1 As Object, ByVal value2 As Integer, ByVal doCode As String, ByVal value4 As String) As DataTable
