@@ -1,8 +1,8 @@
 -- The tests' own rows, loaded over db/schema.sql.
 INSERT INTO HOSPITAL VALUES ('T01', 'Test Valley Hospital', '1 Test Way', 'Testville', '+1 555 9000', 'desk@testvalley.example', '/img');
 INSERT INTO USERS VALUES ('TU1', 'tina tester', 'T01');
-INSERT INTO DOCTOR VALUES ('TD1', 'Dr.', 'Grace Hopper', 'MBBS', 'Cardiology', 'CARDIOLOGY', 'TR-1');
-INSERT INTO DOCTOR VALUES ('TD2', 'Dr', 'Alan Turing', 'MD', 'Neurology', 'NEUROLOGY', 'TR-2');
+INSERT INTO DOCTOR (DO_CODE, DOC_SALUTATION, DOC_NAME, DOC_QUALIFICATION, DOC_SPECIALITY, DEPT_NAME, DOC_REGNO) VALUES ('TD1', 'Dr.', 'Grace Hopper', 'MBBS', 'Cardiology', 'CARDIOLOGY', 'TR-1');
+INSERT INTO DOCTOR (DO_CODE, DOC_SALUTATION, DOC_NAME, DOC_QUALIFICATION, DOC_SPECIALITY, DEPT_NAME, DOC_REGNO) VALUES ('TD2', 'Dr', 'Alan Turing', 'MD', 'Neurology', 'NEUROLOGY', 'TR-2');
 INSERT INTO PATIENT VALUES ('TP1', 'MARTA LOPEZ', '7 Lake Road', 'Unit 5', 'Testville', 'East', 'F', '1985-06-01 00:00:00', '555-1001', 'marta@example.com', '555-1002', 'Pilot', 'Married', 'Catholic', 'Spanish', 'Juan Lopez', 'Husband', 'Radio', '2022-02-15 00:00:00', 'TD1', 'Dr. Who', 'Tardis Clinic');
 INSERT INTO PATIENT VALUES ('TP2', 'KENJI SATO', '3 Hill Street', NULL, 'Oldtown', NULL, 'M', '1970-09-20 00:00:00', '555-2001', 'kenji@example.com', '555-2002', 'Chef', 'Widowed', 'Shinto', 'Japanese', '', '', 'Friend', '2021-07-04 00:00:00', 'TD2', NULL, NULL);
 INSERT INTO PATIENT_INSURANCE VALUES (1, 'TP1', 'Harbor Health', 'Gold Plan', '2024-01-01 00:00:00', '2099-12-31 00:00:00', 'HH-123', 'MEM-1');

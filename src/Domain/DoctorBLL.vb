@@ -8,8 +8,12 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
         End Function
 
-        Public Function GetDoctorSignature(ByVal doCode As String) As DataTable
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+        ''' <summary>
+        ''' The doctor's scanned signature: an image in the SIG column, NULL when none was scanned.
+        ''' </summary>
+        Public Function GetDoctorSignature(ByVal strDoCode As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT DO_CODE, SIG FROM DOCTOR WHERE DO_CODE = @p0", strDoCode)
         End Function
 
         Public Function GetLaserTreatmentDetails(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal opnkey As String) As DataTable

@@ -1,7 +1,12 @@
 #Region "Imports"
 Imports System.Globalization
 Imports System.IO
+Imports System.Net
+Imports System.Net.Configuration
+Imports System.Net.Mail
+Imports System.Security.Cryptography
 Imports System.Web.Hosting
+Imports System.Xml
 #End Region
 
 Namespace Cylaza.Sysatro.CAS.Domain
@@ -113,24 +118,132 @@ Namespace Cylaza.Sysatro.CAS.Domain
 #End Region
 
 #Region "Outside Services"
+        ''' <summary>
+        ''' The HMAC-SHA256 of a message under a key (both UTF-8), in Base64; with blnUrlSafe in the
+        ''' URL-safe Base64 alphabet without padding, so that it travels in a query string as it is.
+        ''' </summary>
         Public Function GetHMACSHA256(ByVal strMessage As String, ByVal strKey As String, ByVal blnUrlSafe As Boolean) As String
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+            Using objHmac As New HMACSHA256(Encoding.UTF8.GetBytes(strKey))
+                Dim strHash As String = Convert.ToBase64String(objHmac.ComputeHash(Encoding.UTF8.GetBytes(strMessage)))
+                If blnUrlSafe Then strHash = ToUrlSafe(strHash)
+                Return strHash
+            End Using
         End Function
 
+        ''' <summary>
+        ''' Encrypts a text (a screen URL sent to the chat-bot) with AES ("A", the one mode) under
+        ''' the key of the UrlEncryptionKey app setting (its SHA-256). The result is the random IV
+        ''' followed by the cipher text, in URL-safe Base64 without padding.
+        ''' </summary>
         Public Function GetEncriptData(ByVal strData As String, ByVal strMode As String) As String
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+            Using objSha As SHA256 = SHA256.Create(), objAes As Aes = Aes.Create()
+                objAes.Key = objSha.ComputeHash(Encoding.UTF8.GetBytes(ConfigurationManager.AppSettings("UrlEncryptionKey")))
+                objAes.GenerateIV()
+                Using objEncryptor As ICryptoTransform = objAes.CreateEncryptor()
+                    Dim bytData As Byte() = Encoding.UTF8.GetBytes(strData)
+                    Dim bytCipher As Byte() = objEncryptor.TransformFinalBlock(bytData, 0, bytData.Length)
+                    Return ToUrlSafe(Convert.ToBase64String(objAes.IV.Concat(bytCipher).ToArray()))
+                End Using
+            End Using
         End Function
 
-        Public Function SendRequest(ByVal strUrl As String, ByVal strBody As String, ByVal strMethod As String, ByRef strResponse As String, ByVal objHeaders As Object) As Boolean
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+        Private Function ToUrlSafe(ByVal strBase64 As String) As String
+            Return strBase64.TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
         End Function
 
-        Public Function SendAttachedMail(ByVal strTo As String, ByVal strSubject As String, ByVal strBody As String, ByVal strCc As String, ByVal strBcc As String, ByVal blnIsHtml As Boolean, ByVal objAttachment As Object, ByVal strFileName As String) As Boolean
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+        ''' <summary>
+        ''' Sends an HTTP request (strMethod, with strBody when not empty, and the given headers) and
+        ''' puts the answer's text in strResponse. True when the server answered with success; on a
+        ''' failure the error (or the server's error text) is logged and False returned.
+        ''' </summary>
+        Public Function SendRequest(ByVal strUrl As String, ByVal strBody As String, ByVal strMethod As String, ByRef strResponse As String, ByVal objHeaders As NameValueCollection) As Boolean
+            Try
+                Dim objRequest As HttpWebRequest = CType(WebRequest.Create(strUrl), HttpWebRequest)
+                objRequest.Method = strMethod
+                objRequest.Timeout = 30000
+                If objHeaders IsNot Nothing Then objRequest.Headers.Add(objHeaders)
+                If strBody <> "" Then
+                    Dim bytBody As Byte() = Encoding.UTF8.GetBytes(strBody)
+                    objRequest.ContentLength = bytBody.Length
+                    Using objStream As Stream = objRequest.GetRequestStream()
+                        objStream.Write(bytBody, 0, bytBody.Length)
+                    End Using
+                End If
+                Using objAnswer As HttpWebResponse = CType(objRequest.GetResponse(), HttpWebResponse)
+                    Using objReader As New StreamReader(objAnswer.GetResponseStream())
+                        strResponse = objReader.ReadToEnd()
+                    End Using
+                End Using
+                Return True
+            Catch ex As WebException
+                If ex.Response IsNot Nothing Then
+                    Using objReader As New StreamReader(ex.Response.GetResponseStream())
+                        strResponse = objReader.ReadToEnd()
+                    End Using
+                End If
+                AddToLogFile("Method : SendRequest, " & strMethod & " " & strUrl & " failed: " & ex.Message & " " & strResponse, ex)
+                Return False
+            End Try
         End Function
 
+        ''' <summary>
+        ''' Mails a message with one attachment (read from objAttachment, named strFileName) through
+        ''' the SMTP server of web.config (system.net/mailSettings), from its sender address. Cc and
+        ''' Bcc are used when not empty. False, with the error logged, when the mail could not go.
+        ''' </summary>
+        Public Function SendAttachedMail(ByVal strTo As String, ByVal strSubject As String, ByVal strBody As String, ByVal strCc As String, ByVal strBcc As String, ByVal blnIsHtml As Boolean, ByVal objAttachment As Stream, ByVal strFileName As String) As Boolean
+            Try
+                Dim objSmtpSettings As SmtpSection = CType(ConfigurationManager.GetSection("system.net/mailSettings/smtp"), SmtpSection)
+                Using objMail As New MailMessage(), objSmtp As New SmtpClient(objSmtpSettings.Network.Host, objSmtpSettings.Network.Port)
+                    objMail.From = New MailAddress(objSmtpSettings.From)
+                    objMail.To.Add(strTo)
+                    If strCc <> "" Then objMail.CC.Add(strCc)
+                    If strBcc <> "" Then objMail.Bcc.Add(strBcc)
+                    objMail.Subject = strSubject
+                    objMail.Body = strBody
+                    objMail.IsBodyHtml = blnIsHtml
+                    objMail.Attachments.Add(New Attachment(objAttachment, strFileName, MimeMapping.GetMimeMapping(strFileName)))
+                    objSmtp.Send(objMail)
+                End Using
+                Return True
+            Catch ex As Exception
+                AddToLogFile("Method : SendAttachedMail, to " & strTo & " failed: " & ex.Message, ex)
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>
+        ''' The print tables that a template defines for the print to lay out its rows with. Each is
+        ''' written in the template (inside an HTML comment, so it does not show) as
+        ''' &lt;PrintTable Name="[item List]" TableStyle="..." HeaderRowStyle="..." HeaderDefaultCellStyle="..."
+        ''' ItemRowStyle="..." ItemDefaultCellStyle="..."&gt; holding one &lt;PrintField Id="MedicineName"
+        ''' Title="Medicine" Visible="Y" HeaderStyle="..." ItemStyle="..." /&gt; per column, in order.
+        ''' An empty list when the template defines none.
+        ''' </summary>
         Public Function GetPrintTable(ByVal strTemplate As String) As PrintTableList
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+            Dim objList As New PrintTableList
+            For Each objMatch As Match In Regex.Matches(strTemplate, "<PrintTable\b[\s\S]*?</PrintTable>")
+                Dim objXml As New XmlDocument
+                objXml.LoadXml(objMatch.Value)
+                Dim xmlTable As XmlElement = objXml.DocumentElement
+                Dim objTable As New PrintTable With {
+                    .Name = xmlTable.GetAttribute("Name"),
+                    .TableStyle = xmlTable.GetAttribute("TableStyle"),
+                    .HeaderRowStyle = xmlTable.GetAttribute("HeaderRowStyle"),
+                    .HeaderDefaultCellStyle = xmlTable.GetAttribute("HeaderDefaultCellStyle"),
+                    .ItemRowStyle = xmlTable.GetAttribute("ItemRowStyle"),
+                    .ItemDefaultCellStyle = xmlTable.GetAttribute("ItemDefaultCellStyle")}
+                For Each xmlField As XmlElement In xmlTable.GetElementsByTagName("PrintField")
+                    objTable.Fields.Add(New PrintField With {
+                        .Id = xmlField.GetAttribute("Id"),
+                        .Title = xmlField.GetAttribute("Title"),
+                        .Visible = (xmlField.GetAttribute("Visible").ToUpper() <> "N"),
+                        .HeaderStyle = xmlField.GetAttribute("HeaderStyle"),
+                        .ItemStyle = xmlField.GetAttribute("ItemStyle")})
+                Next
+                objList.PrintTables.Add(objTable)
+            Next
+            Return objList
         End Function
 #End Region
 

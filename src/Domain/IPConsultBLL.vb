@@ -2,8 +2,12 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
     Public Class IPConsultBLL
 
-        Public Function Get_IPAdmissDetails(ByVal iPNo As String) As DataTable
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+        ''' <summary>
+        ''' The admission's row (IPD_DATE, the admission date, and the rest), with its ward (nsc_desc).
+        ''' </summary>
+        Public Function Get_IPAdmissDetails(ByVal strIPNo As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT A.*, W.nsc_desc FROM IP_ADMISSION A LEFT JOIN WARD W ON W.NSC_CODE = A.NSC_CODE WHERE A.IP_NO = @p0", strIPNo & "")
         End Function
 
         Public Function GetIPConsultation(ByVal iPNo As String, ByVal pt_no As String, ByVal doCode As String, ByVal dateVal As Date, ByVal cVSLNO As String, ByVal tRSLNo As String, ByVal value7 As Object) As IPConsultDto

@@ -6,13 +6,56 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException("Inpatient prints (issue 5)")
         End Function
 
-        Public Function GetHeightAndWeightDetails(ByVal value1 As Object, ByVal value2 As Object, ByVal value3 As Object) As DataTable
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+#Region "Consultation"
+        ''' <summary>
+        ''' The weight and height (OPN_WEIGHT, OPN_HEIGHT) written in the patient's consultation
+        ''' with the doctor in a visit.
+        ''' </summary>
+        Public Function GetHeightAndWeightDetails(ByVal strVisitSlNo As String, ByVal strPtNo As String, ByVal strDoCode As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT OPN_WEIGHT, OPN_HEIGHT FROM OP_CONSULTATION WHERE VISIT_SLNO = @p0 AND PT_NO = @p1 AND DO_CODE = @p2",
+                                      strVisitSlNo, strPtNo, strDoCode)
         End Function
 
-        Public Function GetOpConsultation(ByVal visitNo As String, Optional ByVal pt_no As String = Nothing, Optional ByVal doCode As String = Nothing, Optional ByVal value4 As String = Nothing) As OpConsultDto
-            Throw New NotImplementedException("Outpatient slips: prescription, investigations, certificate, immunization (issue 3)")
+        ''' <summary>
+        ''' The consultation with the given key; an empty OpConsultDto (OpnKey 0) when there is none.
+        ''' </summary>
+        Public Function GetOpConsultation(ByVal lngOpnKey As Long) As OpConsultDto
+            Dim objDb As New DatabaseManager
+            Return FillConsultation(objDb.GetDataTable("SELECT * FROM OP_CONSULTATION WHERE OPN_KEY = @p0", lngOpnKey))
         End Function
+
+        ''' <summary>
+        ''' The patient's consultation with the doctor in a visit, whose cancelled flag is
+        ''' strCancelled ("N": the consultation that stands); an empty OpConsultDto when there is none.
+        ''' </summary>
+        Public Function GetOpConsultation(ByVal strVisitSlNo As String, ByVal strPtNo As String, ByVal strDoCode As String, ByVal strCancelled As String) As OpConsultDto
+            Dim objDb As New DatabaseManager
+            Return FillConsultation(objDb.GetDataTable("SELECT * FROM OP_CONSULTATION WHERE VISIT_SLNO = @p0 AND PT_NO = @p1 AND DO_CODE = @p2 " &
+                                                       "AND IFNULL(OPN_CANCELLED, 'N') = @p3 ORDER BY OPN_KEY DESC LIMIT 1",
+                                                       strVisitSlNo & "", strPtNo & "", strDoCode & "", strCancelled & ""))
+        End Function
+
+        Private Function FillConsultation(ByVal dtConsultation As DataTable) As OpConsultDto
+            Dim objConsult As New OpConsultDto
+            If dtConsultation.Rows.Count > 0 Then
+                Dim drConsult As DataRow = dtConsultation.Rows(0)
+                objConsult.OpnKey = CLng(drConsult("OPN_KEY"))
+                objConsult.VisitSlNo = drConsult("VISIT_SLNO") & ""
+                objConsult.PatientNo = drConsult("PT_NO") & ""
+                objConsult.DoctorCode = drConsult("DO_CODE") & ""
+                objConsult.VisitDate = CDate(drConsult("VISIT_DATE"))
+                objConsult.InsuranceSlNo = drConsult("INS_SLNO") & ""
+                objConsult.HistoryOfComplaints = drConsult("HISTORY_OF_COMPLAINTS") & ""
+                objConsult.OtherDiagnosis = drConsult("OTHER_DIAGNOSIS") & ""
+                objConsult.OtherInvgst = drConsult("OTHER_INVGST") & ""
+                objConsult.OtherPrescriptionAdvices = drConsult("OTHER_PRESC_ADVICE") & ""
+                If Not IsDBNull(drConsult("REVIEW_DATE")) Then objConsult.ReviewDate = CDate(drConsult("REVIEW_DATE"))
+                objConsult.SignAuthorized = drConsult("SIGN_AUTHORIZED") & ""
+            End If
+            Return objConsult
+        End Function
+#End Region
 
         Public Function GetSavedPatientImages(ByVal pt_No As String, ByVal visitNo As String, ByVal iPNo As String, ByVal doCode As String, ByVal value5 As Integer) As DataTable
             Throw New NotImplementedException("Specialty clinics (issue 7)")
