@@ -261,3 +261,16 @@ CREATE TABLE MOBAPP_SETTINGS (
     MSC_HOSTIPADDRESS TEXT NOT NULL,
     msc_chatbotSendURL TEXT NOT NULL
 );
+
+-- Items written in a consultation: ITEM_TYPE 1 chief complaints, 2 history of complaints, 8 plans
+-- and recommendations. PERIODTYPE as EMRItemDto.PeriodTypes (1 days, 2 weeks, 3 hours, 4 months, 5 years).
+CREATE TABLE EMR_ITEM (
+    EMI_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES OP_CONSULTATION(OPN_KEY),
+    ITEM_TYPE TEXT NOT NULL,
+    ITEM_CODE TEXT,
+    DESCRIPTION TEXT,
+    REMARKS TEXT,
+    Period INTEGER,
+    PERIODTYPE INTEGER
+);
