@@ -18,7 +18,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException("Certificates and request forms (issue 6)")
         End Function
 
-#Region "Ordered investigations"
+#Region "Investigations after discharge"
         ''' <summary>
         ''' The investigations ordered on an admission for after discharge, with the same columns
         ''' as LoadInvestigations; a doctor, when given, keeps only that doctor's orders.

@@ -50,7 +50,6 @@ Namespace Cylaza.Sysatro.PdfGenerator
                 Dim objStart As New ProcessStartInfo("wkhtmltopdf", "--quiet --encoding utf-8 --page-size A4 --orientation " & If(blnLandscape, "Landscape", "Portrait") &
                                                      " """ & strHtmlFile & """ """ & strPdfFile & """") With {
                     .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True, .CreateNoWindow = True}
-                objStart.EnvironmentVariables("QT_QPA_PLATFORM") = "offscreen"
                 Using objProcess As Process = Process.Start(objStart)
                     Dim strErrors As String = objProcess.StandardError.ReadToEnd()
                     objProcess.StandardOutput.ReadToEnd()
