@@ -42,8 +42,10 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Dim dtResult As New DataTable()
             Using objConnection As SqliteConnection = OpenConnection()
                 Using objCommand As SqliteCommand = CreateCommand(objConnection, strSql, values)
-                    Using objReader As SqliteDataReader = objCommand.ExecuteReader()
-                        dtResult.Load(objReader)
+                    ' An adapter, not DataTable.Load, so that the table's NOT NULL and key constraints
+                    ' do not come along: an outer join may bring back nulls from such columns.
+                    Using objAdapter As New SqliteDataAdapter(objCommand)
+                        objAdapter.Fill(dtResult)
                     End Using
                 End Using
             End Using
