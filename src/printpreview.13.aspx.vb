@@ -250,6 +250,7 @@ Partial Class EMR_PrintPreview
             html = html.Replace("[REQDATE]", String.Empty)
             html = html.Replace("[CAPREQDOCTOR]", String.Empty)
             html = html.Replace("[REQDOCTOR]", String.Empty)
+            html = html.Replace("[DiagRemark]", String.Empty)
             strDetails.Clear()
 
             Dim tmpDiagnosis As New StringBuilder
