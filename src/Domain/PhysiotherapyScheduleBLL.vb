@@ -16,8 +16,8 @@ Namespace Cylaza.Sysatro.CAS.Domain
         Public Function PhysiodetailsPrint(ByVal strPtNo As String, ByVal strPhysioCode As String, ByVal strOPIP As String, ByVal strVisitNo As String, ByVal strDoCode As String) As DataTable
             Dim objDb As New DatabaseManager
             Return objDb.GetDataTable("SELECT R.PHYSIOCODE, R.PT_NO, R.OPIP, R.VISIT_NO, R.REFEREDDOCTOR, strftime('%d/%m/%Y', R.PHY_STARTDATE) AS PHY_STARTDATE, R.PHN_DURATION, " &
-                                      "RD.DOC_NAME AS REQDOCTOR, PD.DOC_NAME AS Physiotherapist FROM PHYSIO_REQUEST R " &
-                                      "LEFT JOIN DOCTOR RD ON RD.DO_CODE = R.DO_CODE LEFT JOIN DOCTOR PD ON PD.DO_CODE = R.PHY_DOCODE " &
+                                      "RD.DOC_NAME AS REQDOCTOR, (SELECT PD.DOC_NAME FROM DOCTOR PD WHERE PD.DO_CODE = R.PHY_DOCODE) AS Physiotherapist " &
+                                      "FROM PHYSIO_REQUEST R LEFT JOIN DOCTOR RD ON RD.DO_CODE = R.DO_CODE " &
                                       "WHERE R.PT_NO = @p0 AND R.PHYSIOCODE = @p1 AND (IFNULL(@p2, '') = '' OR R.OPIP = @p2) AND (IFNULL(@p3, '') = '' OR R.VISIT_NO = @p3)",
                                       strPtNo, strPhysioCode, strOPIP, strVisitNo)
         End Function
