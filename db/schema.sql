@@ -273,6 +273,8 @@ CREATE TABLE EMR_ITEM (
     REMARKS TEXT,
     Period INTEGER,
     PERIODTYPE INTEGER
+);
+
 -- Physiotherapy: a request (PHYSIOCODE) of a patient's visit, its diagnoses, the procedures
 -- scheduled for it, and the notes written at each session (procedures done, note, advice, the
 -- machines used and the therapists who gave them).
