@@ -500,14 +500,17 @@ CREATE TABLE THEATRE_BOOKING_SURGERY (
     SRC_DESC TEXT NOT NULL
 );
 
--- Admission history written for a visit or an admission (AH_VISITNO; AH_PATTYPE OP or IP) by a
--- doctor (DO_CODE).
+-- The admission history written for a patient's visit (VISIT_NO: the IP number of an admission,
+-- PAT_TYPE 'IP', or an outpatient visit, 'OP'), by the doctor DO_CODE: complaints, vitals
+-- (AHN_*), examination, diagnosis, plan and the estimated cost.
 CREATE TABLE ADMISSION_HISTORY (
     AH_SLNO INTEGER PRIMARY KEY,
     PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
-    AH_VISITNO TEXT NOT NULL,
-    AH_PATTYPE TEXT NOT NULL,
+    VISIT_NO TEXT NOT NULL,
+    PAT_TYPE TEXT NOT NULL,
     DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    AHD_VSDDATE DATETIME,
+    AHC_EDDATE DATETIME NOT NULL,
     AHC_COMPLAINTS TEXT,
     AHC_HISTORY TEXT,
     AHN_RESPIRATION REAL,
@@ -516,8 +519,6 @@ CREATE TABLE ADMISSION_HISTORY (
     AHN_DBP REAL,
     AHN_TEMPRATURE REAL,
     AHN_WEIGHT REAL,
-    AHC_EDDATE DATETIME,
-    AHD_VSDDATE DATETIME,
     AHC_EXAM TEXT,
     AHC_DIAGNOSIS TEXT,
     AHC_PLAN TEXT,

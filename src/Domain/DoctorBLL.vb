@@ -5,16 +5,19 @@ Namespace Cylaza.Sysatro.CAS.Domain
         Private Shared ReadOnly Columns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"DoCode", "DO_CODE"}}
 
         ''' <summary>
-        ''' The doctors (table alias A) matching a condition written by the caller, e.g.
-        ''' "A.DO_CODE = 'D01'", as DoCode, SalutAlias, DocName, DocQualification, DocSpeciality,
-        ''' DEPT_NAME and DOC_REGNO, sorted by an order when one is given. No caller passes the
-        ''' last two values.
+        ''' The doctors (table alias A) meeting strCondition, a condition the page writes itself
+        ''' (such as A.DO_CODE = '...'), in the order of strOrderBy when given: DoCode, DocName,
+        ''' SalutAlias, DocQualification, DocSpeciality, DeptName and DocRegNo. A department or a
+        ''' speciality, when given, keeps only its doctors.
         ''' </summary>
-        Public Function GetDatatable(ByVal strCondition As String, Optional ByVal strOrderBy As String = "", Optional ByVal strValue3 As String = "", Optional ByVal strValue4 As String = "") As DataTable
+        Public Function GetDatatable(ByVal strCondition As String, ByVal strOrderBy As String, ByVal strDeptName As String, ByVal strSpeciality As String) As DataTable
             Dim objDb As New DatabaseManager
-            Return objDb.GetDataTable("SELECT A.DO_CODE AS DoCode, A.DOC_SALUTATION AS SalutAlias, A.DOC_NAME AS DocName, A.DOC_QUALIFICATION AS DocQualification, " &
-                                      "A.DOC_SPECIALITY AS DocSpeciality, A.DEPT_NAME, A.DOC_REGNO FROM DOCTOR A" &
-                                      If(strCondition <> "", " WHERE " & strCondition, "") & If(strOrderBy <> "", " ORDER BY " & strOrderBy, ""))
+            Dim strSql As String = "SELECT A.DO_CODE AS DoCode, A.DOC_NAME AS DocName, A.DOC_SALUTATION AS SalutAlias, A.DOC_QUALIFICATION AS DocQualification, " &
+                                   "A.DOC_SPECIALITY AS DocSpeciality, A.DEPT_NAME AS DeptName, A.DOC_REGNO AS DocRegNo FROM DOCTOR A " &
+                                   "WHERE (@p0 = '' OR A.DEPT_NAME = @p0) AND (@p1 = '' OR A.DOC_SPECIALITY = @p1)"
+            If strCondition & "" <> "" Then strSql &= " AND (" & strCondition & ")"
+            If strOrderBy & "" <> "" Then strSql &= " ORDER BY " & strOrderBy
+            Return objDb.GetDataTable(strSql, strDeptName & "", strSpeciality & "")
         End Function
 
         ''' <summary>
