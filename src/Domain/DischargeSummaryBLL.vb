@@ -6,9 +6,17 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException("Inpatient prints (issue 5)")
         End Function
 
-        Public Function Loadfile(ByVal pT_NO As String, ByVal dsslno As String) As DataTable
-            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+#Region "Files"
+        ''' <summary>
+        ''' The scanned documents attached to one of the patient's discharge summaries: PFILEID,
+        ''' FTPFILENAME, DESCRIPTION and DOCDATE (null when unknown).
+        ''' </summary>
+        Public Function Loadfile(ByVal strPtNo As String, ByVal strDsSlNo As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT PFILEID, PT_NO, DSSLNO, FTPFILENAME, DESCRIPTION, DOCDATE FROM PATIENT_FILE " &
+                                      "WHERE PT_NO = @p0 AND DSSLNO = @p1 ORDER BY PFILEID", strPtNo & "", strDsSlNo & "")
         End Function
+#End Region
 
     End Class
 

@@ -4,8 +4,20 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         Private Shared ReadOnly Columns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"DoCode", "DO_CODE"}}
 
-        Public Function GetDatatable(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+        ''' <summary>
+        ''' The doctors (table alias A) meeting strCondition, a condition the page writes itself
+        ''' (such as A.DO_CODE = '...'), in the order of strOrderBy when given: DoCode, DocName,
+        ''' SalutAlias, DocQualification, DocSpeciality, DeptName and DocRegNo. A department or a
+        ''' speciality, when given, keeps only its doctors.
+        ''' </summary>
+        Public Function GetDatatable(ByVal strCondition As String, ByVal strOrderBy As String, ByVal strDeptName As String, ByVal strSpeciality As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Dim strSql As String = "SELECT A.DO_CODE AS DoCode, A.DOC_NAME AS DocName, A.DOC_SALUTATION AS SalutAlias, A.DOC_QUALIFICATION AS DocQualification, " &
+                                   "A.DOC_SPECIALITY AS DocSpeciality, A.DEPT_NAME AS DeptName, A.DOC_REGNO AS DocRegNo FROM DOCTOR A " &
+                                   "WHERE (@p0 = '' OR A.DEPT_NAME = @p0) AND (@p1 = '' OR A.DOC_SPECIALITY = @p1)"
+            If strCondition & "" <> "" Then strSql &= " AND (" & strCondition & ")"
+            If strOrderBy & "" <> "" Then strSql &= " ORDER BY " & strOrderBy
+            Return objDb.GetDataTable(strSql, strDeptName & "", strSpeciality & "")
         End Function
 
         ''' <summary>

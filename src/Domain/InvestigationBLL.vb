@@ -2,13 +2,30 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
     Public Class InvestigationBLL
 
-        Public Function GetMRIRequest(ByVal pt_no As String, ByVal doCode As String, ByVal visitNo As String) As DataTable
-            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+#Region "MRI requests"
+        ''' <summary>
+        ''' The patient's MRI requests in a visit, the latest first: MR_SLNO, MR_REQDATE, MR_APPDATE
+        ''' (the appointment), Diagnosis, MR_HISTORY, METTALICIMPLANT (Y/N), OTHERS, and VSD_DATE,
+        ''' the day of the requesting doctor's consultation in the visit. A doctor, when given,
+        ''' keeps only that doctor's requests.
+        ''' </summary>
+        Public Function GetMRIRequest(ByVal strPtNo As String, ByVal strDoCode As String, ByVal strVisitNo As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT M.*, C.VISIT_DATE AS VSD_DATE FROM MRI_REQUEST M LEFT JOIN OP_CONSULTATION C ON C.VISIT_SLNO = M.VISIT_SLNO " &
+                                      "AND C.PT_NO = M.PT_NO AND C.DO_CODE = M.DO_CODE AND IFNULL(C.OPN_CANCELLED, 'N') = 'N' " &
+                                      "WHERE M.PT_NO = @p0 AND (@p1 = '' OR M.DO_CODE = @p1) AND M.VISIT_SLNO = @p2 ORDER BY M.MR_SLNO DESC",
+                                      strPtNo & "", strDoCode & "", strVisitNo & "")
         End Function
 
-        Public Function GetMRIStudies(ByVal mR_SLNO As Object) As DataTable
-            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+        ''' <summary>
+        ''' The studies asked for in an MRI request: MRI_TYPE (R routine, S special, O other) and
+        ''' MRI_DESC.
+        ''' </summary>
+        Public Function GetMRIStudies(ByVal objMrSlNo As Object) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC FROM MRI_REQUEST_STUDY WHERE MR_SLNO = @p0 ORDER BY MRS_SLNO", objMrSlNo)
         End Function
+#End Region
 
         Public Function LoadConsent(ByVal pT_NO As String, ByVal visitNo As String, ByVal docode As String, ByVal consentcode As Object) As DataTable
             Throw New NotImplementedException("Certificates and request forms (issue 6)")
