@@ -33,20 +33,67 @@ Partial Class EMR_PrintPreview
 #End Region
 
 #Region "Lab Helpers"
-    Private Function NIXString(ByVal rowNumber As Integer) As String
-        Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+    ''' <summary>
+    ''' The row count at which NIXString last closed the table of result lines.
+    ''' </summary>
+    Private _intNixClosedAt As Integer = 0
+
+    ''' <summary>
+    ''' Closes the table of result lines (report types N, I and X) that the lab prints open for a
+    ''' group of tests, when rows were written to it since it was last closed (intRowNumber, the
+    ''' count of rows written so far, has grown); "" when there is no such table open.
+    ''' </summary>
+    Private Function NIXString(ByVal intRowNumber As Integer) As String
+        If intRowNumber <= _intNixClosedAt Then Return ""
+        _intNixClosedAt = intRowNumber
+        Return "</tbody></table></div><div class='Clear'></div>"
     End Function
 
-    Private Function Categorize(ByVal header As String, ByVal groupName As String, ByVal groupDesc As Object, ByVal resultDate As Object, ByVal printFlag As Object) As String
-        Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+    ''' <summary>
+    ''' The heading of a result laid out on its own (histopathology, culture, glucose tolerance,
+    ''' differential count, free-form or formatted report...): the test's print name and the
+    ''' day of its result, preceded by its group's name when the result opens a group (the
+    ''' group printed last, strHeader, is not strGroup).
+    ''' </summary>
+    Private Function Categorize(ByVal strHeader As String, ByVal strGroup As String, ByVal objGroupDesc As Object, ByVal objResultDate As Object, ByVal objTestName As Object) As String
+        Dim objGen As New GenFunction
+        Dim sbHeading As New StringBuilder
+        sbHeading.Append("<div class='Categorize' style='padding:4px 0px;'>")
+        If strHeader & "" <> strGroup & "" AndAlso Convert.ToString(objGroupDesc) <> "" Then
+            sbHeading.Append("<span class='SubText'>" & Server.HtmlEncode(Convert.ToString(objGroupDesc)) & "</span> : ")
+        End If
+        sbHeading.Append("<b>" & Server.HtmlEncode(Convert.ToString(objTestName)) & "</b>")
+        Dim strDate As String = objGen.GetDateString(objResultDate, "dd/MM/yyyy")
+        If strDate <> "" Then sbHeading.Append(" <span class='DateClass'>(Result Date : " & strDate & ")</span>")
+        sbHeading.Append("</div>")
+        Return sbHeading.ToString()
     End Function
 
-    Private Function NL2BR(ByVal text As String) As String
-        Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+    ''' <summary>
+    ''' The text with each line end (CR LF, CR or LF) written as an HTML line break.
+    ''' </summary>
+    Private Function NL2BR(ByVal strText As String) As String
+        If strText Is Nothing Then Return ""
+        Return strText.Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
     End Function
 
-    Private Function ConvertRtfToText(ByVal rtf As Object, ByVal keepParagraphs As Boolean, ByVal htmlEncode As Boolean) As String
-        Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+    ''' <summary>
+    ''' A result stored as RTF, as its text (RtfConverter); a value that is not RTF is taken as
+    ''' plain text already, and null as "". With blnHtml the text is HTML-encoded with its line
+    ''' breaks as &lt;br /&gt;, and with blnDocument too it comes as a whole HTML document (a style
+    ''' block in its head, the text in its body), as a converted report is kept.
+    ''' </summary>
+    Private Function ConvertRtfToText(ByVal objRtf As Object, ByVal blnHtml As Boolean, ByVal blnDocument As Boolean) As String
+        If objRtf Is Nothing OrElse IsDBNull(objRtf) Then Return ""
+        Dim strText As String = objRtf.ToString()
+        If RtfConverter.IsRtf(strText) Then
+            Dim objConverter As New RtfConverter
+            strText = objConverter.ToText(strText, True)
+        End If
+        If Not blnHtml Then Return strText
+        strText = NL2BR(Server.HtmlEncode(strText).Replace(vbTab, "&emsp;"))
+        If Not blnDocument Then Return strText
+        Return "<html><head><style type=""text/css"">.RtfText { white-space: normal; }</style></head><body><div class=""RtfText"">" & strText & "</div></body></html>"
     End Function
 #End Region
 
