@@ -52,10 +52,10 @@ Partial Class EMR_PrintPreview
     ''' <summary>
     ''' The heading of a result laid out on its own (histopathology, culture, glucose tolerance,
     ''' differential count, free-form or formatted report...): the test's print name and the
-    ''' day of its result, preceded by its group's name when the result opens a group (the
-    ''' group printed last, strHeader, is not strGroup).
+    ''' day of its bill, preceded by its group's name when the result opens a group (the group
+    ''' printed last, strHeader, is not strGroup).
     ''' </summary>
-    Private Function Categorize(ByVal strHeader As String, ByVal strGroup As String, ByVal objGroupDesc As Object, ByVal objResultDate As Object, ByVal objTestName As Object) As String
+    Private Function Categorize(ByVal strHeader As String, ByVal strGroup As String, ByVal objGroupDesc As Object, ByVal objBillDate As Object, ByVal objTestName As Object) As String
         Dim objGen As New GenFunction
         Dim sbHeading As New StringBuilder
         sbHeading.Append("<div class='Categorize' style='padding:4px 0px;'>")
@@ -63,8 +63,8 @@ Partial Class EMR_PrintPreview
             sbHeading.Append("<span class='SubText'>" & Server.HtmlEncode(Convert.ToString(objGroupDesc)) & "</span> : ")
         End If
         sbHeading.Append("<b>" & Server.HtmlEncode(Convert.ToString(objTestName)) & "</b>")
-        Dim strDate As String = objGen.GetDateString(objResultDate, "dd/MM/yyyy")
-        If strDate <> "" Then sbHeading.Append(" <span class='DateClass'>(Result Date : " & strDate & ")</span>")
+        Dim strDate As String = objGen.GetDateString(objBillDate, "dd/MM/yyyy")
+        If strDate <> "" Then sbHeading.Append(" <span class='DateClass'>(Bill Date : " & strDate & ")</span>")
         sbHeading.Append("</div>")
         Return sbHeading.ToString()
     End Function

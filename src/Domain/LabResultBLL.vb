@@ -31,8 +31,8 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return objDb.GetDataTable("SELECT I.BMC_SLNO, I.BMC_CNT, I.PD_CODE, B.PT_NO, B.DO_CODE, B.BILL_NO, B.IP_NO, B.BMD_DATE, I.BMD_COLL, I.TSC_CHECKED, I.TSC_RESULTHIDE, " &
                                       "I.DoctorViewRemarks, I.PatientInformRemarks, G.PG_CODE, G.PGC_DESC, G.PGN_ORDER, M.PDN_ORDER, M.PDC_DESC AS TESTGROUPDESC, " &
                                       "S.PD_CODE AS TSC_PDCODESUB, S.PDC_DESC, S.PDC_PRINT, S.PDC_REPTYPE, S.TGN_NO, R.TSC_SLNO, R.TSC_RESULT, R.TSN_RESULT, " &
-                                      "R.TSC_RESULTSYMBOL AS tsc_resultsymbol, R.TSN_FROM_NORM, R.TSN_TO_NORM, CAST(IFNULL(R.PANIC_FROM, 0) AS REAL) AS panic_from, " &
-                                      "CAST(IFNULL(R.PANIC_TO, 0) AS REAL) AS panic_to, R.TSC_NORMAL, R.TSC_UNITS, R.TESTREMARKS, R.TSC_ADVICE AS tsc_advice " &
+                                      "R.TSC_RESULTSYMBOL AS tsc_resultsymbol, R.TSN_FROM_NORM, R.TSN_TO_NORM, IFNULL(R.PANIC_FROM, 0.0) AS panic_from, " &
+                                      "IFNULL(R.PANIC_TO, 0.0) AS panic_to, R.TSC_NORMAL, R.TSC_UNITS, R.TESTREMARKS, R.TSC_ADVICE AS tsc_advice " &
                                       "FROM LAB_BILL_ITEM I JOIN LAB_BILL B ON B.BMC_SLNO = I.BMC_SLNO JOIN LAB_PROCEDURE M ON M.PD_CODE = I.PD_CODE " &
                                       "JOIN LAB_GROUP G ON G.PG_CODE = M.PG_CODE LEFT JOIN LAB_RESULT R ON R.BMC_SLNO = I.BMC_SLNO AND R.BMC_CNT = I.BMC_CNT " &
                                       "JOIN LAB_PROCEDURE S ON S.PD_CODE = IFNULL(R.TSC_PDCODESUB, I.PD_CODE) " &
