@@ -208,7 +208,8 @@ CREATE TABLE ALLERGY (
     OtherAllergy TEXT
 );
 
--- Investigations ordered in a consultation (OPN_KEY) or on an admission for after discharge (IP_NO, DISCHARGE 'Y').
+-- Investigations ordered in a consultation (OPN_KEY) or on an admission for after discharge (IP_NO, DISCHARGE 'Y'),
+-- or as a doctor's order on the ward (IP_NO, the inpatient consultation IP_OPNKEY, ORDER_DATE).
 CREATE TABLE INVESTIGATION_ORDER (
     INV_SLNO INTEGER PRIMARY KEY,
     OPN_KEY INTEGER REFERENCES OP_CONSULTATION(OPN_KEY),
@@ -221,7 +222,9 @@ CREATE TABLE INVESTIGATION_ORDER (
     CPT TEXT,
     Qty REAL,
     Remarks TEXT,
-    FUTURE_DATE DATETIME
+    FUTURE_DATE DATETIME,
+    IP_OPNKEY INTEGER REFERENCES IP_CONSULTATION(OPN_KEY),
+    ORDER_DATE DATETIME
 );
 
 CREATE TABLE CERTIFICATE (
@@ -363,4 +366,51 @@ CREATE TABLE DYNAMIC_FORM_DATA (
     ICNSLNO TEXT,
     ICC_DATA TEXT,
     ICD_ENTDATE DATETIME NOT NULL
+);
+
+-- Inpatient consultations: a doctor's round on an admission (ICN_DATE); the doctor's orders of the
+-- round hang on its OPN_KEY. CV_SLNO and TR_SLNO: the clinical visit and transfer it belongs to.
+CREATE TABLE IP_CONSULTATION (
+    OPN_KEY INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    ICN_DATE DATETIME NOT NULL,
+    CV_SLNO TEXT,
+    TR_SLNO TEXT,
+    IPOthrAdvice TEXT
+);
+
+-- Medicines ordered on the ward (PrescDate: when ordered). Status: 1 Stop, 2 Continue, 3 Stop
+-- after course, 4 Stat and continue, 5 Stat. Presctype 'Post-Op' for the post-operative orders.
+CREATE TABLE IP_PRESCRIPTION (
+    IPP_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES IP_CONSULTATION(OPN_KEY),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PrescDate DATETIME NOT NULL,
+    itemslno INTEGER NOT NULL,
+    ItemCode TEXT,
+    MedicineName TEXT NOT NULL,
+    Dosage REAL,
+    UOM TEXT,
+    MultipleFreq TEXT NOT NULL DEFAULT 'false',
+    Frequency TEXT,
+    Route TEXT,
+    Period INTEGER,
+    PeriodTypeDesc TEXT,
+    Total_Qty REAL,
+    Status INTEGER,
+    Presctype TEXT NOT NULL DEFAULT 'Regular'
+);
+
+-- The doses of a ward medicine given at several times (IP_PRESCRIPTION.MultipleFreq 'true').
+CREATE TABLE IP_PRESCRIPTION_DOSAGE (
+    IMD_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES IP_CONSULTATION(OPN_KEY),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    ItemCode TEXT NOT NULL,
+    Dose REAL,
+    DoseTime TEXT,
+    Frequency TEXT,
+    LINE_NO INTEGER NOT NULL
 );

@@ -13,11 +13,12 @@ Partial Class EMR_PrintPreview
 
 #Region "Enums"
     ''' <summary>
-    ''' The state of an inpatient medicine order, compared with the Status column of the prescriptions.
+    ''' The state of an inpatient medicine order, compared with the Status column of the
+    ''' prescriptions (the codes that the doctor's orders and post-op prints spell out).
     ''' </summary>
     Private Enum enumStatus
-        [Continue] = 1
-        [Stop] = 2
+        [Stop] = 1
+        [Continue] = 2
         StopAfterCourse = 3
         StatAndContinue = 4
         Stat = 5
@@ -51,9 +52,110 @@ Partial Class EMR_PrintPreview
 #End Region
 
 #Region "Doctor's Orders"
+    ''' <summary>
+    ''' The Doctor's Orders print of an inpatient (IPNo, PT_NO, DoCode): the investigations
+    ''' (Page IPINVESTIGATIONDETAILS) or the medicines (IPPRESCRIPTIONS, CPOEMEDICINESIP) ordered in
+    ''' the day's consultation, or, once the period bar has posted back through btSort with both
+    ''' hidFdte and hidTdte filled, those ordered from the one day to the other.
+    ''' </summary>
     Private Sub LoadIPInvestigations()
-        Throw New NotImplementedException("Inpatient prints (issue 5)")
+        Dim objGen As New GenFunction
+        Dim dtFrom, dtTo As Date
+        Dim blnPeriod As Boolean = (hidFdte.Value <> "" AndAlso hidTdte.Value <> "")
+        Try
+            spTitle.InnerText = "Doctor's Orders"
+            If blnPeriod Then
+                objGen.ConvertToDate(hidFdte.Value, dtFrom, "dd/MM/yyyy")
+                objGen.ConvertToDate(hidTdte.Value, dtTo, "dd/MM/yyyy")
+                lblInvestOn.InnerHtml = "from"
+                lblInvgstTo.Visible = True
+                lblInvgstTo.InnerHtml = "to"
+                lblFrom.InnerHtml = HtmlText(hidFdte.Value)
+                lblTo.InnerHtml = HtmlText(hidTdte.Value)
+            Else
+                dtFrom = Date.Today
+                dtTo = Date.Today
+            End If
+            txtFrom.Value = dtFrom.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+            txtTo.Value = dtTo.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
+
+            Dim objReader As IO.StreamReader = New IO.FileInfo(Server.MapPath("~") & "\html\" & "IpInvestigationSlip.html").OpenText()
+            Dim strTemplate As String = Server.HtmlDecode(objReader.ReadToEnd())
+            objReader.Close()
+            objGen.HospitalInformation(strTemplate, "")
+            PatientDetails(strTemplate)
+
+            Dim objConsultBLL As New IPConsultBLL
+            Dim objConsult As IPConsultDto = objConsultBLL.GetIPConsultation(Request("IPNo"), Request("PT_NO"), Request("DoCode"), Date.Today, Request("CvSlno"), Request("TrSlno"), Date.MinValue)
+            hidOpnKey.Value = objConsult.OpnKey
+
+            Dim dtAdmission As DataTable = objConsultBLL.Get_IPAdmissDetails(Request("IPNo"))
+            If dtAdmission.Rows.Count > 0 Then
+                strTemplate = strTemplate.Replace("[IPNo]", HtmlText(dtAdmission.Rows(0)("IP_NO")))
+                strTemplate = strTemplate.Replace("[AdmitDate]", objGen.GetDateString(dtAdmission.Rows(0)("IPD_DATE"), "dd/MM/yyyy hh:mm:ss tt"))
+                strTemplate = strTemplate.Replace("[Ward]", HtmlText(dtAdmission.Rows(0)("nsc_desc")))
+                strTemplate = strTemplate.Replace("[Bed]", HtmlText(dtAdmission.Rows(0)("BDC_NO")))
+            Else
+                strTemplate = strTemplate.Replace("[IPNo]", "").Replace("[AdmitDate]", "").Replace("[Ward]", "").Replace("[Bed]", "")
+            End If
+
+            If Request("Page").ToUpper = "IPINVESTIGATIONDETAILS" Then
+                strTemplate = strTemplate.Replace("[PrescHeading]", "Investigation Details")
+                strTemplate = strTemplate.Replace("[PrescDetails]", LoadIPInvestigationOrders(blnPeriod))
+            Else
+                strTemplate = strTemplate.Replace("[PrescHeading]", "Prescription Details")
+                strTemplate = strTemplate.Replace("[PrescDetails]", LoadIPPrescriptions(hidFdte.Value, hidTdte.Value))
+            End If
+            PrintAreaDiv.InnerHtml = strTemplate
+        Catch ex As Exception
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' The investigations table of the Doctor's Orders: those of the day's consultation
+    ''' (hidOpnKey), or, with blnPeriod, those of the days in hidFdte and hidTdte.
+    ''' </summary>
+    Private Function LoadIPInvestigationOrders(ByVal blnPeriod As Boolean) As String
+        Dim objInvBLL As New IPInvestigationBLL
+        Dim objGen As New GenFunction
+        Dim dtOrders As DataTable
+        Dim sbOrders As New System.Text.StringBuilder
+        If blnPeriod Then
+            dtOrders = objInvBLL.LoadLastInvestigations(Request("PT_NO"), Request("IPNo"), hidFdte.Value, hidTdte.Value)
+        Else
+            dtOrders = objInvBLL.LoadInvestigations(hidOpnKey.Value, Request("IPNo"))
+        End If
+        sbOrders.AppendLine("<table class='TableData' style='width:100%;'>")
+        If dtOrders.Rows.Count > 0 Then
+            sbOrders.AppendLine("<tr>")
+            sbOrders.AppendLine("<td style='color: rgb(36, 36, 240); font-size: larger;'>Date</td>")
+            sbOrders.AppendLine("<td style='color: rgb(36, 36, 240); font-size: larger;'> Sl.No</td>")
+            sbOrders.AppendLine("<td style='color: rgb(36, 36, 240); font-size: larger;'> Investigation</td>")
+            sbOrders.AppendLine("<td style='color: rgb(36, 36, 240); font-size: larger;'> Group</td>")
+            sbOrders.AppendLine("<td style='color: rgb(36, 36, 240); font-size: larger;text-align:right;'> Qty</td>")
+            sbOrders.AppendLine("<td style='color: rgb(36, 36, 240); font-size: larger;'> Remarks</td>")
+            sbOrders.AppendLine("</tr>")
+            Dim intSlNo As Integer = 1
+            For Each drOrder As DataRow In dtOrders.Rows
+                sbOrders.AppendLine("<tr>")
+                sbOrders.AppendLine("<td class='TableData'>" & objGen.GetDateString(drOrder("InvDate"), "dd/MM/yyyy hh:mm tt") & "</td>")
+                sbOrders.AppendLine("<td>" & intSlNo & "</td>")
+                sbOrders.AppendLine("<td class='TableData'>" & HtmlText(drOrder("Description")) & "</td>")
+                sbOrders.AppendLine("<td class='TableData'>" & HtmlText(drOrder("Group")) & "</td>")
+                sbOrders.AppendLine("<td style='text-align:right;'>" & HtmlText(drOrder("Qty")) & "</td>")
+                sbOrders.AppendLine("<td class='TableData'>" & HtmlText(drOrder("Remarks")) & "</td>")
+                sbOrders.AppendLine("</tr>")
+                intSlNo += 1
+            Next
+        Else
+            sbOrders.AppendLine("<tr>")
+            sbOrders.AppendLine("<td>Investigations not found</td>")
+            sbOrders.AppendLine("</tr>")
+        End If
+        sbOrders.AppendLine("</table>")
+        Return sbOrders.ToString()
+    End Function
 #End Region
 
 #Region "Specialty Clinics"
