@@ -456,3 +456,77 @@ CREATE TABLE OPERATION_NOTE (
     DESC_PROC TEXT,
     POSTOPER TEXT
 );
+
+-- Discharge summaries of an admission (of a clinical visit CV_SLNO and transfer TR_SLNO), with the
+-- advice written in free text (OthAdvice).
+CREATE TABLE DISCHARGE_SUMMARY (
+    DS_SLNO INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    CV_SLNO TEXT,
+    TR_SLNO TEXT,
+    DS_DATE DATETIME NOT NULL,
+    OthAdvice TEXT
+);
+
+-- The medicines of a discharge summary: prescribed at PrescDate, changed at MedDate (if they were).
+-- MultiFrequency 'Y': taken at several times, one DISCHARGE_MEDICINE_DOSAGE line each.
+CREATE TABLE DISCHARGE_MEDICINE (
+    DSM_SLNO INTEGER PRIMARY KEY,
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PrescDate DATETIME NOT NULL,
+    MedDate DATETIME,
+    itemslno INTEGER NOT NULL,
+    ItemCode TEXT,
+    MedicineName TEXT NOT NULL,
+    Dosage TEXT,
+    UOM TEXT,
+    MultiFrequency TEXT NOT NULL DEFAULT 'N',
+    Frequency TEXT,
+    Route TEXT,
+    Period INTEGER,
+    PeriodTypeDesc TEXT,
+    Total_Qty REAL,
+    REMARKS TEXT
+);
+
+CREATE TABLE DISCHARGE_MEDICINE_DOSAGE (
+    DMD_SLNO INTEGER PRIMARY KEY,
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    ItemCode TEXT NOT NULL,
+    LINE_NO INTEGER NOT NULL,
+    ItemMultiDose TEXT,
+    ItemMultiFreq TEXT,
+    ItemMultiPeriod INTEGER,
+    ItemMultiPeriodDays TEXT
+);
+
+-- The advice of a discharge summary written as a list (OthDosage and OthPeriod 0 when not given).
+CREATE TABLE DISCHARGE_OTHER_ADVICE (
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    OthItemSlno INTEGER NOT NULL,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    OthMedName TEXT,
+    OthDosage REAL NOT NULL DEFAULT 0,
+    OthFreq TEXT,
+    OthRoute TEXT,
+    OthRemark TEXT,
+    OthPeriod INTEGER NOT NULL DEFAULT 0,
+    OthPeriodTypeDesc TEXT,
+    PRIMARY KEY (DS_SLNO, OthItemSlno)
+);
+
+-- The diagnoses of a discharge summary: "PRIMARY" 1 principal, 2 secondary; ODN_REPORT 1 when
+-- provisional (printed with a question mark).
+CREATE TABLE DISCHARGE_DIAGNOSIS (
+    DDG_SLNO INTEGER PRIMARY KEY,
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    ICD_CODE TEXT NOT NULL,
+    ICC_DESC TEXT NOT NULL,
+    "PRIMARY" INTEGER NOT NULL,
+    ODN_REPORT INTEGER NOT NULL DEFAULT 0
+);
