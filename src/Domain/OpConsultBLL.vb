@@ -2,9 +2,21 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
     Public Class OpConsultBLL
 
-        Public Function GetAdmissionHistory(ByVal pt_No As String, ByVal iP_NO As String, ByVal strpatienttype As String) As DataTable
-            Throw New NotImplementedException("Inpatient prints (issue 5)")
+#Region "Admission history"
+        ''' <summary>
+        ''' The latest admission history written for the patient's visit (an IP number, or an
+        ''' outpatient visit number), with the name of the doctor who wrote it (PreParedDoc) and,
+        ''' for an admission, its bed (BDC_NO). A patient type ('IP', 'OP'), when given, keeps only
+        ''' the histories of that type.
+        ''' </summary>
+        Public Function GetAdmissionHistory(ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strPatientType As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT H.*, D.DOC_NAME AS PreParedDoc, A.BDC_NO FROM ADMISSION_HISTORY H LEFT JOIN DOCTOR D ON D.DO_CODE = H.DO_CODE " &
+                                      "LEFT JOIN IP_ADMISSION A ON A.IP_NO = H.VISIT_NO AND H.PAT_TYPE = 'IP' " &
+                                      "WHERE H.PT_NO = @p0 AND H.VISIT_NO = @p1 AND (@p2 = '' OR H.PAT_TYPE = @p2) ORDER BY H.AHC_EDDATE DESC, H.AH_SLNO DESC LIMIT 1",
+                                      strPtNo & "", strVisitNo & "", strPatientType & "")
         End Function
+#End Region
 
 #Region "Consultation"
         ''' <summary>
