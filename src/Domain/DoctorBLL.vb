@@ -24,8 +24,15 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Throw New NotImplementedException("Specialty clinics (issue 7)")
         End Function
 
-        Public Function GetOpnKey(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String) As DataTable
-            Throw New NotImplementedException("Inpatient prints (issue 5)")
+        ''' <summary>
+        ''' The key (OPN_KEY) of the patient's consultation that stands in a visit, the latest when
+        ''' there are several; a doctor, when given, keeps only that doctor's. A visit number names
+        ''' one visit across the hospitals, so the hospital code does not narrow the search.
+        ''' </summary>
+        Public Function GetOpnKey(ByVal strDoCode As String, ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strHoCode As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT OPN_KEY FROM OP_CONSULTATION WHERE PT_NO = @p1 AND VISIT_SLNO = @p2 AND (@p0 = '' OR DO_CODE = @p0) " &
+                                      "AND IFNULL(OPN_CANCELLED, 'N') = 'N' ORDER BY OPN_KEY DESC LIMIT 1", strDoCode & "", strPtNo & "", strVisitNo & "")
         End Function
 
         Public Function GetTreatmentDetails(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal value5 As String) As DataTable

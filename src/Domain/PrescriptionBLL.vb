@@ -14,13 +14,34 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return dtToken.Rows(0)("OPN_TOKEN") & ""
         End Function
 
-        Public Function LoadERInfusions(ByVal opnKey As Integer) As DataTable
-            Throw New NotImplementedException("Inpatient prints (issue 5)")
+#Region "Emergency"
+        ''' <summary>
+        ''' The infusions given in an emergency consultation, in the order they were ordered:
+        ''' OrderDate (dd/MM/yyyy), OrderTime (HH:mm), FluidName, InfTime, Additives, OrderedDRName,
+        ''' StartTime and EndTime (dd/MM/yyyy HH:mm), GivenBy and CheckedBy (user codes).
+        ''' </summary>
+        Public Function LoadERInfusions(ByVal lngOpnKey As Long) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT I.INF_SLNO, strftime('%d/%m/%Y', I.ORDER_TIME) AS OrderDate, strftime('%H:%M', I.ORDER_TIME) AS OrderTime, " &
+                                      "I.FLUID_NAME AS FluidName, I.INF_TIME AS InfTime, I.ADDITIVES AS Additives, D.DOC_NAME AS OrderedDRName, " &
+                                      "strftime('%d/%m/%Y %H:%M', I.START_TIME) AS StartTime, strftime('%d/%m/%Y %H:%M', I.END_TIME) AS EndTime, " &
+                                      "I.GIVEN_BY AS GivenBy, I.CHECKED_BY AS CheckedBy FROM ER_INFUSION I LEFT JOIN DOCTOR D ON D.DO_CODE = I.DO_CODE " &
+                                      "WHERE I.OPN_KEY = @p0 ORDER BY I.ORDER_TIME, I.INF_SLNO", lngOpnKey)
         End Function
 
-        Public Function LoadERMedications(ByVal opnKey As Integer) As DataTable
-            Throw New NotImplementedException("Inpatient prints (issue 5)")
+        ''' <summary>
+        ''' The medicines given in an emergency consultation, in the order they were ordered:
+        ''' EditTime (when ordered), FullMedicineName (name and generic name), Dosage, UOM, Route,
+        ''' OrderedDoc, GivenTime (dd/MM/yyyy HH:mm), GivenBy and CheckedBy (user codes).
+        ''' </summary>
+        Public Function LoadERMedications(ByVal lngOpnKey As Long) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT M.ERM_SLNO, M.EDIT_TIME AS EditTime, M.MedicineName || IFNULL(' (' || M.GenericName || ')', '') AS FullMedicineName, " &
+                                      "M.Dosage, M.UOM, M.Route, D.DOC_NAME AS OrderedDoc, strftime('%d/%m/%Y %H:%M', M.GIVEN_TIME) AS GivenTime, " &
+                                      "M.GIVEN_BY AS GivenBy, M.CHECKED_BY AS CheckedBy FROM ER_MEDICATION M LEFT JOIN DOCTOR D ON D.DO_CODE = M.DO_CODE " &
+                                      "WHERE M.OPN_KEY = @p0 ORDER BY M.EDIT_TIME, M.ERM_SLNO", lngOpnKey)
         End Function
+#End Region
 
         ''' <summary>
         ''' The dosage lines of the consultation's medicines that are taken at several times. The
