@@ -644,3 +644,117 @@ CREATE TABLE CAREDESK_SETTINGS (
     HO_CODE TEXT PRIMARY KEY REFERENCES HOSPITAL(HO_CODE),
     CDS_ASSESSMENTAPPROVAL TEXT NOT NULL DEFAULT 'N'
 );
+
+-- Anaesthesia records: the theatre (THC_CODE), the patient's state before (NPO, physical status),
+-- airway, regional block, blood loss, durations, intra-operative notes and medicines.
+CREATE TABLE THEATRE (
+    THC_CODE TEXT PRIMARY KEY,
+    THC_DESC TEXT NOT NULL
+);
+
+CREATE TABLE ANAESTHESIA_RECORD (
+    AN_CODE INTEGER PRIMARY KEY,
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    IP_NO TEXT REFERENCES IP_ADMISSION(IP_NO),
+    VISIT_NO TEXT,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    THC_CODE TEXT REFERENCES THEATRE(THC_CODE),
+    AN_DATE DATETIME,
+    NPOSTATUS TEXT,
+    PHSTATUS TEXT,
+    LARYNGOSCOPY TEXT,
+    AIRWAY_PACK TEXT,
+    REGIONAL_DETAILS TEXT,
+    BLOODLOSS REAL,
+    BLOOD_UNIT TEXT,
+    DURSURGERY REAL,
+    DURSURGERY_UNIT TEXT,
+    DURANAESTHASIA REAL,
+    DURANAESTHASIA_UNIT TEXT,
+    SPECIALINSTRUCT TEXT,
+    INTRAOP_INVEST TEXT,
+    INTRAOP_COURSE TEXT,
+    AN_MEDICINE TEXT
+);
+
+-- The people and items of an anaesthesia record, by AND_TYPE: 'SU' surgeons and 'AS'
+-- anaesthesiologists (DO_CODE), 'AN' anaesthesia given, 'IM' airway devices (AND_DETAIL: size),
+-- 'PR' procedures, 'IV' IV access and fluids, 'RE' regional techniques (AND_DETAIL: medication).
+CREATE TABLE ANAESTHESIA_DETAIL (
+    AND_SLNO INTEGER PRIMARY KEY,
+    AN_CODE INTEGER NOT NULL REFERENCES ANAESTHESIA_RECORD(AN_CODE),
+    AND_TYPE TEXT NOT NULL,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    AND_DESC TEXT,
+    AND_DETAIL TEXT
+);
+
+CREATE TABLE PATIENT_POSITION (
+    PO_CODE TEXT PRIMARY KEY,
+    PO_DESC TEXT NOT NULL
+);
+
+-- The monitoring of an anaesthesia, one row per time slot: medication, events and monitors on
+-- ('Y'), ventilator settings, position, fluids, urine output, tourniquet.
+CREATE TABLE ANAESTHESIA_MONITORING (
+    AMD_SLNO INTEGER PRIMARY KEY,
+    AN_CODE INTEGER NOT NULL REFERENCES ANAESTHESIA_RECORD(AN_CODE),
+    AMD_TIMEFROM DATETIME NOT NULL,
+    AMD_TIMETO DATETIME NOT NULL,
+    AMC_MEDICATION TEXT,
+    AMC_INCISION TEXT,
+    AMC_CLOSURE TEXT,
+    AMC_ECG TEXT,
+    AMC_NIBP TEXT,
+    AMC_ARTBP TEXT,
+    AMC_PULSE TEXT,
+    AMC_PNS TEXT,
+    AMC_Ventilator TEXT,
+    AMC_TidalVolume TEXT,
+    AMC_Frequency TEXT,
+    PO_CODE TEXT REFERENCES PATIENT_POSITION(PO_CODE),
+    AMC_Fluids TEXT,
+    AMN_URINE REAL,
+    AMC_Torniquet TEXT
+);
+
+-- Vital signs taken at a visit (VISIT_TYPE 1 outpatient, 2 inpatient; UNIT_TEMP 'C' or 'F');
+-- VT_CANCELLED 'Y' for readings struck out.
+CREATE TABLE VITAL_SIGNS (
+    VT_SLNO INTEGER PRIMARY KEY,
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    VISIT_TYPE INTEGER NOT NULL,
+    VISIT_NO TEXT NOT NULL,
+    ENT_DATE DATETIME NOT NULL,
+    Temperature REAL,
+    UNIT_TEMP TEXT,
+    Pulse REAL,
+    Respiration REAL,
+    SBP REAL,
+    DBP REAL,
+    HR REAL,
+    SPO2 REAL,
+    CRT REAL,
+    VT_CANCELLED TEXT NOT NULL DEFAULT 'N'
+);
+
+-- Vital signs charted on an admission (Temperature in Celsius, FarenHeat the same in Fahrenheit),
+-- with the blood gases, by the user USC_CODE.
+CREATE TABLE IP_VITAL_SIGNS (
+    VTD_SLNO INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    VTD_DATE DATETIME NOT NULL,
+    Temperature REAL NOT NULL DEFAULT 0,
+    FarenHeat REAL NOT NULL DEFAULT 0,
+    Pulse REAL,
+    Respiration REAL,
+    SBP REAL,
+    DBP REAL,
+    PCO2 REAL,
+    SPO2 REAL,
+    ETCO2 REAL,
+    HCO3 REAL,
+    CVP REAL,
+    PH REAL,
+    USC_CODE TEXT REFERENCES USERS(USC_CODE)
+);
