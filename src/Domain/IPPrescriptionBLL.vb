@@ -52,13 +52,13 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ''' <summary>
         ''' The medicines of the doctor's latest consultation on the admission that ordered any (one
-        ''' before the consultation lngBeforeOpnKey, unless 0); the stopped ones (Status 1) only with
-        ''' blnWithStopped.
+        ''' before the consultation lngBeforeOpnKey, unless 0); the stopped ones (Status 1) count, and
+        ''' are listed, only with blnWithStopped.
         ''' </summary>
         Public Function LoadPreviousPrescription(ByVal strPtNo As String, ByVal strDoCode As String, ByVal lngBeforeOpnKey As Long, ByVal strIPNo As String, ByVal blnWithStopped As Boolean) As DataTable
             Dim objDb As New DatabaseManager
             Return objDb.GetDataTable(PrescriptionColumns & "WHERE P.OPN_KEY = (SELECT L.OPN_KEY FROM IP_CONSULTATION L WHERE L.PT_NO = @p0 AND L.IP_NO = @p3 " &
-                                      "AND (@p1 = '' OR L.DO_CODE = @p1) AND EXISTS (SELECT 1 FROM IP_PRESCRIPTION X WHERE X.OPN_KEY = L.OPN_KEY) " &
+                                      "AND (@p1 = '' OR L.DO_CODE = @p1) AND EXISTS (SELECT 1 FROM IP_PRESCRIPTION X WHERE X.OPN_KEY = L.OPN_KEY AND (@p4 = 'Y' OR IFNULL(X.Status, 0) <> 1)) " &
                                       "AND (@p2 = 0 OR L.ICN_DATE < (SELECT B.ICN_DATE FROM IP_CONSULTATION B WHERE B.OPN_KEY = @p2)) " &
                                       "ORDER BY L.ICN_DATE DESC, L.OPN_KEY DESC LIMIT 1) AND (@p4 = 'Y' OR IFNULL(P.Status, 0) <> 1) ORDER BY P.PrescDate, P.itemslno",
                                       strPtNo & "", strDoCode & "", lngBeforeOpnKey, strIPNo & "", If(blnWithStopped, "Y", "N"))
