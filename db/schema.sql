@@ -209,7 +209,8 @@ CREATE TABLE ALLERGY (
     OtherAllergy TEXT
 );
 
--- Investigations ordered in a consultation (OPN_KEY) or on an admission for after discharge (IP_NO, DISCHARGE 'Y').
+-- Investigations ordered in a consultation (OPN_KEY) or on an admission for after discharge (IP_NO, DISCHARGE 'Y'),
+-- or as a doctor's order on the ward (IP_NO, the inpatient consultation IP_OPNKEY, ORDER_DATE).
 CREATE TABLE INVESTIGATION_ORDER (
     INV_SLNO INTEGER PRIMARY KEY,
     OPN_KEY INTEGER REFERENCES OP_CONSULTATION(OPN_KEY),
@@ -222,7 +223,9 @@ CREATE TABLE INVESTIGATION_ORDER (
     CPT TEXT,
     Qty REAL,
     Remarks TEXT,
-    FUTURE_DATE DATETIME
+    FUTURE_DATE DATETIME,
+    IP_OPNKEY INTEGER REFERENCES IP_CONSULTATION(OPN_KEY),
+    ORDER_DATE DATETIME
 );
 
 CREATE TABLE CERTIFICATE (
@@ -499,6 +502,169 @@ CREATE TABLE THEATRE_BOOKING_SURGERY (
     TB_SLNO INTEGER NOT NULL REFERENCES THEATRE_BOOKING(TB_SLNO),
     SRC_CODE TEXT,
     SRC_DESC TEXT NOT NULL
+);
+
+-- Inpatient consultations: a doctor's round on an admission (ICN_DATE); the doctor's orders of the
+-- round hang on its OPN_KEY. CV_SLNO and TR_SLNO: the clinical visit and transfer it belongs to.
+CREATE TABLE IP_CONSULTATION (
+    OPN_KEY INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    ICN_DATE DATETIME NOT NULL,
+    CV_SLNO TEXT,
+    TR_SLNO TEXT,
+    IPOthrAdvice TEXT
+);
+
+-- Medicines ordered on the ward (PrescDate: when ordered). Status: 1 Stop, 2 Continue, 3 Stop
+-- after course, 4 Stat and continue, 5 Stat. Presctype 'Post-Op' for the post-operative orders.
+CREATE TABLE IP_PRESCRIPTION (
+    IPP_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES IP_CONSULTATION(OPN_KEY),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PrescDate DATETIME NOT NULL,
+    itemslno INTEGER NOT NULL,
+    ItemCode TEXT,
+    MedicineName TEXT NOT NULL,
+    Dosage REAL,
+    UOM TEXT,
+    MultipleFreq TEXT NOT NULL DEFAULT 'false',
+    Frequency TEXT,
+    Route TEXT,
+    Period INTEGER,
+    PeriodTypeDesc TEXT,
+    Total_Qty REAL,
+    Status INTEGER,
+    Presctype TEXT NOT NULL DEFAULT 'Regular'
+);
+
+-- The doses of a ward medicine given at several times (IP_PRESCRIPTION.MultipleFreq 'true').
+CREATE TABLE IP_PRESCRIPTION_DOSAGE (
+    IMD_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES IP_CONSULTATION(OPN_KEY),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    ItemCode TEXT NOT NULL,
+    Dose REAL,
+    DoseTime TEXT,
+    Frequency TEXT,
+    LINE_NO INTEGER NOT NULL
+);
+
+-- The items of the pre-discharge summary in print order: each names the CLINICAL_SUMMARY column it
+-- shows (DTC_PREDISDBCOULMNNAME) under its caption (DTC_DISPLAYDESC).
+CREATE TABLE CLINICAL_SUMMARY_TEMPLATE (
+    DTC_SLNO INTEGER PRIMARY KEY,
+    DTC_DISPLAYDESC TEXT NOT NULL,
+    DTC_PREDISDBCOULMNNAME TEXT NOT NULL,
+    DTC_ORDER INTEGER NOT NULL
+);
+
+-- The clinical summary written on an admission before discharge (in an inpatient consultation
+-- OPN_KEY, of a clinical visit CV_SLNO).
+CREATE TABLE CLINICAL_SUMMARY (
+    CS_SLNO INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    OPN_KEY INTEGER REFERENCES IP_CONSULTATION(OPN_KEY),
+    CV_SLNO TEXT,
+    CS_DATE DATETIME NOT NULL,
+    CS_COMPLAINTS TEXT,
+    CS_HISTORY TEXT,
+    CS_EXAMINATION TEXT,
+    CS_INVESTIGATIONS TEXT,
+    CS_COURSE TEXT,
+    CS_CONDITION TEXT
+);
+
+-- Operations done on an admission: when (OT_DATE), the procedure (SP_CODE, SP_NAME), what was
+-- found, how it was done and the diagnosis after it.
+CREATE TABLE OPERATION_NOTE (
+    OPR_SLNO INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    OT_DATE DATETIME,
+    SP_CODE TEXT,
+    SP_NAME TEXT,
+    OPER_FINDINGS TEXT,
+    DESC_PROC TEXT,
+    POSTOPER TEXT
+);
+
+-- Discharge summaries of an admission (of a clinical visit CV_SLNO and transfer TR_SLNO), with the
+-- advice written in free text (OthAdvice).
+CREATE TABLE DISCHARGE_SUMMARY (
+    DS_SLNO INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    CV_SLNO TEXT,
+    TR_SLNO TEXT,
+    DS_DATE DATETIME NOT NULL,
+    OthAdvice TEXT
+);
+
+-- The medicines of a discharge summary: prescribed at PrescDate, changed at MedDate (if they were).
+-- MultiFrequency 'Y': taken at several times, one DISCHARGE_MEDICINE_DOSAGE line each.
+CREATE TABLE DISCHARGE_MEDICINE (
+    DSM_SLNO INTEGER PRIMARY KEY,
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    PrescDate DATETIME NOT NULL,
+    MedDate DATETIME,
+    itemslno INTEGER NOT NULL,
+    ItemCode TEXT,
+    MedicineName TEXT NOT NULL,
+    Dosage TEXT,
+    UOM TEXT,
+    MultiFrequency TEXT NOT NULL DEFAULT 'N',
+    Frequency TEXT,
+    Route TEXT,
+    Period INTEGER,
+    PeriodTypeDesc TEXT,
+    Total_Qty REAL,
+    REMARKS TEXT
+);
+
+CREATE TABLE DISCHARGE_MEDICINE_DOSAGE (
+    DMD_SLNO INTEGER PRIMARY KEY,
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    ItemCode TEXT NOT NULL,
+    LINE_NO INTEGER NOT NULL,
+    ItemMultiDose TEXT,
+    ItemMultiFreq TEXT,
+    ItemMultiPeriod INTEGER,
+    ItemMultiPeriodDays TEXT
+);
+
+-- The advice of a discharge summary written as a list (OthDosage and OthPeriod 0 when not given).
+CREATE TABLE DISCHARGE_OTHER_ADVICE (
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    OthItemSlno INTEGER NOT NULL,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    OthMedName TEXT,
+    OthDosage REAL NOT NULL DEFAULT 0,
+    OthFreq TEXT,
+    OthRoute TEXT,
+    OthRemark TEXT,
+    OthPeriod INTEGER NOT NULL DEFAULT 0,
+    OthPeriodTypeDesc TEXT,
+    PRIMARY KEY (DS_SLNO, OthItemSlno)
+);
+
+-- The diagnoses of a discharge summary: "PRIMARY" 1 principal, 2 secondary; ODN_REPORT 1 when
+-- provisional (printed with a question mark).
+CREATE TABLE DISCHARGE_DIAGNOSIS (
+    DDG_SLNO INTEGER PRIMARY KEY,
+    DS_SLNO INTEGER NOT NULL REFERENCES DISCHARGE_SUMMARY(DS_SLNO),
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    ICD_CODE TEXT NOT NULL,
+    ICC_DESC TEXT NOT NULL,
+    "PRIMARY" INTEGER NOT NULL,
+    ODN_REPORT INTEGER NOT NULL DEFAULT 0
 );
 
 -- The admission history written for a patient's visit (VISIT_NO: the IP number of an admission,
@@ -955,4 +1121,203 @@ CREATE TABLE MRI_REQUEST_STUDY (
     MR_SLNO INTEGER NOT NULL REFERENCES MRI_REQUEST(MR_SLNO),
     MRI_TYPE TEXT NOT NULL,
     MRI_DESC TEXT NOT NULL
+);
+
+-- Nursing assessments and notes of a patient's visit (NA_TYPE: the screen's module, e.g.
+-- 'ERASSESSMENT' for the emergency assessment, 'NURSEASSESSMENT'), with the patient's arrival time,
+-- the doctor who approves it and the summary the assessment screen saved (NA_SUMMARY, markup).
+CREATE TABLE NURSE_ASSESSMENT (
+    NA_SLNO INTEGER PRIMARY KEY,
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    VISIT_NO TEXT NOT NULL,
+    NA_TYPE TEXT NOT NULL,
+    HO_CODE TEXT REFERENCES HOSPITAL(HO_CODE),
+    OPN_KEY TEXT,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    NA_ENTRYFROM TEXT,
+    NA_DATE DATETIME NOT NULL,
+    NAD_ARRIVALTIME DATETIME,
+    NA_SUMMARY TEXT
+);
+
+-- The discharge summary of an emergency visit (VISIT_NO) of a hospital: instructions 'Y'/'N',
+-- ODC_TRANSPORTATIONMODE 1 own transport, 4 ambulance, else others (ODC_Transportationothdesc),
+-- ODC_SIGNAUTH 'Y' when the doctor's signature is to be printed.
+CREATE TABLE ER_DISCHARGE_SUMMARY (
+    ODC_SLNO INTEGER PRIMARY KEY,
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    VISIT_NO TEXT NOT NULL,
+    DO_CODE TEXT NOT NULL REFERENCES DOCTOR(DO_CODE),
+    HO_CODE TEXT REFERENCES HOSPITAL(HO_CODE),
+    ODC_DISDATE DATETIME,
+    ODC_ADMISSIONREASON TEXT,
+    ODC_COMORBID TEXT,
+    ODC_FINDINGS TEXT,
+    ODC_DISCHARGECONDITION TEXT,
+    ODC_OTHERINSTRUCTION TEXT,
+    ODC_FOLLOWUPAPPREQ TEXT,
+    ODC_MEDICATIONINSTRUCTION TEXT,
+    ODC_DIETINSTRUCTION TEXT,
+    ODC_HOMECAREINSTRUCTION TEXT,
+    ODC_TRANSPORTATIONMODE TEXT,
+    ODC_Transportationothdesc TEXT,
+    ODC_SIGNAUTH TEXT
+);
+
+-- Infusions and medicines given in an emergency consultation (OPN_KEY), ordered by DO_CODE, given
+-- and checked by users (GIVEN_BY, CHECKED_BY).
+CREATE TABLE ER_INFUSION (
+    INF_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES OP_CONSULTATION(OPN_KEY),
+    ORDER_TIME DATETIME NOT NULL,
+    FLUID_NAME TEXT,
+    INF_TIME TEXT,
+    ADDITIVES TEXT,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    START_TIME DATETIME,
+    END_TIME DATETIME,
+    GIVEN_BY TEXT REFERENCES USERS(USC_CODE),
+    CHECKED_BY TEXT REFERENCES USERS(USC_CODE)
+);
+
+CREATE TABLE ER_MEDICATION (
+    ERM_SLNO INTEGER PRIMARY KEY,
+    OPN_KEY INTEGER NOT NULL REFERENCES OP_CONSULTATION(OPN_KEY),
+    EDIT_TIME DATETIME NOT NULL,
+    MedicineName TEXT NOT NULL,
+    GenericName TEXT,
+    Dosage TEXT,
+    UOM TEXT,
+    Route TEXT,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    GIVEN_TIME DATETIME,
+    GIVEN_BY TEXT REFERENCES USERS(USC_CODE),
+    CHECKED_BY TEXT REFERENCES USERS(USC_CODE)
+);
+
+-- The profile of a user as the prints name them (UserShortName).
+CREATE TABLE USER_PROFILE (
+    US_CODE TEXT PRIMARY KEY REFERENCES USERS(USC_CODE),
+    UserShortName TEXT NOT NULL
+);
+
+-- The nursing desk settings of a hospital: CDS_ASSESSMENTAPPROVAL 'Y' when a doctor approves the
+-- nursing assessments.
+CREATE TABLE CAREDESK_SETTINGS (
+    HO_CODE TEXT PRIMARY KEY REFERENCES HOSPITAL(HO_CODE),
+    CDS_ASSESSMENTAPPROVAL TEXT NOT NULL DEFAULT 'N'
+);
+
+-- Anaesthesia records: the theatre (THC_CODE), the patient's state before (NPO, physical status),
+-- airway, regional block, blood loss, durations, intra-operative notes and medicines.
+CREATE TABLE THEATRE (
+    THC_CODE TEXT PRIMARY KEY,
+    THC_DESC TEXT NOT NULL
+);
+
+CREATE TABLE ANAESTHESIA_RECORD (
+    AN_CODE INTEGER PRIMARY KEY,
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    IP_NO TEXT REFERENCES IP_ADMISSION(IP_NO),
+    VISIT_NO TEXT,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    THC_CODE TEXT REFERENCES THEATRE(THC_CODE),
+    AN_DATE DATETIME,
+    NPOSTATUS TEXT,
+    PHSTATUS TEXT,
+    LARYNGOSCOPY TEXT,
+    AIRWAY_PACK TEXT,
+    REGIONAL_DETAILS TEXT,
+    BLOODLOSS REAL,
+    BLOOD_UNIT TEXT,
+    DURSURGERY REAL,
+    DURSURGERY_UNIT TEXT,
+    DURANAESTHASIA REAL,
+    DURANAESTHASIA_UNIT TEXT,
+    SPECIALINSTRUCT TEXT,
+    INTRAOP_INVEST TEXT,
+    INTRAOP_COURSE TEXT,
+    AN_MEDICINE TEXT
+);
+
+-- The people and items of an anaesthesia record, by AND_TYPE: 'SU' surgeons and 'AS'
+-- anaesthesiologists (DO_CODE), 'AN' anaesthesia given, 'IM' airway devices (AND_DETAIL: size),
+-- 'PR' procedures, 'IV' IV access and fluids, 'RE' regional techniques (AND_DETAIL: medication).
+CREATE TABLE ANAESTHESIA_DETAIL (
+    AND_SLNO INTEGER PRIMARY KEY,
+    AN_CODE INTEGER NOT NULL REFERENCES ANAESTHESIA_RECORD(AN_CODE),
+    AND_TYPE TEXT NOT NULL,
+    DO_CODE TEXT REFERENCES DOCTOR(DO_CODE),
+    AND_DESC TEXT,
+    AND_DETAIL TEXT
+);
+
+CREATE TABLE PATIENT_POSITION (
+    PO_CODE TEXT PRIMARY KEY,
+    PO_DESC TEXT NOT NULL
+);
+
+-- The monitoring of an anaesthesia, one row per time slot: medication, events and monitors on
+-- ('Y'), ventilator settings, position, fluids, urine output, tourniquet.
+CREATE TABLE ANAESTHESIA_MONITORING (
+    AMD_SLNO INTEGER PRIMARY KEY,
+    AN_CODE INTEGER NOT NULL REFERENCES ANAESTHESIA_RECORD(AN_CODE),
+    AMD_TIMEFROM DATETIME NOT NULL,
+    AMD_TIMETO DATETIME NOT NULL,
+    AMC_MEDICATION TEXT,
+    AMC_INCISION TEXT,
+    AMC_CLOSURE TEXT,
+    AMC_ECG TEXT,
+    AMC_NIBP TEXT,
+    AMC_ARTBP TEXT,
+    AMC_PULSE TEXT,
+    AMC_PNS TEXT,
+    AMC_Ventilator TEXT,
+    AMC_TidalVolume TEXT,
+    AMC_Frequency TEXT,
+    PO_CODE TEXT REFERENCES PATIENT_POSITION(PO_CODE),
+    AMC_Fluids TEXT,
+    AMN_URINE REAL,
+    AMC_Torniquet TEXT
+);
+
+-- Vital signs taken at a visit (VISIT_TYPE 1 outpatient, 2 inpatient; UNIT_TEMP 'C' or 'F');
+-- VT_CANCELLED 'Y' for readings struck out.
+CREATE TABLE VITAL_SIGNS (
+    VT_SLNO INTEGER PRIMARY KEY,
+    PT_NO TEXT NOT NULL REFERENCES PATIENT(PT_NO),
+    VISIT_TYPE INTEGER NOT NULL,
+    VISIT_NO TEXT NOT NULL,
+    ENT_DATE DATETIME NOT NULL,
+    Temperature REAL,
+    UNIT_TEMP TEXT,
+    Pulse REAL,
+    Respiration REAL,
+    SBP REAL,
+    DBP REAL,
+    HR REAL,
+    SPO2 REAL,
+    CRT REAL,
+    VT_CANCELLED TEXT NOT NULL DEFAULT 'N'
+);
+
+-- Vital signs charted on an admission (Temperature in Celsius, FarenHeat the same in Fahrenheit),
+-- with the blood gases, by the user USC_CODE.
+CREATE TABLE IP_VITAL_SIGNS (
+    VTD_SLNO INTEGER PRIMARY KEY,
+    IP_NO TEXT NOT NULL REFERENCES IP_ADMISSION(IP_NO),
+    VTD_DATE DATETIME NOT NULL,
+    Temperature REAL NOT NULL DEFAULT 0,
+    FarenHeat REAL NOT NULL DEFAULT 0,
+    Pulse REAL,
+    Respiration REAL,
+    SBP REAL,
+    DBP REAL,
+    PCO2 REAL,
+    SPO2 REAL,
+    ETCO2 REAL,
+    HCO3 REAL,
+    CVP REAL,
+    PH REAL,
+    USC_CODE TEXT REFERENCES USERS(USC_CODE)
 );
