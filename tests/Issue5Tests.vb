@@ -162,10 +162,10 @@ Public Class Issue5Tests
     <Test>
     Public Sub AdmissionHistory_ShowsEachVisitsHistoryAndGoesOutAsPdfWhenTheTemplateAsks()
         Dim client As New PageClient("TU1")
-        Dim html = client.GetText("Page=ADMISSIONHISTORY&PT_NO=TP1&VisitNo=TIP1&OPIP=IP&DoCode=TD1")
+        Dim html = client.GetText("Page=ADMISSIONHISTORY&PT_NO=TP1&VisitNo=5IP1&OPIP=IP&DoCode=TD1")
         Assert.That(html, Does.Contain("<td>Test palpitations</td>"))
         Assert.That(html, Does.Contain("Pulse 132 /min, BP 140/90"))
-        Assert.That(html, Does.Contain("<td>Bed</td><td>B-7</td>"))
+        Assert.That(html, Does.Contain("<td>Bed</td><td>B-5</td>"))
         Assert.That(html, Does.Contain("Prepared by Grace Hopper on 01/12/2026 09:00:00 AM"))
         Assert.That(html, Does.Contain("<td>5100</td>"))
 
