@@ -10,7 +10,8 @@ run="$root/.run"
 port=${EMR_PORT:-8471}
 fcgi=${EMR_FCGI_PORT:-9471}
 data=${EMR_DATA:-$root/stubs/sample-data.sql}
-smtp=${EMR_SMTP_PORT:-2525}     # src/web.config names the same port (system.net/mailSettings)
+# The mail sink listens on the port that src/web.config sends mail to (system.net/mailSettings).
+smtp=$(grep -oP '<network host="127.0.0.1" port="\K[0-9]+' "$root/src/web.config")
 chat=${EMR_CHATBOT_PORT:-8525}
 "$root/host/stop.sh" >/dev/null 2>&1 || true
 mkdir -p "$run"
