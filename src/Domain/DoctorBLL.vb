@@ -4,8 +4,17 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         Private Shared ReadOnly Columns As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"DoCode", "DO_CODE"}}
 
-        Public Function GetDatatable(ByVal doCode As String, ByVal value2 As String, ByVal value3 As String, ByVal value4 As String) As DataTable
-            Throw New NotImplementedException("Patient files, lab and radiology (issue 4)")
+        ''' <summary>
+        ''' The doctors (table alias A) matching a condition written by the caller, e.g.
+        ''' "A.DO_CODE = 'D01'", as DoCode, SalutAlias, DocName, DocQualification, DocSpeciality,
+        ''' DEPT_NAME and DocRegNo, sorted by an order when one is given. No caller passes the
+        ''' last two values.
+        ''' </summary>
+        Public Function GetDatatable(ByVal strCondition As String, Optional ByVal strOrderBy As String = "", Optional ByVal strValue3 As String = "", Optional ByVal strValue4 As String = "") As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT A.DO_CODE AS DoCode, A.DOC_SALUTATION AS SalutAlias, A.DOC_NAME AS DocName, A.DOC_QUALIFICATION AS DocQualification, " &
+                                      "A.DOC_SPECIALITY AS DocSpeciality, A.DEPT_NAME, A.DOC_REGNO AS DocRegNo FROM DOCTOR A" &
+                                      If(strCondition <> "", " WHERE " & strCondition, "") & If(strOrderBy <> "", " ORDER BY " & strOrderBy, ""))
         End Function
 
         ''' <summary>
@@ -16,20 +25,49 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return objDb.GetDataTable("SELECT DO_CODE, SIG FROM DOCTOR WHERE DO_CODE = @p0", strDoCode)
         End Function
 
-        Public Function GetLaserTreatmentDetails(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal opnkey As String) As DataTable
-            Throw New NotImplementedException("Specialty clinics (issue 7)")
+        ''' <summary>
+        ''' The laser hair removal history taken at a hospital (LASER_HAIR_REMOVAL) in the patient's
+        ''' consultations of a visit, the newest first: one row a consultation, whose OPN_KEY and
+        ''' history are null when none was taken in it. A doctor or a consultation key, when given,
+        ''' keeps only the matching consultation.
+        ''' </summary>
+        Public Function GetLaserTreatmentDetails(ByVal strDoCode As String, ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strHoCode As String, ByVal strOpnKey As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT L.*, C.VISIT_DATE FROM OP_CONSULTATION C LEFT JOIN LASER_HAIR_REMOVAL L ON L.OPN_KEY = C.OPN_KEY AND L.HO_CODE = @p3 " &
+                                      "WHERE (@p0 = '' OR C.DO_CODE = @p0) AND C.PT_NO = @p1 AND C.VISIT_SLNO = @p2 AND (@p4 = '' OR C.OPN_KEY = @p4) " &
+                                      "ORDER BY C.VISIT_DATE DESC, C.OPN_KEY DESC", strDoCode & "", strPtNo & "", strVisitNo & "", strHoCode & "", strOpnKey & "")
         End Function
 
-        Public Function GetMedicineTaken(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal value5 As String) As DataTable
-            Throw New NotImplementedException("Specialty clinics (issue 7)")
+        ''' <summary>
+        ''' The medicines of the laser hair removal list (LASER_MEDICINE: MED_CODE, MED_DESC), each with
+        ''' the answer (MED_TAKEN Y/N) and OPN_KEY of the history taken at the hospital in the patient's
+        ''' visit; both null for a medicine not asked about. A doctor or a consultation key, when
+        ''' given, keeps only the matching consultation's answers.
+        ''' </summary>
+        Public Function GetMedicineTaken(ByVal strDoCode As String, ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strHoCode As String, ByVal strOpnKey As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT R.OPN_KEY, M.MED_CODE, M.MED_DESC, R.MED_TAKEN FROM LASER_MEDICINE M LEFT JOIN " &
+                                      "(SELECT L.OPN_KEY, T.MED_CODE, T.MED_TAKEN FROM LASER_MEDICINE_TAKEN T JOIN LASER_HAIR_REMOVAL L ON L.LHR_SLNO = T.LHR_SLNO " &
+                                      "JOIN OP_CONSULTATION C ON C.OPN_KEY = L.OPN_KEY WHERE L.HO_CODE = @p3 AND (@p0 = '' OR C.DO_CODE = @p0) AND C.PT_NO = @p1 " &
+                                      "AND C.VISIT_SLNO = @p2 AND (@p4 = '' OR C.OPN_KEY = @p4)) R ON R.MED_CODE = M.MED_CODE ORDER BY M.MED_CODE",
+                                      strDoCode & "", strPtNo & "", strVisitNo & "", strHoCode & "", strOpnKey & "")
         End Function
 
         Public Function GetOpnKey(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String) As DataTable
             Throw New NotImplementedException("Inpatient prints (issue 5)")
         End Function
 
-        Public Function GetTreatmentDetails(ByVal doCode As String, ByVal pT_NO As String, ByVal visitno As String, ByVal hoCode As String, ByVal value5 As String) As DataTable
-            Throw New NotImplementedException("Specialty clinics (issue 7)")
+        ''' <summary>
+        ''' The laser hair removal sessions given at a hospital in the patient's visit (LASER_TREATMENT)
+        ''' in their order, with their history's OPN_KEY and the date (TrDate) written dd/MM/yyyy. A
+        ''' doctor or a consultation key, when given, keeps only the matching consultation's.
+        ''' </summary>
+        Public Function GetTreatmentDetails(ByVal strDoCode As String, ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strHoCode As String, ByVal strOpnKey As String) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT L.OPN_KEY, S.Slno, strftime('%d/%m/%Y', S.TR_DATE) AS TrDate, S.Fluence, S.PulseWidth, S.Treatmentarea, S.SideEffect, S.Remark " &
+                                      "FROM LASER_TREATMENT S JOIN LASER_HAIR_REMOVAL L ON L.LHR_SLNO = S.LHR_SLNO JOIN OP_CONSULTATION C ON C.OPN_KEY = L.OPN_KEY " &
+                                      "WHERE L.HO_CODE = @p3 AND (@p0 = '' OR C.DO_CODE = @p0) AND C.PT_NO = @p1 AND C.VISIT_SLNO = @p2 AND (@p4 = '' OR C.OPN_KEY = @p4) " &
+                                      "ORDER BY S.Slno, S.LTR_SLNO", strDoCode & "", strPtNo & "", strVisitNo & "", strHoCode & "", strOpnKey & "")
         End Function
 
         ''' <summary>

@@ -57,9 +57,19 @@ Namespace Cylaza.Sysatro.CAS.Domain
         End Function
 #End Region
 
-        Public Function GetSavedPatientImages(ByVal pt_No As String, ByVal visitNo As String, ByVal iPNo As String, ByVal doCode As String, ByVal value5 As Integer) As DataTable
-            Throw New NotImplementedException("Specialty clinics (issue 7)")
+#Region "Images"
+        ''' <summary>
+        ''' The images saved for a patient (PATIENT_IMAGE: Phy_DESC the folder, FILENAME, Description),
+        ''' the oldest first. A visit, an admission, a doctor and an image serial (0: any), when given,
+        ''' keep only the matching images.
+        ''' </summary>
+        Public Function GetSavedPatientImages(ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strIPNo As String, ByVal strDoCode As String, ByVal iImageSlNo As Integer) As DataTable
+            Dim objDb As New DatabaseManager
+            Return objDb.GetDataTable("SELECT PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, FILENAME, Description, PIM_DATE FROM PATIENT_IMAGE " &
+                                      "WHERE PT_NO = @p0 AND (@p1 = '' OR VISIT_NO = @p1) AND (@p2 = '' OR IP_NO = @p2) AND (@p3 = '' OR DO_CODE = @p3) " &
+                                      "AND (@p4 = 0 OR PIM_SLNO = @p4) ORDER BY PIM_DATE, PIM_SLNO", strPtNo & "", strVisitNo & "", strIPNo & "", strDoCode & "", iImageSlNo)
         End Function
+#End Region
 
     End Class
 
