@@ -144,7 +144,7 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 strlabdeat = String.Empty
-                If Not IsDBNull(dtTemp.Rows(0)("ABNORMAL_BLEEDING")) AndAlso dtTemp.Rows(0)("ABNORMAL_BLEEDING").ToString = "Y" Then
+                If Not IsDBNull(dtTemp.Rows(0)("PSORIASIS")) AndAlso dtTemp.Rows(0)("PSORIASIS").ToString = "Y" Then
                     strlabdeat = "Yes"
                 Else
                     strlabdeat = "No"
@@ -337,7 +337,7 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 strlabdeat = String.Empty
-                If Not IsDBNull(dtTemp.Rows(0)("ABNORMAL_BLEEDING")) AndAlso dtTemp.Rows(0)("ABNORMAL_BLEEDING").ToString = "Y" Then
+                If Not IsDBNull(dtTemp.Rows(0)("PSORIASIS")) AndAlso dtTemp.Rows(0)("PSORIASIS").ToString = "Y" Then
                     strlabdeat = "Yes"
                 Else
                     strlabdeat = "No"
