@@ -25,28 +25,18 @@ Namespace Cylaza.Sysatro.CAS.Domain
             End If
             If strParentSlno = "" Then strParentSlno = "0"
 
+            ' Each element prints through the markup stored for its kind (DYNAMIC_CONTROL_TYPE), with
+            ' its label, its saved value and the elements inside it put in.
             Dim sbHtml As New StringBuilder
             For Each drElement As DataRow In dtData.Select("EDN_PARENTSLNO = " & CLng(strParentSlno), "EDN_ORDER, EDN_SLNO")
                 Dim strSlno As String = drElement("EDN_SLNO").ToString()
                 If bPrintSavedDataOnly AndAlso Not HasSavedValue(dtData, strSlno) Then Continue For
 
-                Dim strLabel As String = HttpUtility.HtmlEncode(drElement("EDC_LABEL") & "")
-                Dim strValue As String = HttpUtility.HtmlEncode(drElement("ICC_DATA") & "")
-                Select Case (drElement("EDC_CONTROLTYPE") & "").ToUpper()
-                    Case "NEWDIV"
-                        sbHtml.AppendLine("<div class='DynSection'><h4>" & strLabel & "</h4>")
-                        sbHtml.AppendLine(LoadHTMLForDynamicPagePrint(objDto, dtData, bPrintSavedDataOnly, strSlno))
-                        sbHtml.AppendLine("</div>")
-                    Case "JUMPCHECKBOX"
-                        sbHtml.AppendLine("<div class='DynField'><b>" & strLabel & "</b> : " & strValue & "</div>")
-                        sbHtml.AppendLine("<div class='DynJump' style='margin-left:20px;'>")
-                        sbHtml.AppendLine(LoadHTMLForDynamicPagePrint(objDto, dtData, bPrintSavedDataOnly, strSlno))
-                        sbHtml.AppendLine("</div>")
-                    Case "LABEL"
-                        sbHtml.AppendLine("<div class='DynLabel'>" & strLabel & "</div>")
-                    Case Else
-                        sbHtml.AppendLine("<div class='DynField'><b>" & strLabel & "</b> : <span style='white-space:pre-wrap;'>" & strValue & "</span></div>")
-                End Select
+                Dim strMarkup As String = drElement("EDC_PRINTHTML") & ""
+                If strMarkup.Contains("[Children]") Then
+                    strMarkup = strMarkup.Replace("[Children]", LoadHTMLForDynamicPagePrint(objDto, dtData, bPrintSavedDataOnly, strSlno))
+                End If
+                sbHtml.AppendLine(strMarkup.Replace("[Label]", HttpUtility.HtmlEncode(drElement("EDC_LABEL") & "")).Replace("[Value]", HttpUtility.HtmlEncode(drElement("ICC_DATA") & "")))
             Next
             Return sbHtml.ToString()
         End Function
@@ -54,8 +44,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
 #Region "Private"
         ''' <summary>
-        ''' The form's elements (EDN_SLNO, EDN_PARENTSLNO, EDN_ORDER, EDC_CONTROLTYPE, EDC_LABEL),
-        ''' each with the value last saved for it at the consultation (ICC_DATA, null if none).
+        ''' The form's elements (EDN_SLNO, EDN_PARENTSLNO, EDN_ORDER, EDC_CONTROLTYPE, EDC_LABEL), each
+        ''' with the print markup of its kind (EDC_PRINTHTML) and the value last saved for it at the
+        ''' consultation (ICC_DATA, null if none).
         ''' </summary>
         Private Function GetFormData(ByVal objDto As EMRIPDynamicPageGenerationDto) As DataTable
             Dim objGen As New GenFunction
@@ -68,12 +59,13 @@ Namespace Cylaza.Sysatro.CAS.Domain
             If objGen.ConvertToDate(objDto.ToDate, dtTo, "dd/MM/yyyy") Then strToDate = dtTo.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
 
             Dim objDb As New DatabaseManager
-            Return objDb.GetDataTable("SELECT E.EDN_SLNO, E.EDN_PARENTSLNO, E.EDN_ORDER, E.EDC_CONTROLTYPE, E.EDC_LABEL, " &
+            Return objDb.GetDataTable("SELECT E.EDN_SLNO, E.EDN_PARENTSLNO, E.EDN_ORDER, E.EDC_CONTROLTYPE, E.EDC_LABEL, T.EDC_PRINTHTML, " &
                                       "(SELECT D.ICC_DATA FROM DYNAMIC_FORM_DATA D WHERE D.EDN_SLNO = E.EDN_SLNO AND D.PT_NO = @p1 " &
                                       "AND ((@p2 <> '' AND D.OPNKEY = @p2) OR (@p3 <> '' AND D.ICNSLNO = @p3)) " &
                                       "AND (@p4 IS NULL OR date(D.ICD_ENTDATE) >= @p4) AND (@p5 IS NULL OR date(D.ICD_ENTDATE) <= @p5) " &
                                       "ORDER BY D.ICD_ENTDATE DESC, D.ICC_SLNO DESC LIMIT 1) AS ICC_DATA " &
-                                      "FROM DYNAMIC_FORM_ELEMENT E WHERE E.EDN_TYPE = @p0 ORDER BY E.EDN_ORDER, E.EDN_SLNO",
+                                      "FROM DYNAMIC_FORM_ELEMENT E LEFT JOIN DYNAMIC_CONTROL_TYPE T ON T.EDC_CONTROLTYPE = E.EDC_CONTROLTYPE " &
+                                      "WHERE E.EDN_TYPE = @p0 ORDER BY E.EDN_ORDER, E.EDN_SLNO",
                                       objDto.EdnType, objDto.PtNo, strOpnKey, strIcnSlno, strFromDate, strToDate)
         End Function
 
