@@ -137,7 +137,9 @@ Partial Class EMR_PrintPreview
 
             Dim objConsultBLL As New IPConsultBLL
             Dim objConsult As IPConsultDto = objConsultBLL.GetIPConsultation(Request("IPNo"), Request("PT_NO"), Request("DoCode"), Date.Today, Request("CvSlno"), Request("TrSlno"), Date.MinValue)
-            hidOpnKey.Value = objConsult.OpnKey
+            ' Without a round of the doctor today there are no orders of the day: -1 matches no
+            ' consultation, where 0 would mean the whole admission to the prescriptions' query.
+            hidOpnKey.Value = If(objConsult.OpnKey = 0, -1, objConsult.OpnKey)
 
             Dim dtAdmission As DataTable = objConsultBLL.Get_IPAdmissDetails(Request("IPNo"))
             If dtAdmission.Rows.Count > 0 Then

@@ -68,6 +68,11 @@ Public Class Issue5Tests
 
         html = client.GetText("Page=IPPRESCRIPTIONS&PT_NO=TP1&IPNo=5NOIP&DoCode=TD1")
         Assert.That(html, Does.Contain("Prescriptions not found"))
+
+        ' A doctor without a round on the admission today has no orders of the day.
+        html = client.GetText("Page=IPPRESCRIPTIONS&PT_NO=TP1&IPNo=TIP1&DoCode=TD2")
+        Assert.That(html, Does.Contain("Prescriptions not found"))
+        Assert.That(html, Does.Not.Contain("CEFAZOLIN"))
     End Sub
 
     <Test>

@@ -32,11 +32,11 @@ Namespace Cylaza.Sysatro.CAS.Domain
                 Dim strSlno As String = drElement("EDN_SLNO").ToString()
                 If bPrintSavedDataOnly AndAlso Not HasSavedValue(dtData, strSlno) Then Continue For
 
-                Dim strMarkup As String = drElement("EDC_PRINTHTML") & ""
+                Dim strMarkup As String = (drElement("EDC_PRINTHTML") & "").Replace("[Label]", HttpUtility.HtmlEncode(drElement("EDC_LABEL") & "")).Replace("[Value]", HttpUtility.HtmlEncode(drElement("ICC_DATA") & ""))
                 If strMarkup.Contains("[Children]") Then
                     strMarkup = strMarkup.Replace("[Children]", LoadHTMLForDynamicPagePrint(objDto, dtData, bPrintSavedDataOnly, strSlno))
                 End If
-                sbHtml.AppendLine(strMarkup.Replace("[Label]", HttpUtility.HtmlEncode(drElement("EDC_LABEL") & "")).Replace("[Value]", HttpUtility.HtmlEncode(drElement("ICC_DATA") & "")))
+                sbHtml.AppendLine(strMarkup)
             Next
             Return sbHtml.ToString()
         End Function
