@@ -36,6 +36,17 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
 #Region "Methods"
         ''' <summary>
+        ''' A date written dd/MM/yyyy as the database compares days (yyyy-MM-dd); "" when the text
+        ''' is empty or not such a date.
+        ''' </summary>
+        Public Shared Function ToSqlDate(ByVal strDate As String) As String
+            Dim objGen As New GenFunction
+            Dim dtDay As Date
+            If Not objGen.ConvertToDate(strDate, dtDay, "dd/MM/yyyy") Then Return ""
+            Return dtDay.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>
         ''' Runs a SELECT and returns its rows. DATETIME columns come back as Date.
         ''' </summary>
         Public Function GetDataTable(ByVal strSql As String, ByVal ParamArray values() As Object) As DataTable

@@ -49,20 +49,16 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ''' consultation (ICC_DATA, null if none).
         ''' </summary>
         Private Function GetFormData(ByVal objDto As EMRIPDynamicPageGenerationDto) As DataTable
-            Dim objGen As New GenFunction
             Dim strOpnKey As String = If(objDto.PriorOpnKey & "" <> "", objDto.PriorOpnKey, objDto.OpnKey & "")
             Dim strIcnSlno As String = If(objDto.PriorIcnSlno & "" <> "", objDto.PriorIcnSlno, objDto.IcnSlno & "")
-            Dim dtFrom, dtTo As Date
-            Dim strFromDate As String = Nothing
-            Dim strToDate As String = Nothing
-            If objGen.ConvertToDate(objDto.FromDate, dtFrom, "dd/MM/yyyy") Then strFromDate = dtFrom.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
-            If objGen.ConvertToDate(objDto.ToDate, dtTo, "dd/MM/yyyy") Then strToDate = dtTo.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
+            Dim strFromDate As String = DatabaseManager.ToSqlDate(objDto.FromDate & "")
+            Dim strToDate As String = DatabaseManager.ToSqlDate(objDto.ToDate & "")
 
             Dim objDb As New DatabaseManager
             Return objDb.GetDataTable("SELECT E.EDN_SLNO, E.EDN_PARENTSLNO, E.EDN_ORDER, E.EDC_CONTROLTYPE, E.EDC_LABEL, T.EDC_PRINTHTML, " &
                                       "(SELECT D.ICC_DATA FROM DYNAMIC_FORM_DATA D WHERE D.EDN_SLNO = E.EDN_SLNO AND D.PT_NO = @p1 " &
                                       "AND ((@p2 <> '' AND D.OPNKEY = @p2) OR (@p3 <> '' AND D.ICNSLNO = @p3)) " &
-                                      "AND (@p4 IS NULL OR date(D.ICD_ENTDATE) >= @p4) AND (@p5 IS NULL OR date(D.ICD_ENTDATE) <= @p5) " &
+                                      "AND (@p4 = '' OR date(D.ICD_ENTDATE) >= @p4) AND (@p5 = '' OR date(D.ICD_ENTDATE) <= @p5) " &
                                       "ORDER BY D.ICD_ENTDATE DESC, D.ICC_SLNO DESC LIMIT 1) AS ICC_DATA " &
                                       "FROM DYNAMIC_FORM_ELEMENT E LEFT JOIN DYNAMIC_CONTROL_TYPE T ON T.EDC_CONTROLTYPE = E.EDC_CONTROLTYPE " &
                                       "WHERE E.EDN_TYPE = @p0 ORDER BY E.EDN_ORDER, E.EDN_SLNO",

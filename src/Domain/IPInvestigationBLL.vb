@@ -27,19 +27,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         Public Function LoadLastInvestigations(ByVal strPtNo As String, ByVal strIPNo As String, ByVal strFromDate As String, ByVal strToDate As String) As DataTable
             Dim objDb As New DatabaseManager
             Return objDb.GetDataTable(InvestigationColumns & "WHERE I.IP_NO = @p1 AND A.PT_NO = @p0 AND I.DISCHARGE = 'N' AND date(I.ORDER_DATE) BETWEEN @p2 AND @p3 " &
-                                      "ORDER BY I.ORDER_DATE, I.INV_SLNO", strPtNo & "", strIPNo & "", ToSqlDate(strFromDate), ToSqlDate(strToDate))
-        End Function
-#End Region
-
-#Region "Helpers"
-        ''' <summary>
-        ''' A day written dd/MM/yyyy as the database compares it (yyyy-MM-dd); "" when it is not such a date.
-        ''' </summary>
-        Private Function ToSqlDate(ByVal strDate As String) As String
-            Dim objGen As New GenFunction
-            Dim dtDay As Date
-            If Not objGen.ConvertToDate(strDate, dtDay, "dd/MM/yyyy") Then Return ""
-            Return dtDay.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
+                                      "ORDER BY I.ORDER_DATE, I.INV_SLNO", strPtNo & "", strIPNo & "", DatabaseManager.ToSqlDate(strFromDate), DatabaseManager.ToSqlDate(strToDate))
         End Function
 #End Region
 

@@ -20,7 +20,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         Public Function LoadLastPrescriptions(ByVal strPtNo As String, ByVal strIPNo As String, ByVal strFromDate As String, ByVal strToDate As String) As DataTable
             Dim objDb As New DatabaseManager
             Return objDb.GetDataTable(PrescriptionColumns & "WHERE P.IP_NO = @p1 AND C.PT_NO = @p0 AND date(P.PrescDate) BETWEEN @p2 AND @p3 " &
-                                      "ORDER BY P.PrescDate, P.itemslno", strPtNo & "", strIPNo & "", ToSqlDate(strFromDate), ToSqlDate(strToDate))
+                                      "ORDER BY P.PrescDate, P.itemslno", strPtNo & "", strIPNo & "", DatabaseManager.ToSqlDate(strFromDate), DatabaseManager.ToSqlDate(strToDate))
         End Function
 
         ''' <summary>
@@ -62,18 +62,6 @@ Namespace Cylaza.Sysatro.CAS.Domain
                                       "AND (@p2 = 0 OR L.ICN_DATE < (SELECT B.ICN_DATE FROM IP_CONSULTATION B WHERE B.OPN_KEY = @p2)) " &
                                       "ORDER BY L.ICN_DATE DESC, L.OPN_KEY DESC LIMIT 1) AND (@p4 = 'Y' OR IFNULL(P.Status, 0) <> 1) ORDER BY P.PrescDate, P.itemslno",
                                       strPtNo & "", strDoCode & "", lngBeforeOpnKey, strIPNo & "", If(blnWithStopped, "Y", "N"))
-        End Function
-#End Region
-
-#Region "Helpers"
-        ''' <summary>
-        ''' A day written dd/MM/yyyy as the database compares it (yyyy-MM-dd); "" when it is not such a date.
-        ''' </summary>
-        Private Function ToSqlDate(ByVal strDate As String) As String
-            Dim objGen As New GenFunction
-            Dim dtDay As Date
-            If Not objGen.ConvertToDate(strDate, dtDay, "dd/MM/yyyy") Then Return ""
-            Return dtDay.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
         End Function
 #End Region
 
