@@ -21,7 +21,9 @@ Partial Class EMR_PrintPreview
         End If
         ' Time plus a random number gives each call its own key, so repeated calls are not dropped
         ' as duplicates.
-        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType, DateTime.Now.ToString("yyyyMMddHHmmss") & CStr(Rnd(1500)), Script, True)
+        ' The page has no ScriptManager, so the block goes through the page's ClientScript, as ASP.NET does
+        ' then (Mono's ScriptManager drops it).
+        ClientScript.RegisterClientScriptBlock(Me.GetType, DateTime.Now.ToString("yyyyMMddHHmmss") & CStr(Rnd(1500)), Script, True)
 
     End Sub
 

@@ -113,7 +113,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             If blnAddScriptTag Then
                 strScript = "$(document).ready(function() { " & strScript & " });"
             End If
-            ScriptManager.RegisterClientScriptBlock(objPage, objPage.GetType(), Guid.NewGuid().ToString("N"), strScript, True)
+            ' Through the page's ClientScript, as ASP.NET does for a page without a ScriptManager (Mono's
+            ' ScriptManager drops the block then).
+            objPage.ClientScript.RegisterClientScriptBlock(objPage.GetType(), Guid.NewGuid().ToString("N"), strScript, True)
         End Sub
 #End Region
 
