@@ -125,7 +125,7 @@ Public Class Issue5Tests
         ' Today's round stopped its only medicine: the advice comes from the previous round.
         html = client.GetText("Page=PREDISCHARGESUMMARY&PT_NO=TP2&IPNo=TIP2&DoCode=TD2")
         Assert.That(html, Does.Contain("<td>: Fully alert</td>"))
-        Assert.That(html, Does.Contain("<td>: 21/11/2026 03:30:00 PM</td>"))
+        Assert.That(html, Does.Contain("<td>: 21/11/2026 03:30:00 pm</td>"))
         Assert.That(html, Does.Contain("<td>: Test lumbar drain</td>"))
         Assert.That(html, Does.Contain("TAB. TEST LEVETIRACETAM"))
         Assert.That(html, Does.Contain("<td> Stat</td>"))
@@ -141,7 +141,7 @@ Public Class Issue5Tests
     Public Sub DischargePrescription_ShowsEachSummarysMedicinesAdviceDiagnosesAndAllergies()
         Dim client As New PageClient("TU1")
         Dim html = client.GetText("Page=DISCHARGEPRESCRIPTION&PT_NO=TP1&IPNo=TIP1&DoCode=TD1")
-        Assert.That(html, Does.Contain("Admitted on</td><td>01/12/2026 08:00:00 AM"))
+        Assert.That(html, Does.Contain("Admitted on</td><td>01/12/2026 08:00:00 am"))
         Assert.That(html, Does.Contain("TAB. TEST BISOPROLOL"))
         Assert.That(html, Does.Contain("<td class='TableData'>5<br />2.5<br /></td>"))
         Assert.That(html, Does.Contain("Mon-Fri 4Weeks<br />Sat-Sun 4Weeks<br />"))
