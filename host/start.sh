@@ -24,6 +24,15 @@ if [ ! -f "$jq" ]; then
     cp "$run/npm/node_modules/jquery/jquery.js" "$jq"
 fi
 
+# FusionCharts from the npm registry (3.12.2, the newest release with setCurrentRenderer), for the
+# anaesthesia record's vitals chart.
+fc="$root/src/fusioncharts"
+if [ ! -f "$fc/fusioncharts.charts.js" ]; then
+    mkdir -p "$fc"
+    (cd "$run" && npm install --silent --no-audit --no-fund --prefix "$run/npm" fusioncharts@3.12.2 >/dev/null)
+    cp "$run/npm/node_modules/fusioncharts/fusioncharts.js" "$run/npm/node_modules/fusioncharts/fusioncharts.charts.js" "$fc/"
+fi
+
 dotnet build "$root/src/App.vbproj" -nologo -v quiet -clp:ErrorsOnly
 dotnet build "$root/stubs/chatbot/ChatBot.vbproj" -nologo -v quiet -clp:ErrorsOnly
 
