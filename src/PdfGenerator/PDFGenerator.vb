@@ -46,6 +46,11 @@ Namespace Cylaza.Sysatro.PdfGenerator
                 If strHtml.IndexOf("<html", StringComparison.OrdinalIgnoreCase) < 0 Then
                     strHtml = "<!DOCTYPE html><html><head><meta charset=""utf-8"" /></head><body>" & strHtml & "</body></html>"
                 End If
+                ' The print's links (../img/..., /PatientFiles/...) resolve as in the browser: against the page's
+                ' own address on the site, not the temporary file.
+                If HttpContext.Current IsNot Nothing Then
+                    strHtml = Regex.Replace(strHtml, "<head(\s[^>]*)?>", "$0<base href=""" & HttpUtility.HtmlAttributeEncode(HttpContext.Current.Request.Url.AbsoluteUri) & """ />", RegexOptions.IgnoreCase)
+                End If
                 File.WriteAllText(strHtmlFile, strHtml, New UTF8Encoding(False))
                 Dim objStart As New ProcessStartInfo("wkhtmltopdf", "--quiet --encoding utf-8 --page-size A4 --orientation " & If(blnLandscape, "Landscape", "Portrait") &
                                                      " """ & strHtmlFile & """ """ & strPdfFile & """") With {
@@ -54,7 +59,8 @@ Namespace Cylaza.Sysatro.PdfGenerator
                     Dim strErrors As String = objProcess.StandardError.ReadToEnd()
                     objProcess.StandardOutput.ReadToEnd()
                     objProcess.WaitForExit()
-                    If objProcess.ExitCode <> 0 OrElse Not File.Exists(strPdfFile) Then
+                    ' A link that still fails to load (exit code 1) leaves the PDF without it; the PDF written is sent.
+                    If Not File.Exists(strPdfFile) OrElse New FileInfo(strPdfFile).Length = 0 Then
                         ErrorString = "wkhtmltopdf exited with " & objProcess.ExitCode & ": " & strErrors.Trim()
                         Return Nothing
                     End If
