@@ -289,3 +289,8 @@ INSERT INTO EYE_EXAMINATION (EYE_CODE, PT_NO, VSC_SLNO, DO_CODE, OPIP, EXAM_DATE
 INSERT INTO PATIENT_IMAGE (PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, FILENAME, Description, PIM_DATE) VALUES (7001, 'TP1', '7V1', NULL, 'TD1', 'Assessment', '7pelvis.png', 'Pelvic diagram with left ovarian cyst', '2026-06-10 10:20:00');
 INSERT INTO PATIENT_IMAGE (PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, FILENAME, Description, PIM_DATE) VALUES (7002, 'TP2', '7V3', NULL, 'TD2', 'Body Chart', '7face.png', 'Treatment area marked on the jaw', '2026-07-01 09:10:00');
 INSERT INTO PATIENT_IMAGE (PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, FILENAME, Description, PIM_DATE) VALUES (7003, 'TP2', NULL, 'TIP2', 'TD2', 'Ward Chart', '7knee.png', 'Knee swelling on admission', '2026-11-20 11:00:00');
+
+-- Issue 11: a culture result of TP2's lab bill 4102, collected on 12 June (a day that reads as a month too)
+INSERT INTO LAB_PROCEDURE (PD_CODE, PG_CODE, PDC_DESC, PDC_PRINT, PDC_REPTYPE, PDN_ORDER) VALUES ('11TM', '4TG2', 'SPUTUM CULTURE', 'Test Sputum Culture', 'M', 3);
+INSERT INTO LAB_BILL_ITEM (BMC_SLNO, BMC_CNT, PD_CODE, BMD_COLL, TSC_CHECKED) VALUES (4102, 3, '11TM', '2026-06-12 08:00:00', 'Y');
+INSERT INTO MICRO_RESULT (BMC_SLNO, BMC_CNT, MIC_DESC, SMC_DESC, MRC_FLUIDTYPE, MRC_CULTUREREPORT) VALUES (4102, 3, 'Test culture and sensitivity', 'Sputum', 'Expectorated', 'No growth');
