@@ -16,7 +16,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
                                       "strftime('%d/%m/%Y', GIVEN_DATE) AS GIVEN_DATE FROM IMMUNIZATION WHERE PT_NO = @p0 AND " &
                                       "(CASE WHEN @p4 = 'PR' THEN GIVEN_DATE IS NOT NULL " &
                                       "ELSE (@p1 = '' OR IMM_TYPE = @p1) AND (@p2 = 1 OR IMM_OPTIONAL = 'N') AND (@p3 = 0 OR IMM_SELECTED = 'Y') END) " &
-                                      "AND (@p5 = '' OR VACC_CODE = @p5) ORDER BY DUE_DATE, IMM_SLNO",
+                                      "AND (@p5 = '' OR VACC_CODE = @p5) ORDER BY IMMUNIZATION.DUE_DATE, IMM_SLNO",
                                       strPtNo & "", strType & "", If(blnOptional, 1, 0), If(blnSelectedOnly, 1, 0), strMode & "", strVaccineCode & "")
         End Function
 #End Region

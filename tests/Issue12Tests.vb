@@ -1,0 +1,18 @@
+''' <summary>
+''' Prints that came out wrong on good records: the vaccination schedule's order (IMMUNIZATIONDET),
+''' the laser history of a visit (LASERHAIRREMOVAL), a complaint without a duration (PATIENTFILE),
+''' an invalid day of the Doctor's Orders period, and microbiology specimens by type (EMRMICROBIOLOGY).
+''' </summary>
+<TestFixture>
+Public Class Issue12Tests
+
+    <Test>
+    Public Sub Immunization_ListsTheScheduleByDueDay_WithEachAgeInOneGroup()
+        Dim html = New PageClient("TU1").GetText("Page=IMMUNIZATIONDET&PT_NO=TP2&DoCode=TD2&Type=12S&OptionalVaccine=false&PrintSelected=false")
+        Assert.That(html.IndexOf("TEST OPV 0"), [Is].GreaterThan(0).And.LessThan(html.IndexOf("TEST HEPB 0")))
+        Assert.That(html.IndexOf("TEST HEPB 0"), [Is].LessThan(html.IndexOf("TEST OPV 1")))
+        ' The second 'At birth' row sits under the first one's age cell.
+        Assert.That(html, Does.Contain("rowspan='2' style='display:none;' class='TableData'>At birth"))
+    End Sub
+
+End Class
