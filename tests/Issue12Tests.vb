@@ -15,4 +15,14 @@ Public Class Issue12Tests
         Assert.That(html, Does.Contain("rowspan='2' style='display:none;' class='TableData'>At birth"))
     End Sub
 
+    <Test>
+    Public Sub LaserHairRemoval_ShowsTheHistoryOfTheConsultationThatHasOne()
+        Dim html = New PageClient("TU1").GetText("Page=LASERHAIRREMOVAL&PT_NO=TP2&DoCode=TD2&visitno=12L1&opnkey=")
+        Assert.That(html, Does.Contain("Test session in 2025"))
+        Assert.That(html, Does.Contain("Psoriasis:</td><td><b>Yes"))
+        Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>Stable"))
+        ' The history answers only the second medicine of the list.
+        Assert.That(html, Does.Contain("<td>1</td><td>Minocycline</td>"))
+    End Sub
+
 End Class

@@ -27,29 +27,31 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ''' <summary>
         ''' The laser hair removal history taken at a hospital (LASER_HAIR_REMOVAL) in the patient's
-        ''' consultations of a visit, the newest first: one row a consultation, whose OPN_KEY and
-        ''' history are null when none was taken in it. A doctor or a consultation key, when given,
-        ''' keeps only the matching consultation.
+        ''' consultations of a visit, those with a history first, the newest first: one row a
+        ''' consultation, whose OPN_KEY and history are null when none was taken in it. A doctor or a
+        ''' consultation key, when given, keeps only the matching consultation.
         ''' </summary>
         Public Function GetLaserTreatmentDetails(ByVal strDoCode As String, ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strHoCode As String, ByVal strOpnKey As String) As DataTable
             Dim objDb As New DatabaseManager
             Return objDb.GetDataTable("SELECT L.*, C.VISIT_DATE FROM OP_CONSULTATION C LEFT JOIN LASER_HAIR_REMOVAL L ON L.OPN_KEY = C.OPN_KEY AND L.HO_CODE = @p3 " &
                                       "WHERE (@p0 = '' OR C.DO_CODE = @p0) AND C.PT_NO = @p1 AND C.VISIT_SLNO = @p2 AND (@p4 = '' OR C.OPN_KEY = @p4) " &
-                                      "ORDER BY C.VISIT_DATE DESC, C.OPN_KEY DESC", strDoCode & "", strPtNo & "", strVisitNo & "", strHoCode & "", strOpnKey & "")
+                                      "ORDER BY L.OPN_KEY IS NULL, C.VISIT_DATE DESC, C.OPN_KEY DESC", strDoCode & "", strPtNo & "", strVisitNo & "", strHoCode & "", strOpnKey & "")
         End Function
 
         ''' <summary>
         ''' The medicines of the laser hair removal list (LASER_MEDICINE: MED_CODE, MED_DESC), each with
-        ''' the answer (MED_TAKEN Y/N) and OPN_KEY of the history taken at the hospital in the patient's
-        ''' visit; both null for a medicine not asked about. A doctor or a consultation key, when
-        ''' given, keeps only the matching consultation's answers.
+        ''' the OPN_KEY of the history GetLaserTreatmentDetails gives first (the newest taken at the
+        ''' hospital in the patient's visit; null when none) and its answer (MED_TAKEN Y/N; null for a
+        ''' medicine not asked about). A doctor or a consultation key, when given, keeps only the
+        ''' matching consultation's history.
         ''' </summary>
         Public Function GetMedicineTaken(ByVal strDoCode As String, ByVal strPtNo As String, ByVal strVisitNo As String, ByVal strHoCode As String, ByVal strOpnKey As String) As DataTable
             Dim objDb As New DatabaseManager
-            Return objDb.GetDataTable("SELECT R.OPN_KEY, M.MED_CODE, M.MED_DESC, R.MED_TAKEN FROM LASER_MEDICINE M LEFT JOIN " &
-                                      "(SELECT L.OPN_KEY, T.MED_CODE, T.MED_TAKEN FROM LASER_MEDICINE_TAKEN T JOIN LASER_HAIR_REMOVAL L ON L.LHR_SLNO = T.LHR_SLNO " &
+            Return objDb.GetDataTable("SELECT R.OPN_KEY, M.MED_CODE, M.MED_DESC, T.MED_TAKEN FROM LASER_MEDICINE M LEFT JOIN " &
+                                      "(SELECT L.LHR_SLNO, L.OPN_KEY FROM LASER_HAIR_REMOVAL L " &
                                       "JOIN OP_CONSULTATION C ON C.OPN_KEY = L.OPN_KEY WHERE L.HO_CODE = @p3 AND (@p0 = '' OR C.DO_CODE = @p0) AND C.PT_NO = @p1 " &
-                                      "AND C.VISIT_SLNO = @p2 AND (@p4 = '' OR C.OPN_KEY = @p4)) R ON R.MED_CODE = M.MED_CODE ORDER BY M.MED_CODE",
+                                      "AND C.VISIT_SLNO = @p2 AND (@p4 = '' OR C.OPN_KEY = @p4) ORDER BY C.VISIT_DATE DESC, C.OPN_KEY DESC LIMIT 1) R ON 1 = 1 " &
+                                      "LEFT JOIN LASER_MEDICINE_TAKEN T ON T.LHR_SLNO = R.LHR_SLNO AND T.MED_CODE = M.MED_CODE ORDER BY M.MED_CODE",
                                       strDoCode & "", strPtNo & "", strVisitNo & "", strHoCode & "", strOpnKey & "")
         End Function
 
