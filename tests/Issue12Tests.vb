@@ -25,4 +25,11 @@ Public Class Issue12Tests
         Assert.That(html, Does.Contain("<td>1</td><td>Minocycline</td>"))
     End Sub
 
+    <Test>
+    Public Sub PatientFile_PrintsAComplaintWithoutADuration()
+        Dim html = New PageClient("TU1").GetText("Page=PATIENTFILE&PT_NO=TP2&VisitNo=12F1&DoCode=TD2&physlno=4102&imgCode=4103")
+        Assert.That(html, Does.Contain("<td>Test cough </td>"))
+        Assert.That(html, Does.Contain("Test fever (3 Days)"))
+    End Sub
+
 End Class
