@@ -19,7 +19,7 @@ Public Class Issue5Tests
     ''' Opens a Doctor's Orders page, then posts it back as its period bar does: the period in
     ''' hidFdte and hidTdte, btSort as the event target.
     ''' </summary>
-    Private Shared Function PostPeriod(ByVal client As PageClient, ByVal query As String, ByVal fromDate As String, ByVal toDate As String) As String
+    Friend Shared Function PostPeriod(ByVal client As PageClient, ByVal query As String, ByVal fromDate As String, ByVal toDate As String) As String
         Dim html = client.GetText(query)
         Dim fields As New Dictionary(Of String, String) From {
             {"__EVENTTARGET", "btSort"}, {"__EVENTARGUMENT", ""},

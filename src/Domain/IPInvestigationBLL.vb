@@ -26,7 +26,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ''' </summary>
         Public Function LoadLastInvestigations(ByVal strPtNo As String, ByVal strIPNo As String, ByVal strFromDate As String, ByVal strToDate As String) As DataTable
             Dim objDb As New DatabaseManager
-            Return objDb.GetDataTable(InvestigationColumns & "WHERE I.IP_NO = @p1 AND A.PT_NO = @p0 AND I.DISCHARGE = 'N' AND date(I.ORDER_DATE) BETWEEN @p2 AND @p3 " &
+            Return objDb.GetDataTable(InvestigationColumns & "WHERE I.IP_NO = @p1 AND A.PT_NO = @p0 AND I.DISCHARGE = 'N' AND date(I.ORDER_DATE) BETWEEN NULLIF(@p2, '') AND @p3 " &
                                       "ORDER BY I.ORDER_DATE, I.INV_SLNO", strPtNo & "", strIPNo & "", DatabaseManager.ToSqlDate(strFromDate), DatabaseManager.ToSqlDate(strToDate))
         End Function
 #End Region

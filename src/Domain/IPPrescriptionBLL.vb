@@ -19,7 +19,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ''' </summary>
         Public Function LoadLastPrescriptions(ByVal strPtNo As String, ByVal strIPNo As String, ByVal strFromDate As String, ByVal strToDate As String) As DataTable
             Dim objDb As New DatabaseManager
-            Return objDb.GetDataTable(PrescriptionColumns & "WHERE P.IP_NO = @p1 AND C.PT_NO = @p0 AND date(P.PrescDate) BETWEEN @p2 AND @p3 " &
+            Return objDb.GetDataTable(PrescriptionColumns & "WHERE P.IP_NO = @p1 AND C.PT_NO = @p0 AND date(P.PrescDate) BETWEEN NULLIF(@p2, '') AND @p3 " &
                                       "ORDER BY P.PrescDate, P.itemslno", strPtNo & "", strIPNo & "", DatabaseManager.ToSqlDate(strFromDate), DatabaseManager.ToSqlDate(strToDate))
         End Function
 
