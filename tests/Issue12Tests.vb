@@ -44,4 +44,11 @@ Public Class Issue12Tests
         Assert.That(html, Does.Not.Contain("TEST CHEST X-RAY OLD"))
     End Sub
 
+    <Test>
+    Public Sub Microbiology_ListsTheSpecimensUnderOneHeadingPerType()
+        Dim html = New PageClient("TU1").GetText("Page=EMRMICROBIOLOGY&PT_NO=TP2&DoCode=TD2&VisitNo=12M1&prslno=12401")
+        Assert.That(Text.RegularExpressions.Regex.Matches(html, "colspan='3' >Test Blood</td>").Count, [Is].EqualTo(1))
+        Assert.That(html.IndexOf("Zeta Blood Smear"), [Is].GreaterThan(0).And.LessThan(html.IndexOf("colspan='3' >Test Urine</td>")))
+    End Sub
+
 End Class
