@@ -148,7 +148,7 @@ Partial Class EMR_PrintPreview
             strHtmlStr.AppendLine("<th class='TableHead' align='left' style='width:40%;'  >Remarks</th>")
             strHtmlStr.AppendLine("</tr>")
 
-            For Each dr As DataRow In dt.Select("Description is not null", "PRSLNO, SpecimenType")
+            For Each dr As DataRow In dt.Select("Description is not null", "PRSLNO, SpecimenType, PMS_SLNO")
                 Code = dr("SpecimenType")
                 If Code <> strLastHead Then
                     strLastHead = Code
@@ -168,7 +168,7 @@ Partial Class EMR_PrintPreview
 
             sbFormatted.Clear()
             sbFormatted.AppendLine("<table class='TableData' style='width:100%;'>")
-            For Each dr As DataRow In dt.Select("SpecialDesc is not null", "PRSLNO, SpecialType")
+            For Each dr As DataRow In dt.Select("SpecialDesc is not null", "PRSLNO, SpecialType, PMS_SLNO")
                 Code = dr("SpecialType")
                 If Code <> strLastHead Then
                     strLastHead = Code
