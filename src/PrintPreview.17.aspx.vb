@@ -74,6 +74,7 @@ Partial Class EMR_PrintPreview
                         retStr = retStr.Replace("[DoVisit]", strdoDate)
                     End If
                 End If
+                retStr = retStr.Replace("[ConsultType]", "").Replace("[OPDNumber]", "")
             Else
                 Dim objSettingsBLL As New SettingsBLL()
                 Dim objSettingsDto As New DoctorSettingsDto()

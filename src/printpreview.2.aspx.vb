@@ -525,6 +525,8 @@ Partial Public Class EMR_PrintPreview
                     strScreenHTML.AppendLine("</table>")
                 End If
 
+            Else
+                strScreenText = strScreenText.Replace("[ErxRefNo]", "")
             End If
 
             strScreenText = strScreenText.Replace("[Details]", strScreenHTML.ToString)
@@ -669,6 +671,7 @@ Partial Public Class EMR_PrintPreview
                 strScreenText = strScreenText.Replace("[Signature]", ImgStr.ToString)
             Else
                 strScreenText = strScreenText.Replace("[Signature]", "")
+                strScreenText = strScreenText.Replace("[SignDoCode]", "")
 
             End If
 

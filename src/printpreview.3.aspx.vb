@@ -78,6 +78,7 @@ Partial Class EMR_PrintPreview
                     htmlcode = htmlcode.Replace("[capVisitDate]", "Admit Date")
                     htmlcode = htmlcode.Replace("[DoVisit]", strAdmitDate)
                 End If
+                htmlcode = htmlcode.Replace("[Insurance]", "").Replace("[ConsultType]", "").Replace("[OPDNumber]", "").Replace("[REGISTRATION]", "").Replace("[DispHospHead]", "")
             Else
                 opCons = OpBll.GetOpConsultation(Request("OpnKey"))
                 criteria.Add("DoCode", "=", opCons.DoctorCode, "")
@@ -517,6 +518,7 @@ Partial Class EMR_PrintPreview
                 htmlcode = htmlcode.Replace("[OtherAdvices]", "")
                 htmlcode = htmlcode.Replace("[PrescDetails]", "")
             End If
+            htmlcode = htmlcode.Replace("[ErxRefNo]", "")
             If Request("From") <> "WE" Then
                 htmlcode = htmlcode.Replace("[DocNo]", "display:none;")
             End If

@@ -304,6 +304,7 @@ Partial Public Class EMR_PrintPreview
                 DocCode = IIf(IsDBNull(TodayAppDt.Rows(0).Item("ApBk_DoctorCode")), "", TodayAppDt.Rows(0).Item("ApBk_DoctorCode"))
                 _FileData = _FileData.Replace("[Hospital Name]", CType(TodayAppDt.Rows(0).Item("LocalHosiptal"), String))
                 _FileData = _FileData.Replace("[HospitalAddress]", "")
+                _FileData = _FileData.Replace("[HospitalPhone]", "").Replace("[HospitalEmail]", "")
                 _FileData = _FileData.Replace("[refdoctor]", "")
                 _FileData = _FileData.Replace("[refhospital]", "")
 

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Prints that came out wrong on good records: the vaccination schedule's order (IMMUNIZATIONDET),
 ''' the laser history of a visit (LASERHAIRREMOVAL), a complaint without a duration (PATIENTFILE),
-''' an invalid day of the Doctor's Orders period, and microbiology specimens by type (EMRMICROBIOLOGY).
+''' an invalid day of the Doctor's Orders period, microbiology specimens by type (EMRMICROBIOLOGY), and
+''' template fields that the code fills only on some branches.
 ''' </summary>
 <TestFixture>
 Public Class Issue12Tests
@@ -49,6 +50,23 @@ Public Class Issue12Tests
         Dim html = New PageClient("TU1").GetText("Page=EMRMICROBIOLOGY&PT_NO=TP2&DoCode=TD2&VisitNo=12M1&prslno=12401")
         Assert.That(Text.RegularExpressions.Regex.Matches(html, "colspan='3' >Test Blood</td>").Count, [Is].EqualTo(1))
         Assert.That(html.IndexOf("Zeta Blood Smear"), [Is].GreaterThan(0).And.LessThan(html.IndexOf("colspan='3' >Test Urine</td>")))
+    End Sub
+
+    <Test>
+    Public Sub TemplateFields_LeaveNoBracketsOnTheBranchesThatDoNotFillThem()
+        Dim client As New PageClient("TU1")
+        ' Each branch, with a text of its record: no medicines; no prescriptions asked; an admission
+        ' (Callfrom=IP) twice; a walk-in appointment without a patient number.
+        For Each branch In {({"Page=PRESCRIPTIONDET&PT_NO=TP2&OpnKey=3104&DoCode=TD2", "No medicines needed."}),
+                            ({"Page=INVESTIGATIONDET&PT_NO=TP1&OpnKey=3101&DoCode=TD1&Type=2&IncludeDiag=0&IncludePresc=0", "Marta Lopez"}),
+                            ({"Page=INVESTIGATIONDET&Callfrom=IP&PT_NO=TP1&IPNo=TIP1&DoCode=TD1&Type=All&IncludeDiag=0&IncludePresc=0", "Admit Date"}),
+                            ({"Page=EMRMICROBIOLOGY&Callfrom=IP&PT_NO=TP1&DoCode=TD1&IPNo=TIP1&prslno=12402", "Fever on the ward"}),
+                            ({"Page=PATIENTINFOFROM&AppSerial=12501&AppLhCode=T01&Schedule=MORNING", "Walkin Lee"})}
+            Dim html = Text.RegularExpressions.Regex.Replace(client.GetText(branch(0)), "<!--[\s\S]*?-->|<script[\s\S]*?</script>", "")
+            Assert.That(html, Does.Contain(branch(1)), branch(0))
+            Dim fields = Text.RegularExpressions.Regex.Matches(html, "\[[A-Za-z][\w ]*\]").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Value)
+            Assert.That(fields, [Is].Empty, branch(0))
+        Next
     End Sub
 
 End Class
