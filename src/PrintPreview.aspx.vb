@@ -11,7 +11,7 @@ Partial Class EMR_PrintPreview
             Select Case Request("Page").ToUpper
                 Case "APIPRESCRIPTIONDET"
                     Dim strAPISession As String
-                    strAPISession = objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "<HMAC_KEY>", True)
+                    strAPISession = objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), ConfigurationManager.AppSettings("HMACKey"), True)
                     If (strAPISession = Request("Session").ToString()) Then
                         Dim oPortalUser As New PortalUserBLL
                         Dim dt As DataTable = oPortalUser.GetPortalSettings(Request("HoCode"))
@@ -19,6 +19,8 @@ Partial Class EMR_PrintPreview
                             Session("HoCode") = Request("HoCode")
                             Session("UserName") = dt.Rows(0).Item("USC_NAME") & ""
                             Session("UserCode") = dt.Rows(0).Item("PSC_DEFPORTALUSCODE") & ""
+                            ' The portal user serves this print alone: the session ends with this request.
+                            Session.Abandon()
                         Else
                             objGen.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + ", APIPRESCRIPTIONDET: " + "Portal User is not configured in portal settings", Nothing, "", "")
                             Return
@@ -30,7 +32,7 @@ Partial Class EMR_PrintPreview
                     End If
                 Case "INVESTIGATIONDETAPI"
                     Dim strAPISession As String
-                    strAPISession = objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "<HMAC_KEY>", True)
+                    strAPISession = objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), ConfigurationManager.AppSettings("HMACKey"), True)
                     If (strAPISession = Request("Session").ToString()) Then
                         Dim oPortalUser As New PortalUserBLL
                         Dim dt As DataTable = oPortalUser.GetPortalSettings(Request("HoCode"))
@@ -38,6 +40,8 @@ Partial Class EMR_PrintPreview
                             Session("HoCode") = Request("HoCode")
                             Session("UserName") = dt.Rows(0).Item("USC_NAME") & ""
                             Session("UserCode") = dt.Rows(0).Item("PSC_DEFPORTALUSCODE") & ""
+                            ' The portal user serves this print alone: the session ends with this request.
+                            Session.Abandon()
                         Else
                             objGen.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + ", INVESTIGATIONDETAPI: " + "Portal User is not configured in portal settings", Nothing, "", "")
                             Return
@@ -49,7 +53,7 @@ Partial Class EMR_PrintPreview
                     End If
                 Case "CERTIFICATEPRINTAPI"
                     Dim strAPISession As String
-                    strAPISession = objGen.GetHMACSHA256(Request("PT_NO").ToString + Request("CertID").ToString, "<HMAC_KEY>", True)
+                    strAPISession = objGen.GetHMACSHA256(Request("PT_NO").ToString + Request("CertID").ToString, ConfigurationManager.AppSettings("HMACKey"), True)
                     If (strAPISession = Request("Session").ToString()) Then
                         Dim oPortalUser As New PortalUserBLL
                         Dim dt As DataTable = oPortalUser.GetPortalSettings(Request("HoCode"))
@@ -57,6 +61,8 @@ Partial Class EMR_PrintPreview
                             Session("HoCode") = Request("HoCode")
                             Session("UserName") = dt.Rows(0).Item("USC_NAME") & ""
                             Session("UserCode") = dt.Rows(0).Item("PSC_DEFPORTALUSCODE") & ""
+                            ' The portal user serves this print alone: the session ends with this request.
+                            Session.Abandon()
                         Else
                             objGen.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + ", CERTIFICATEPRINTAPI: " + "Portal User is not configured in portal settings", Nothing, "", "")
                             Return
@@ -98,9 +104,9 @@ Partial Class EMR_PrintPreview
                             Exit Sub
                         End If
                         strScreenURL = strHostIP & "/EMR/PrintPreview.aspx?Page=APIPRESCRIPTIONDET&PT_NO=" + Request("PT_NO") + "&OpnKey=" + Request("OpnKey") + "&DoCode=" + Request("DoCode") + "&Type=" + Request("Type") + "&IncludeDiag=" + Request("IncludeDiag") + "&Popup=Y&IncludePresc=" + Request("IncludePresc") + "&From=WE" + "&HoCode=" + Session("HoCode")
-                        strScreenURL = strScreenURL + "&Session=" + objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "<HMAC_KEY>", True)
-                        url = strChatBotURL + "?AuthId=<CHATBOT_AUTH_ID>" + "&Mobileno=" + Request("Whatsapp") + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode")
-                        url = url + "&ptno=" + Request("PT_NO") + "&sUrlpath=" + objGen.GetEncriptData(strScreenURL, "A")
+                        strScreenURL = strScreenURL + "&Session=" + objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), ConfigurationManager.AppSettings("HMACKey"), True)
+                        url = strChatBotURL + "?AuthId=<CHATBOT_AUTH_ID>" + "&Mobileno=" + HttpUtility.UrlEncode(Request("Whatsapp")) + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode")
+                        url = url + "&ptno=" + Request("PT_NO") + "&sUrlpath=" + HttpUtility.UrlEncode(objGen.GetEncriptData(strScreenURL, "A"))
                         url = url + "&API=Y" + "&Module=OPPRESC"
                         If (objGen.SendRequest(url, "", "GET", strResponse, Nothing)) Then
                             If strResponse = "Message Sent Successfully" Then
@@ -130,10 +136,10 @@ Partial Class EMR_PrintPreview
                         End If
                         strScreenURL = strHostIP & "/EMR/PrintPreview.aspx?Page=INVESTIGATIONDETAPI&PT_NO=" + Request("PT_NO") + "&OpnKey=" + Request("OpnKey") + "&DoCode=" + Request("DoCode") + "&Type=" + Request("Type") + "&IncludeDiag=" + Request("IncludeDiag") + "&Popup=Y&IncludePresc=" + Request("IncludePresc") + "&From=WE" + "&HoCode=" + Session("HoCode")
 
-                        strScreenURL = strScreenURL + "&Session=" + objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), "<HMAC_KEY>", True)
+                        strScreenURL = strScreenURL + "&Session=" + objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("OpnKey").ToString(), ConfigurationManager.AppSettings("HMACKey"), True)
 
-                        url = strChatBotURL + "?AuthId=<CHATBOT_AUTH_ID>" + "&Mobileno=" + Request("Whatsapp") + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode")
-                        url = url + "&ptno=" + Request("PT_NO") + "&sUrlpath=" + objGen.GetEncriptData(strScreenURL, "A")
+                        url = strChatBotURL + "?AuthId=<CHATBOT_AUTH_ID>" + "&Mobileno=" + HttpUtility.UrlEncode(Request("Whatsapp")) + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode")
+                        url = url + "&ptno=" + Request("PT_NO") + "&sUrlpath=" + HttpUtility.UrlEncode(objGen.GetEncriptData(strScreenURL, "A"))
                         url = url + "&API=Y" + "&Module=OPINVGST"
                         If (objGen.SendRequest(url, "", "GET", strResponse, Nothing)) Then
                             If strResponse = "Message Sent Successfully" Then
@@ -160,9 +166,9 @@ Partial Class EMR_PrintPreview
                             Exit Sub
                         End If
                         strScreenURL = strHostIP & "/EMR/PrintPreview.aspx?Page=CERTIFICATEPRINTAPI&CertID=" + Request("CertID") + "&PT_NO=" + Request("PT_NO") + "&DoCode=" + Request("DoCode") + "&Type=" + Request("Type") + "&Popup=Y&From=WE" + "&HoCode=" + Session("HoCode")
-                        strScreenURL = strScreenURL + "&Session=" + objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("CertID").ToString(), "<HMAC_KEY>", True)
-                        url = strChatBotURL + "?AuthId=<CHATBOT_AUTH_ID>" + "&Mobileno=" + Request("Whatsapp") + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode")
-                        url = url + "&ptno=" + Request("PT_NO") + "&sUrlpath=" + objGen.GetEncriptData(strScreenURL, "A")
+                        strScreenURL = strScreenURL + "&Session=" + objGen.GetHMACSHA256(Request("PT_NO").ToString() + Request("CertID").ToString(), ConfigurationManager.AppSettings("HMACKey"), True)
+                        url = strChatBotURL + "?AuthId=<CHATBOT_AUTH_ID>" + "&Mobileno=" + HttpUtility.UrlEncode(Request("Whatsapp")) + "&receivername=" + Request("PT_NO") + "&HoCode=" + Session("HoCode")
+                        url = url + "&ptno=" + Request("PT_NO") + "&sUrlpath=" + HttpUtility.UrlEncode(objGen.GetEncriptData(strScreenURL, "A"))
                         url = url + "&API=Y" + "&Module=CERT"
                         If (objGen.SendRequest(url, "", "GET", strResponse, Nothing)) Then
                             If strResponse = "Message Sent Successfully" Then

@@ -150,9 +150,12 @@ Public Class Issue3Tests
                              ({"CERTIFICATEPRINTAPI", "TP1", "CertID=3101", "needs rest"})}
             Dim query = "Page=" & apiCase(0) & "&PT_NO=" & apiCase(1) & "&" & apiCase(2) & "&DoCode=" & If(apiCase(1) = "TP1", "TD1", "TD2") &
                         "&HoCode=T01&Type=All&IncludeDiag=0&IncludePresc=0"
-            Dim html = New PageClient().GetText(query & "&Session=" & ApiSession(apiCase(1) & apiCase(2).Split("="c)(1)))
+            Dim apiClient As New PageClient()
+            Dim html = apiClient.GetText(query & "&Session=" & ApiSession(apiCase(1) & apiCase(2).Split("="c)(1)))
             Assert.That(html, Does.Contain(apiCase(3)), apiCase(0))
             Assert.That(html, Does.Contain("Printed by Tina Tester"), apiCase(0))
+            ' The portal user's session ends with the print: other pages ask for a sign-in.
+            Assert.That(CInt(apiClient.Get("Page=PATIENTINFO&PT_NO=TP1&DoCode=TD1").StatusCode), [Is].EqualTo(302), apiCase(0))
             ' Signed for another record.
             html = New PageClient().GetText(query & "&Session=" & ApiSession(apiCase(1) & "3999"))
             Assert.That(html, Does.StartWith("Authentication failed"), apiCase(0))
@@ -163,12 +166,13 @@ Public Class Issue3Tests
     <Test>
     Public Sub Whatsapp_SendsTheEncryptedLinkOfTheApiPageToTheChatBot()
         Dim client As New PageClient("TU1")
-        For Each sendCase In {({"PRESCRIPTIONDET", "OpnKey=3101", "OPPRESC", "APIPRESCRIPTIONDET"}),
-                              ({"INVESTIGATIONDET", "OpnKey=3101", "OPINVGST", "INVESTIGATIONDETAPI"}),
-                              ({"CERTIFICATEPRINT", "CertID=3101", "CERT", "CERTIFICATEPRINTAPI"})}
-            client.GetText("Page=" & sendCase(0) & "&PT_NO=TP1&" & sendCase(1) & "&DoCode=TD1&Type=All&IncludeDiag=0&IncludePresc=0&Whatsapp=5550303")
+        ' The last number is written in the international form, with a plus.
+        For Each sendCase In {({"PRESCRIPTIONDET", "OpnKey=3101", "OPPRESC", "APIPRESCRIPTIONDET", "5550303"}),
+                              ({"INVESTIGATIONDET", "OpnKey=3101", "OPINVGST", "INVESTIGATIONDETAPI", "5550303"}),
+                              ({"CERTIFICATEPRINT", "CertID=3101", "CERT", "CERTIFICATEPRINTAPI", "+445550303"})}
+            client.GetText("Page=" & sendCase(0) & "&PT_NO=TP1&" & sendCase(1) & "&DoCode=TD1&Type=All&IncludeDiag=0&IncludePresc=0&Whatsapp=" & Uri.EscapeDataString(sendCase(4)))
             Dim line = RunFile("chatbot.log").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Last()
-            Assert.That(line, Does.Contain(" Mobileno=5550303 receivername=TP1 HoCode=T01 ptno=TP1 "), sendCase(0))
+            Assert.That(line, Does.Contain(" Mobileno=" & sendCase(4) & " receivername=TP1 HoCode=T01 ptno=TP1 "), sendCase(0))
             Assert.That(line, Does.EndWith(" API=Y Module=" & sendCase(2)), sendCase(0))
             Dim link = DecryptLink(line.Split(" "c).First(Function(part) part.StartsWith("sUrlpath=")).Substring(9))
             Assert.That(link, Does.StartWith(PageClient.BaseUrl & "/EMR/PrintPreview.aspx?Page=" & sendCase(3) & "&"), sendCase(0))
