@@ -78,7 +78,7 @@ Partial Class EMR_PrintPreview
                 Dim strSlno As String
                 strpdcode = Request("pdcode").Replace("'", "''").Replace(",", "','")
                 strSlno = Request("Bmcslno").Replace("'", "''").Replace(",", "','")
-                ds_Temp = dtLabresult.Select("pd_code in ('" & strpdcode & "') and bmc_slno in ('" & strSlno & "')", "").CopyToDataTable()
+                ds_Temp = New DataView(dtLabresult, "pd_code in ('" & strpdcode & "') and bmc_slno in ('" & strSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
                 dtLabresult = ds_Temp
             End If
 
@@ -257,7 +257,7 @@ Partial Class EMR_PrintPreview
                             End If
 
                             If blnViewData Then
-                                If Not (Request("Type") = "Other") OrElse Not (_ds(i)("PDC_REPTYPE") = "I" Or _ds(i)("PDC_REPTYPE") <> "N" Or _ds(i)("PDC_REPTYPE") <> "X") Then
+                                If Not (Request("Type") = "Other") OrElse Not (_ds(i)("PDC_REPTYPE") = "I" Or _ds(i)("PDC_REPTYPE") = "N" Or _ds(i)("PDC_REPTYPE") = "X") Then
                                     If _pdcode_mainsub <> _pdcode Then
                                         If (_ds(i)("PD_CODE") <> _ds(i)("tsc_pdcodesub")) Then
                                             Final = Final & NIXString(currentrownum)
@@ -475,6 +475,8 @@ Partial Class EMR_PrintPreview
                                     FillterList = objHospitalBLL.GetHistopathology(CStr(_ds(i)("BMC_SLNO")), CStr(_ds(i)("BMC_CNT"))).Select("TSC_MAIN_PDCODESUB='" & _ds(i)("PD_CODE") & "'")
                                     If FillterList.Count > 0 Then
                                         dtHistopathology = FillterList.CopyToDataTable()
+                                    Else
+                                        dtHistopathology = New DataTable()
                                     End If
                                     Final = Final & "<div  id='DivTests' class='Tests'>Test : " + _ds(i)("pdc_desc").ToString + "</div>"
                                     For k As Integer = 0 To dtHistopathology.Rows.Count - 1
@@ -502,7 +504,7 @@ Partial Class EMR_PrintPreview
                                         Dim options As RegexOptions = RegexOptions.IgnoreCase
                                         Dim matcheString As String = ""
                                         Dim varINITValidations As Boolean = True
-                                        Dim _specimenHtmlVal As String = dtHistopathology.Rows(0)("HPC_SPECIMEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _specimenHtmlVal As String = dtHistopathology.Rows(k)("HPC_SPECIMEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         For Each regMatch As Match In Regex.Matches(_specimenHtmlVal, strPattern, options)
                                             matcheString = regMatch.Value
@@ -512,7 +514,7 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _specimenHtmlVal = dtHistopathology.Rows(0)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _specimenHtmlVal = dtHistopathology.Rows(k)("HPC_SPECIMEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
@@ -522,7 +524,7 @@ Partial Class EMR_PrintPreview
                                         stringbuilderobj.Append("<div><article>" & dtHistopathology.Rows(k)("LAB_NO").ToString & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Type of Specimen:</div><br />")
 
-                                        Dim _SiteHtmlVal As String = dtHistopathology.Rows(0)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _SiteHtmlVal As String = dtHistopathology.Rows(k)("HPC_SITETAKEN").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
 
@@ -534,14 +536,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _SiteHtmlVal = dtHistopathology.Rows(0)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _SiteHtmlVal = dtHistopathology.Rows(k)("HPC_SITETAKEN").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div><article>" & _SiteHtmlVal & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Clinical Details:</div><br />")
 
-                                        Dim _clinicalHtmlVal As String = "" + dtHistopathology.Rows(0)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _clinicalHtmlVal As String = "" + dtHistopathology.Rows(k)("HPC_CLINICAL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -554,14 +556,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _clinicalHtmlVal = dtHistopathology.Rows(0)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _clinicalHtmlVal = dtHistopathology.Rows(k)("HPC_CLINICAL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div ><article>" & _clinicalHtmlVal & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Provisional Clinical Diagnosis:</div><br />")
 
-                                        Dim _histosummaryHtmlVal As String = "" + dtHistopathology.Rows(0)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _histosummaryHtmlVal As String = "" + dtHistopathology.Rows(k)("HPC_HISTORY").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -574,14 +576,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _histosummaryHtmlVal = dtHistopathology.Rows(0)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _histosummaryHtmlVal = dtHistopathology.Rows(k)("HPC_HISTORY").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div><article>" & _histosummaryHtmlVal & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Gross Description:</div><br />")
 
-                                        Dim _grossHtmlval As String = "" + dtHistopathology.Rows(0)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _grossHtmlval As String = "" + dtHistopathology.Rows(k)("HPC_MACROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -594,14 +596,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _grossHtmlval = dtHistopathology.Rows(0)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _grossHtmlval = dtHistopathology.Rows(k)("HPC_MACROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div ><article>" & _grossHtmlval & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Microscopic Description:</div><br />")
 
-                                        Dim _microscopicHtmlVal As String = "" + dtHistopathology.Rows(0)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _microscopicHtmlVal As String = "" + dtHistopathology.Rows(k)("HPC_MICROSCOPIC").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -614,14 +616,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _microscopicHtmlVal = dtHistopathology.Rows(0)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _microscopicHtmlVal = dtHistopathology.Rows(k)("HPC_MICROSCOPIC").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div ><article>" & _microscopicHtmlVal & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Diagnosis:</div><br />")
 
-                                        Dim _histodiagnosis_dataHtmlVal As String = "" + dtHistopathology.Rows(0)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _histodiagnosis_dataHtmlVal As String = "" + dtHistopathology.Rows(k)("HPC_DIAGNOSIS").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -634,14 +636,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _histodiagnosis_dataHtmlVal = dtHistopathology.Rows(0)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _histodiagnosis_dataHtmlVal = dtHistopathology.Rows(k)("HPC_DIAGNOSIS").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div><article>" & _histodiagnosis_dataHtmlVal & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Comment:</div><br />")
 
-                                        Dim _histocomment_dataHtmlVal As String = "" + dtHistopathology.Rows(0)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _histocomment_dataHtmlVal As String = "" + dtHistopathology.Rows(k)("HDC_COMMENTDETL").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -654,14 +656,14 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _histocomment_dataHtmlVal = dtHistopathology.Rows(0)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _histocomment_dataHtmlVal = dtHistopathology.Rows(k)("HDC_COMMENTDETL").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
                                         stringbuilderobj.Append("<div ><article>" & _histocomment_dataHtmlVal & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Addendum:</div><br />")
 
-                                        Dim _addendum_dataHtmlVal As String = "" + dtHistopathology.Rows(0)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
+                                        Dim _addendum_dataHtmlVal As String = "" + dtHistopathology.Rows(k)("HPC_ADDENDUM").ToString.Replace("&", " & ").Replace("& amp;", "&amp;").Replace("& lt;", "&lt;").Replace("& gt;", "&gt;").Replace("& nbsp;", "&nbsp;").Replace("& quot;", " &quot; ").Replace("& ndash;", " &ndash; ").Replace("& mdash;", " &mdash; ").Replace("& #39;", " &#39; ").Replace("<br />", " <span><br /></span> ")
 
                                         matcheString = ""
                                         varINITValidations = True
@@ -674,7 +676,7 @@ Partial Class EMR_PrintPreview
 
                                         Else
                                             varINITValidations = False
-                                            _addendum_dataHtmlVal = dtHistopathology.Rows(0)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
+                                            _addendum_dataHtmlVal = dtHistopathology.Rows(k)("HPC_ADDENDUM").ToString.Replace("&", " &amp;").Replace("<", " &lt;").Replace(">", " &gt;").Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />")
 
                                         End If
 
@@ -1035,9 +1037,8 @@ Partial Class EMR_PrintPreview
 
                                             End If
 
-
+                                            stringbuilderobj.Append(Resultfile)
                                         Next
-                                        stringbuilderobj.Append(Resultfile)
                                     End If
 
                                     Final = Final & stringbuilderobj.ToString
