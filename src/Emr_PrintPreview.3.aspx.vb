@@ -63,7 +63,7 @@ Partial Class EMR_PrintPreview
             If Request("pdcode") <> "" Then
                 cpcode = Request("pdcode").Replace(",", "','")
                 bbmcSlno = Request("Bmcslno").Replace(",", "','")
-                dTable = dTable.Select("pd_code in ('" & cpcode & "') and bmc_slno in ('" & bbmcSlno & "')", "").CopyToDataTable()
+                dTable = New DataView(dTable, "pd_code in ('" & cpcode & "') and bmc_slno in ('" & bbmcSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
             End If
             If Request("ViewType") = "G" Then
                 Dim DatRowGroup As DataRow() = dTable.Select("", "PGN_ORDER, PGC_DESC, TGN_NO, PDN_ORDER", DataViewRowState.CurrentRows)
@@ -85,7 +85,7 @@ Partial Class EMR_PrintPreview
             End If
         End If
 
-        If dTable.Rows.Count > 0 Then
+        If dTable.Rows.Count > 0 AndAlso Not RowFiltered Is Nothing Then
             For ctrcnt = 0 To RowFiltered.Length - 1
                 If RowFiltered(ctrcnt)("TSC_CHECKED") = "P" Then
                     lngchecked = "<span class='Provisional' title='Provisional Result'>P</span>"
@@ -625,7 +625,7 @@ Partial Class EMR_PrintPreview
                                 End If
                                 SerResult = SerResult & strHisto.ToString()
                         End Select
-                        ProcedureCode = RowFiltered(ctrcnt)("PG_CODE")
+                        TestGroup = RowFiltered(ctrcnt)("PG_CODE")
                 End Select
             Next
             SerResult = SerResult & NIXString(rowcount)
