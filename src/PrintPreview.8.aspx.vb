@@ -298,7 +298,7 @@ Partial Class EMR_PrintPreview
         Catch ex As Exception
             genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             RunScript("ShowError('Error','Failed to Load Previous Visits.');", False)
-            Return False
+            Return ""
         End Try
     End Function
 
