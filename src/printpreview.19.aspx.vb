@@ -629,7 +629,7 @@ Partial Class EMR_PrintPreview
                         If sbHospitalSetting.DefaultUnitOfTemp = "F" Then
                             ' In Fahrenheit mode the separate FarenHeat column is shown, and the
                             ' cell is blanked when either that value or the Celsius value is zero.
-                            sbVitals.AppendLine("<td align='left' style='width:5%;' >" & IIf(Val(dr("FarenHeat") & "") = 0 Or Val(dr("Temperature")) & "" = 0, "", dr("FarenHeat")) & "</td>")
+                            sbVitals.AppendLine("<td align='left' style='width:5%;' >" & IIf(Val(dr("FarenHeat") & "") = 0 Or Val(dr("Temperature") & "") = 0, "", dr("FarenHeat")) & "</td>")
                         Else
                             sbVitals.AppendLine("<td align='left' style='width:5%;' >" & IIf(Val(dr("Temperature") & "") = 0, "", dr("Temperature")) & "</td>")
                         End If
@@ -689,7 +689,7 @@ Partial Class EMR_PrintPreview
 
                     sbVitals.AppendLine("<tr>")
                     sbVitals.AppendLine("<td class='TableData' style='vertical-align: top;'>CVP (mm H<sub>2</sub>O)</td>")
-                    For Each dr As Data.DataRow In dtValue.Rows
+                    For Each dr As Data.DataRow In dtValue.Select("", "VTD_DATE")
                         sbVitals.AppendLine("<td align='left' style='width:5%;' >" & IIf(Val(dr("CVP") & "") = 0, "", dr("CVP")) & "</td>")
                     Next
                     sbVitals.AppendLine("</tr>")
