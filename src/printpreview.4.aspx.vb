@@ -36,7 +36,7 @@ Partial Public Class EMR_PrintPreview
             Dim objCriteria As New Criteria
             If Request("Docode") <> Nothing Then
                 objCriteria.Add("DoCode", "=", Request("Docode"))
-                objDoctor = objDoctorBLL.Retrieve(objCriteria).ElementAtOrDefault(0)
+                objDoctor = If(objDoctorBLL.Retrieve(objCriteria).ElementAtOrDefault(0), New DoctorDto)
                 strVachileName = strVachileName.Replace("[DoctorName]", objDoctor.DocName.ToString)
                 strVachileName = strVachileName.Replace("[DocQualification]", objDoctor.DocQualification.ToString)
                 strVachileName = strVachileName.Replace("[Speciality]", objDoctor.Speciality.ToString)
@@ -135,7 +135,7 @@ Partial Public Class EMR_PrintPreview
             dtPCC = objPatientBLL.GetPatientById(Request("PT_NO"), "", "", "", "")
             dtCareDeskSettings = objCareBLL.GetCareDeskSettings(Session("hocode"))
 
-            doApproveDocode = Request("AssDoCode").ToString
+            doApproveDocode = Request("AssDoCode") & ""
             If doApproveDocode = String.Empty Then
                 doApproveDocode = Request("docode").ToString
             End If
@@ -155,7 +155,7 @@ Partial Public Class EMR_PrintPreview
             Dim objDoctorBLL As New DoctorBLL
             If Request("AssDoCode") <> Nothing Then
                 objCriteria.Add("DoCode", "=", Request("AssDoCode"))
-                objDoctor = objDoctorBLL.Retrieve(objCriteria).ElementAtOrDefault(0)
+                objDoctor = If(objDoctorBLL.Retrieve(objCriteria).ElementAtOrDefault(0), New DoctorDto)
                 strActualHtml = strActualHtml.Replace("[DoctorName]", objDoctor.DocName.ToString)
                 strActualHtml = strActualHtml.Replace("[DocQualification]", objDoctor.DocQualification.ToString)
                 strActualHtml = strActualHtml.Replace("[Speciality]", objDoctor.Speciality.ToString)

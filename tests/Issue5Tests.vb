@@ -257,10 +257,9 @@ Public Class Issue5Tests
         Assert.That(html, Does.Contain("<p>Test Glasgow coma scale 15</p>"))
         Assert.That(html, Does.Not.Contain("Morse"))
 
-        ' Without the approving doctor the print is left out, not the page.
+        ' Without the approving doctor: the assessment approved by the visit's doctor.
         html = client.GetText("Page=NURSEASSESSMENTSUMMARY&PT_NO=TP1&DoCode=TD1&VisitNo=TIP1")
-        Assert.That(html, Does.Contain("id=""PrintAreaDiv"""))
-        Assert.That(html, Does.Not.Contain("Morse"))
+        Assert.That(html, Does.Contain("<p>Test Morse fall score 25</p>"))
     End Sub
 
     <Test>
