@@ -174,24 +174,24 @@ Partial Class EMR_PrintPreview
             Else
                 With objAccCumWound
 
-                    strText = strText.Replace("[HWPLINFORMED]", .HowPoliceInformed)
-                    strText = strText.Replace("[PTNO]", .PtNo)
-                    strText = strText.Replace("[OPPTNO]", .OpPtno)
-                    strText = strText.Replace("[IPPTNO]", .IpPtno)
+                    strText = strText.Replace("[HWPLINFORMED]", Server.HtmlEncode(.HowPoliceInformed))
+                    strText = strText.Replace("[PTNO]", Server.HtmlEncode(.PtNo))
+                    strText = strText.Replace("[OPPTNO]", Server.HtmlEncode(.OpPtno))
+                    strText = strText.Replace("[IPPTNO]", Server.HtmlEncode(.IpPtno))
                     strText = strText.Replace("[DTEXAM]", (.DTExam).ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
-                    strText = strText.Replace("[PTNAME]", .PtName)
-                    strText = strText.Replace("[AGE]", .PtAge)
-                    strText = strText.Replace("[RELIGION]", .PtRelegion)
-                    strText = strText.Replace("[OCCUPATION]", .PtOccupation)
-                    strText = strText.Replace("[PTFNAME]", "Mr." & .PtFname)
+                    strText = strText.Replace("[PTNAME]", Server.HtmlEncode(.PtName))
+                    strText = strText.Replace("[AGE]", Server.HtmlEncode(.PtAge))
+                    strText = strText.Replace("[RELIGION]", Server.HtmlEncode(.PtRelegion))
+                    strText = strText.Replace("[OCCUPATION]", Server.HtmlEncode(.PtOccupation))
+                    strText = strText.Replace("[PTFNAME]", "Mr." & Server.HtmlEncode(.PtFname))
                     strText = strText.Replace("[SEX]", GetGender(.PtSex))
-                    strText = strText.Replace("[ADDRESS]", .PtAddr)
-                    strText = strText.Replace("[MARK1]", .Idf1)
-                    strText = strText.Replace("[MARK2]", .Idf2)
-                    strText = strText.Replace("[WHOMBR]", .WhomBRT)
-                    strText = strText.Replace("[CAUSE]", .Cause)
-                    strText = strText.Replace("[INJURIES]", .ClinicalInj)
-                    strText = strText.Replace("[SHEETS]", .Sheets)
+                    strText = strText.Replace("[ADDRESS]", Server.HtmlEncode(.PtAddr))
+                    strText = strText.Replace("[MARK1]", Server.HtmlEncode(.Idf1))
+                    strText = strText.Replace("[MARK2]", Server.HtmlEncode(.Idf2))
+                    strText = strText.Replace("[WHOMBR]", Server.HtmlEncode(.WhomBRT))
+                    strText = strText.Replace("[CAUSE]", Server.HtmlEncode(.Cause))
+                    strText = strText.Replace("[INJURIES]", Server.HtmlEncode(.ClinicalInj))
+                    strText = strText.Replace("[SHEETS]", Server.HtmlEncode(.Sheets))
 
 
                     If .Dying = True Then
@@ -199,53 +199,53 @@ Partial Class EMR_PrintPreview
                     Else
                         strText = strText.Replace("[DYING]", "No")
                     End If
-                    strText = strText.Replace("[INFORMED]", .PMInformPlace)
+                    strText = strText.Replace("[INFORMED]", Server.HtmlEncode(.PMInformPlace))
 
-                    strText = strText.Replace("[STATION]", .policestation)
+                    strText = strText.Replace("[POLICESTATION]", Server.HtmlEncode(.policestation))
 
-                    strText = strText.Replace("[INVGST]", .Invgst)
+                    strText = strText.Replace("[INVGST]", Server.HtmlEncode(.Invgst))
                     strText = strText.Replace("[ADMDATE]", IIf(.AdmDate = Date.MinValue, "", ((.AdmDate).ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))))
                     strText = strText.Replace("[DISDATE]", IIf(.DisDate = Date.MinValue, "", ((.DisDate).ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))))
-                    strText = strText.Replace("[CONDIS]", .DisCondition)
-                    strText = strText.Replace("[OPNINJ]", .InjuryOpinion)
+                    strText = strText.Replace("[CONDIS]", Server.HtmlEncode(.DisCondition))
+                    strText = strText.Replace("[OPNINJ]", Server.HtmlEncode(.InjuryOpinion))
 
                     _paidby = objDtl.GetSpField("MHC_DESC", "MULTIHOSPITAL", "MH_CODE='" & Replace(Convert.ToString(Session("hoCode")), "'", "''") & "'", "N")
 
-                    strText = strText.Replace("[INSTITUTION]", _paidby)
-                    strText = strText.Replace("[STATION]", .station)
+                    strText = strText.Replace("[INSTITUTION]", Server.HtmlEncode(_paidby))
+                    strText = strText.Replace("[STATION]", Server.HtmlEncode(.station))
 
                     If IsDBNull(dtHsp.Rows(0).Item("PtImgPath")) = False And .PatientPhoto.Length > 0 Then
-                        strText = strText.Replace("[IMGPHOTO]", "<img src='" & dtHsp.Rows(0).Item("PtImgPath") & "\PatientPhoto\" & .PatientPhoto & "' id='imgPhoto'  class='LGShadow LGBorder' style='padding: 4px; border-color: rgb(168, 168, 168); height: 100px;' />")
+                        strText = strText.Replace("[IMGPHOTO]", "<img src='" & Server.HtmlEncode(dtHsp.Rows(0).Item("PtImgPath") & "\PatientPhoto\" & .PatientPhoto) & "' id='imgPhoto'  class='LGShadow LGBorder' style='padding: 4px; border-color: rgb(168, 168, 168); height: 100px;' />")
                     Else
                         strText = strText.Replace("[IMGPHOTO]", "")
                     End If
 
-                    strText = strText.Replace("[PRNO]", .policerptno)
-                    strText = strText.Replace("[PLACEOFACCIDENT]", .AccePlace)
+                    strText = strText.Replace("[PRNO]", Server.HtmlEncode(.policerptno))
+                    strText = strText.Replace("[PLACEOFACCIDENT]", Server.HtmlEncode(.AccePlace))
                     strText = strText.Replace("[DATEINFORM]", IIf(.InfoDate = Date.MinValue, "", ((.InfoDate).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))))
                     strText = strText.Replace("[TIMEINFORM]", IIf(.InfoDate = Date.MinValue, "", ((.InfoDate).ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))))
 
-                    strText = strText.Replace("[DIAGNOSIS]", .diagnosis)
-                    strText = strText.Replace("[WEAPON]", .WponorPoisn)
-                    strText = strText.Replace("[REMARKS]", .Remarks)
+                    strText = strText.Replace("[DIAGNOSIS]", Server.HtmlEncode(.diagnosis))
+                    strText = strText.Replace("[WEAPON]", Server.HtmlEncode(.WponorPoisn))
+                    strText = strText.Replace("[REMARKS]", Server.HtmlEncode(.Remarks))
 
-                    strText = strText.Replace("[PTYPE]", .PayType)
+                    strText = strText.Replace("[PTYPE]", Server.HtmlEncode(.PayType))
 
                     If (.PayType <> "") Then
                         strText = strText.Replace("[PAYMENTLABEL]", "DD No")
-                        strText = strText.Replace("[PAYMENTNO]", ": " & .PayNo)
+                        strText = strText.Replace("[PAYMENTNO]", ": " & Server.HtmlEncode(.PayNo))
                     Else
                         strText = strText.Replace("[PAYMENTLABEL]", "")
-                        strText = strText.Replace("[PAYMENTNO]", .PayNo)
+                        strText = strText.Replace("[PAYMENTNO]", Server.HtmlEncode(.PayNo))
                     End If
 
-                    strText = strText.Replace("[MEDICALOFFICER]", "Dr." & .MedOfficer)
+                    strText = strText.Replace("[MEDICALOFFICER]", "Dr." & Server.HtmlEncode(.MedOfficer))
                     strText = strText.Replace("[DATE]", .DOI.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
-                    strText = strText.Replace("[ISSUED]", .IssuedTo)
-                    strText = strText.Replace("[REQNO]", .ReqNo)
+                    strText = strText.Replace("[ISSUED]", Server.HtmlEncode(.IssuedTo))
+                    strText = strText.Replace("[REQNO]", Server.HtmlEncode(.ReqNo))
 
                     strText = strText.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
-                    strText = strText.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
+                    strText = strText.Replace("[UserName]", Server.HtmlEncode(StrConv(Session("UserName"), VbStrConv.ProperCase)))
 
                 End With
             End If
@@ -289,21 +289,21 @@ Partial Class EMR_PrintPreview
                 Exit Sub
             Else
                 With objPI
-                    strText = strText.Replace("[REFNO]", .PIrefno)
-                    strText = strText.Replace("[PITO]", .PIto)
+                    strText = strText.Replace("[REFNO]", Server.HtmlEncode(.PIrefno))
+                    strText = strText.Replace("[PITO]", Server.HtmlEncode(.PIto))
                     strText = strText.Replace("[DATE]", Format((.PIdate), "dd/MM/yyyy"))
                     strText = strText.Replace("[TIME]", Format((.PIdate), "hh:mm tt"))
-                    strText = strText.Replace("[PTNAME]", .PIPtName)
-                    strText = strText.Replace("[PTAGE]", .PIPtAge)
-                    strText = strText.Replace("[ADDR1]", .PIPtAddr1)
-                    strText = strText.Replace("[ADDR2]", .PIPtAddr2)
-                    strText = strText.Replace("[ADDR3]", .PIPtAddr3)
-                    strText = strText.Replace("[PHNO]", .PIPtPhno)
-                    strText = strText.Replace("[INJUARYCAUSE]", .PIPtInjCause)
-                    strText = strText.Replace("[CMO]", .PIPtCmo)
+                    strText = strText.Replace("[PTNAME]", Server.HtmlEncode(.PIPtName))
+                    strText = strText.Replace("[PTAGE]", Server.HtmlEncode(.PIPtAge))
+                    strText = strText.Replace("[ADDR1]", Server.HtmlEncode(.PIPtAddr1))
+                    strText = strText.Replace("[ADDR2]", Server.HtmlEncode(.PIPtAddr2))
+                    strText = strText.Replace("[ADDR3]", Server.HtmlEncode(.PIPtAddr3))
+                    strText = strText.Replace("[PHNO]", Server.HtmlEncode(.PIPtPhno))
+                    strText = strText.Replace("[INJUARYCAUSE]", Server.HtmlEncode(.PIPtInjCause))
+                    strText = strText.Replace("[CMO]", Server.HtmlEncode(.PIPtCmo))
 
                     If Val(.PIoption) = 1 Then
-                        strText = strText.Replace("[OPTION1]", "<input type='checkbox' checked disabled /> Does not require admission and is being permitted to go home immediately / by <u>    " & .PIdata1 & "    </u>")
+                        strText = strText.Replace("[OPTION1]", "<input type='checkbox' checked disabled /> Does not require admission and is being permitted to go home immediately / by <u>    " & Server.HtmlEncode(.PIdata1) & "    </u>")
                         strText = strText.Replace("[OPTION2]", "<input type='checkbox' disabled/> Is being admitted to the hospital in ........... Ward ........... Floor.")
                         strText = strText.Replace("[OPTION3]", "<input type='checkbox' disabled/> Is in a serious condition. Please come and record the statement immediately.")
                         strText = strText.Replace("[OPTION4]", "<input type='checkbox' disabled/> Has been brought dead.")
@@ -312,7 +312,7 @@ Partial Class EMR_PrintPreview
                         strText = strText.Replace("[OPTION7]", "<input type='checkbox' disabled/> Is being discharged from the hospital on ........... at ........... ")
                         strText = strText.Replace("[OPTION8]", "<input type='checkbox' disabled/> Left against Medical Advice.")
                     ElseIf Val(.PIoption) = 2 Then
-                        strText = strText.Replace("[OPTION2]", "<input type='checkbox' checked disabled/> Is being admitted to the hospital in <u>    " & .PIdata1 & "    </u>ward<u>    " & .PIdata2 & "    </u>floor.")
+                        strText = strText.Replace("[OPTION2]", "<input type='checkbox' checked disabled/> Is being admitted to the hospital in <u>    " & Server.HtmlEncode(.PIdata1) & "    </u>ward<u>    " & Server.HtmlEncode(.PIdata2) & "    </u>floor.")
                         strText = strText.Replace("[OPTION1]", "<input type='checkbox' disabled/> Does not require admission and is being permitted to go home immediately/ by ........... ")
                         strText = strText.Replace("[OPTION3]", "<input type='checkbox' disabled/> Is in a serious condition. Please come and record the statement immediately.")
                         strText = strText.Replace("[OPTION4]", "<input type='checkbox' disabled/> Has been brought dead.")
@@ -339,7 +339,7 @@ Partial Class EMR_PrintPreview
                         strText = strText.Replace("[OPTION7]", "<input type='checkbox'disabled/> Is being discharged from the hospital on ........... at ........... ")
                         strText = strText.Replace("[OPTION8]", "<input type='checkbox'disabled/> Left against Medical Advice.")
                     ElseIf Val(.PIoption) = 5 Then
-                        strText = strText.Replace("[OPTION5]", "<input type='checkbox' checked disabled/> Has expired on<u>    " & .PIdata1 & "    </u>at<u>    " & .PIdata2 & "    </u>")
+                        strText = strText.Replace("[OPTION5]", "<input type='checkbox' checked disabled/> Has expired on<u>    " & Server.HtmlEncode(.PIdata1) & "    </u>at<u>    " & Server.HtmlEncode(.PIdata2) & "    </u>")
                         strText = strText.Replace("[OPTION1]", "<input type='checkbox'disabled/> Does not require admission and is being permitted to go home immediately/ by ........... ")
                         strText = strText.Replace("[OPTION2]", "<input type='checkbox'disabled/> Is being admitted to the hospital in ........... Ward ........... Floor.")
                         strText = strText.Replace("[OPTION3]", "<input type='checkbox'disabled/> Is in a serious condition. Please come and record the statement immediately.")
@@ -348,7 +348,7 @@ Partial Class EMR_PrintPreview
                         strText = strText.Replace("[OPTION7]", "<input type='checkbox'disabled/> Is being discharged from the hospital on ........... at ........... ")
                         strText = strText.Replace("[OPTION8]", "<input type='checkbox'disabled/> Left against Medical Advice.")
                     ElseIf Val(.PIoption) = 6 Then
-                        strText = strText.Replace("[OPTION6]", "<input type='checkbox' checked disabled/> Has absconded from the hospital on<u>    " & .PIdata1 & "    </u>at<u>    " & .PIdata2 & "    </u>")
+                        strText = strText.Replace("[OPTION6]", "<input type='checkbox' checked disabled/> Has absconded from the hospital on<u>    " & Server.HtmlEncode(.PIdata1) & "    </u>at<u>    " & Server.HtmlEncode(.PIdata2) & "    </u>")
                         strText = strText.Replace("[OPTION1]", "<input type='checkbox'disabled/> Does not require admission and is being permitted to go home immediately/ by ........... ")
                         strText = strText.Replace("[OPTION2]", "<input type='checkbox'disabled/> Is being admitted to the hospital in ........... Ward ........... Floor.")
                         strText = strText.Replace("[OPTION3]", "<input type='checkbox'disabled/> Is in a serious condition. Please come and record the statement immediately.")
@@ -357,7 +357,7 @@ Partial Class EMR_PrintPreview
                         strText = strText.Replace("[OPTION7]", "<input type='checkbox'disabled/> Is being discharged from the hospital on ........... at ........... ")
                         strText = strText.Replace("[OPTION8]", "<input type='checkbox'disabled/> Left against Medical Advice.")
                     ElseIf Val(.PIoption) = 7 Then
-                        strText = strText.Replace("[OPTION7]", "<input type='checkbox' checked disabled/> Is being discharged from the hospital on<u>    " & .PIdata1 & "    </u>at<u>    " & .PIdata2 & "    </u>")
+                        strText = strText.Replace("[OPTION7]", "<input type='checkbox' checked disabled/> Is being discharged from the hospital on<u>    " & Server.HtmlEncode(.PIdata1) & "    </u>at<u>    " & Server.HtmlEncode(.PIdata2) & "    </u>")
                         strText = strText.Replace("[OPTION1]", "<input type='checkbox'disabled/> Does not require admission and is being permitted to go home immediately/ by ........... ")
                         strText = strText.Replace("[OPTION2]", "<input type='checkbox'disabled/> Is being admitted to the hospital in ........... Ward ........... Floor.")
                         strText = strText.Replace("[OPTION3]", "<input type='checkbox'disabled/> Is in a serious condition. Please come and record the statement immediately.")
@@ -377,7 +377,7 @@ Partial Class EMR_PrintPreview
                     End If
 
                     strText = strText.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
-                    strText = strText.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
+                    strText = strText.Replace("[UserName]", Server.HtmlEncode(StrConv(Session("UserName"), VbStrConv.ProperCase)))
                     PrintAreaDiv.InnerHtml = strText
                 End With
             End If

@@ -41,6 +41,10 @@ Public Class Issue6Tests
         html = client.GetText(Wound & "pt_no=TP2&VisitNo=699&ArSlno=6999")
         Assert.That(html, Does.Not.Contain("CUM WOUND CERTIFICATE"))
         Assert.That(PageClient.LogText(), Does.Contain("no accident register entry for PT_NO TP2, visit 699"))
+
+        ' Stored text prints as text, its < and & encoded.
+        html = client.GetText(Wound & "pt_no=TP1&VisitNo=16DV1&ArSlno=968001")
+        Assert.That(html, Does.Contain("BP &lt; 140 &amp; stable"))
     End Sub
 
     <Test>
