@@ -136,7 +136,7 @@ Partial Public Class EMR_PrintPreview
                     sStringBuilder.AppendLine("<td class='TableData'>" & dr("PP_BIRTHPLACE") & "</td>")
                     sStringBuilder.AppendLine("<td class='TableData'>" & dr("PP_DURATION") & "</td>")
                     sStringBuilder.AppendLine("<td class='TableData'>" & dr("PPC_CURRSTATUS") & "</td>")
-                    sStringBuilder.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr("PP_COMMENTS") & "</td>")
+                    sStringBuilder.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & Server.HtmlEncode(dr("PP_COMMENTS").ToString()) & "</td>")
 
                     sStringBuilder.AppendLine("</tr>")
 
@@ -204,7 +204,7 @@ Partial Public Class EMR_PrintPreview
                     sStringBuilder.AppendLine("<td class='TableData' style='text-align:center;'>" & dr("AC_SIGN") & "</td>")
                     sStringBuilder.AppendLine("<td class='TableData'>" & dr("AC_HRISK") & "</td>")
                     sStringBuilder.AppendLine("<td class='TableData'>" & dr("AC_WEIGHT") & "</td>")
-                    sStringBuilder.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr("AC_COMM") & "</td>")
+                    sStringBuilder.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & Server.HtmlEncode(dr("AC_COMM").ToString()) & "</td>")
 
                     sStringBuilder.AppendLine("</tr>")
 
@@ -456,7 +456,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_HEAD") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>head/Neck/Thyroid</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("PE_HEAD_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("PE_HEAD_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -465,7 +465,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_ENT") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>ENT</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("PE_ENT_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("PE_ENT_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -474,7 +474,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_TEETH") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Teeth</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("PE_TEETH_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("PE_TEETH_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
 
                     End If
@@ -484,7 +484,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_BREAST") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Breast/Nipple</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("PE_BREAST_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("PE_BREAST_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -493,7 +493,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_RESP") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Respiratory System</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("PE_RESP_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("PE_RESP_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -502,7 +502,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_ABDOMEN") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Abdomen</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("PE_ABDOMEN_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("PE_ABDOMEN_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -511,7 +511,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_CYTOLOGY") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>CVS</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("PE_CYTOLOGY_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("PE_CYTOLOGY_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -520,7 +520,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_NEURO") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Neurology</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("PE_NEURO_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("PE_NEURO_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
 
@@ -530,7 +530,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_HEART") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Heart/Vascular</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("PE_HEART_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("PE_HEART_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -543,7 +543,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_PELVIS") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Vulva</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("PE_PELVIS_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("PE_PELVIS_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
 
                     End If
@@ -553,7 +553,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_VAGINA") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Vagina</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("PE_VAGINA_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("PE_VAGINA_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -562,7 +562,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_FORNICES") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Fornices</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("PE_FORNICES_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("PE_FORNICES_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -571,7 +571,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_UTERUS") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Uterus</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("PE_UTERUS_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("PE_UTERUS_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
 
@@ -582,7 +582,7 @@ Partial Public Class EMR_PrintPreview
 
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Cervix</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("PE_CERVIX_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("PE_CERVIX_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -591,7 +591,7 @@ Partial Public Class EMR_PrintPreview
                     If (drForValues("PE_ADNEXA") = "Y") Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Adnexa</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("PE_ADNEXA_REM") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("PE_ADNEXA_REM").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                 End If
@@ -813,7 +813,7 @@ Partial Public Class EMR_PrintPreview
                     If (IsDBNull(drForValues("US_COMMENTS")) = False) Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Comments</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("US_COMMENTS") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("US_COMMENTS").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
 
@@ -881,7 +881,7 @@ Partial Public Class EMR_PrintPreview
                     If (IsDBNull(drForValues("DA_ANTENOTES")) = False) Then
                         sStringBuilder.AppendLine("<tr>")
                         sStringBuilder.AppendLine("<td>Antenatal Notes</td>")
-                        sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DA_ANTENOTES") & "</td>")
+                        sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DA_ANTENOTES").ToString()) & "</td>")
                         sStringBuilder.AppendLine("</tr>")
                     End If
                     If (IsDBNull(drForValues("DA_GENETIC")) = False) Then
@@ -1007,8 +1007,8 @@ Partial Public Class EMR_PrintPreview
                         bIsPhysicalExam = True
                     End If
                 End If
-                If (IsDBNull(drForValues("DT_CIRCUMREM")) = False) Then
-                    If (drForValues("DT_CIRCUMREM") = "Y") Then
+                If (IsDBNull(drForValues("DT_CIRCUM")) = False) Then
+                    If (drForValues("DT_CIRCUM") = "Y") Then
                         bIsPhysicalExam = True
                     End If
                 End If
@@ -1032,7 +1032,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_SMOKE") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Smoking</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_SMOKEREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_SMOKEREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1041,7 +1041,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_ALCOHOL") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Alcohol</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("DT_ALCOHOLREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("DT_ALCOHOLREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1049,7 +1049,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_DRUG") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Drug use</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_DRUGREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_DRUGREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1057,7 +1057,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_WORKPLAN") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Work plan</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_WORKPLANREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_WORKPLANREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1065,7 +1065,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_EXERCISE") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Exercise</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("DT_EXERCISEREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("DT_EXERCISEREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1073,7 +1073,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_COITUS") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Coitus</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_COITUSREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_COITUSREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1081,7 +1081,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_REST") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Rest</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_RESTREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_RESTREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1089,7 +1089,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_TRAVEL") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Travel</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("DT_TRAVELREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("DT_TRAVELREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1097,7 +1097,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_PREMATURE") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Premature labour</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("DT_PREMATUREREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("DT_PREMATUREREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1105,7 +1105,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_PREGNANCY") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Pregnancy Complications</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_PREGNANCYREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_PREGNANCYREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1113,7 +1113,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_PRENATAL") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Prenatal classes</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_PRENATALREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_PRENATALREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1121,7 +1121,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_DENTAL") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Dental care</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_DENTALREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_DENTALREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1129,7 +1129,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("ANC_RSKJVD") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Risk of IVD</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("ANC_RSKJVDREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("ANC_RSKJVDREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1138,7 +1138,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_BREASTFEED") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Breast feeding</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("DT_BREASTFEEDREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("DT_BREASTFEEDREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1146,7 +1146,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_NUTRITION") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Nutrition</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_NUTRITIONREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_NUTRITIONREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1154,7 +1154,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_DIET") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Diet</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("DT_DIETREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("DT_DIETREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1162,7 +1162,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_BREASTCARE") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Breast care</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_BREASTCAREREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_BREASTCAREREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1171,7 +1171,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_FMCOUNTS") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>FM Counts</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("DT_FMCOUNTSREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("DT_FMCOUNTSREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1180,7 +1180,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_PAINRELIEF") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Pain relief</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_PAINRELIEFREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_PAINRELIEFREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1189,7 +1189,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_DELIVERYTYPE") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Delivery type</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'> :" & drForValues("DT_DELIVERYTYPEREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(drForValues("DT_DELIVERYTYPEREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1198,7 +1198,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_LABOURSUPP") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Labour support</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_LABOURSUPPREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_LABOURSUPPREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1207,15 +1207,15 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_EARLYDISCHARGE") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Early discharge</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_EARLYDISCHARGEREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_EARLYDISCHARGEREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
-                    If (IsDBNull(drForValues("DT_CIRCUMREM")) = False) Then
-                        If (drForValues("DT_CIRCUMREM") = "Y") Then
+                    If (IsDBNull(drForValues("DT_CIRCUM")) = False) Then
+                        If (drForValues("DT_CIRCUM") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Circumcision</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("DT_CIRCUMREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("DT_CIRCUMREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1224,7 +1224,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("DT_ROOM") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Room -in</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>: " & drForValues("DT_ROOMREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(drForValues("DT_ROOMREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
@@ -1233,7 +1233,7 @@ Partial Public Class EMR_PrintPreview
                         If (drForValues("ANC_DTOTHER") = "Y") Then
                             sStringBuilder.AppendLine("<tr>")
                             sStringBuilder.AppendLine("<td>Others</td>")
-                            sStringBuilder.AppendLine("<td colspan='3'>:" & drForValues("ANC_DTOTHERSREM") & "</td>")
+                            sStringBuilder.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(drForValues("ANC_DTOTHERSREM").ToString()) & "</td>")
                             sStringBuilder.AppendLine("</tr>")
                         End If
                     End If
