@@ -120,6 +120,8 @@ Partial Class EMR_PrintPreview
             If Not IsNothing(Request("SrSlno")) AndAlso Request("SrSlno").Length > 0 Then
 
                 recPatient = oSR.GetSurgeryDiagnosis(Request("SrSlno"), Request("srCode"))
+            Else
+                recPatient = oSR.GetSurgeryDiagnosis("", "")
             End If
             If recPatient.Rows.Count > 0 Then
                 stbDiagnosis.AppendLine(" <table class='TableData' style='width:100%;border-top: 1px solid black;    margin-left: -3px;'>")
@@ -225,7 +227,7 @@ Partial Class EMR_PrintPreview
                 stbResult = "<table width='100%' border='0' rules='all' cellpadding='0' cellspacing='0' style='margin-top:8px;margin-left:0px;margin-left: -3px;    border-top: 1px solid black;'> "
                 stbResult = stbResult & "<tr><td style='text-align:left;height: 70px;vertical-align: top;    padding-top: 5px;'>Procedure to be performed:(Please include site of surgery e.g. left or right arm/leg)"
                 stbResult = stbResult & "<br />"
-                stbResult = stbResult & recDesk.Rows(0)("SurgDesc")
+                stbResult = stbResult & Server.HtmlEncode(recDesk.Rows(0)("SurgDesc").ToString())
                 stbResult = stbResult & "</td>"
                 stbResult = stbResult & "</tr>"
                 stbResult = stbResult & "</table>"
@@ -286,7 +288,7 @@ Partial Class EMR_PrintPreview
                 stbResult = "<table width='100%' border='0' rules='all' cellpadding='0' cellspacing='0' style='margin-top:8px;margin-left:0px;margin-left: -3px;    border-top: 1px solid black;' > "
                 stbResult = stbResult & "<tr>"
                 stbResult = stbResult & "<td style='text-align:left;height: 70px;vertical-align: top;    padding-top: 5px;'>" & "<b>" & "Anesthesia Required:" & "</b>"
-                stbResult = stbResult & recDesk.Rows(0)("AncDesc")
+                stbResult = stbResult & Server.HtmlEncode(recDesk.Rows(0)("AncDesc").ToString())
                 stbResult = stbResult & "</td>"
                 stbResult = stbResult & "</tr>"
                 stbResult = stbResult & "</table>"
@@ -305,7 +307,7 @@ Partial Class EMR_PrintPreview
                 stbResult = stbResult & "</tr>"
                 stbResult = stbResult & "<tr>"
                 stbResult = stbResult & "<td>"
-                stbResult = stbResult & recDesk.Rows(0)("SRC_REMARKS")
+                stbResult = stbResult & Server.HtmlEncode(recDesk.Rows(0)("SRC_REMARKS").ToString())
                 stbResult = stbResult & "</td>"
                 stbResult = stbResult & "</tr>"
                 stbResult = stbResult & "</table>"
@@ -435,7 +437,7 @@ Partial Class EMR_PrintPreview
                         If dr("PFILEID") = Val(value) Then
                             sb.AppendLine(" <div id='imgFile' style='float:left;page-break-inside:avoid;margin-left:10px;width:" & imageListWidth & ";text-align:center;border: none;' >")
                             sb.AppendLine(" <input  style='margin-left:10px;' type='image' src='" & System.Web.HttpUtility.HtmlAttributeEncode(objHosSett.WebImagePath & "/" & strFolderPath & "/" & dr("FTPFILENAME")) & "' id='' />")
-                            sb.AppendLine("<div style='text-align:center;white-space: normal;'><br /><b>" & dr("DESCRIPTION") & " <b />")
+                            sb.AppendLine("<div style='text-align:center;white-space: normal;'><br /><b>" & Server.HtmlEncode(dr("DESCRIPTION").ToString()) & " <b />")
                             If Not IsDBNull(dr("DOCDATE")) Then
                                 sb.AppendLine("<br /><b>Document Date:" & objGen.GetDateString(CDate(dr("DOCDATE")), "dd/MM/yyyy") & "<b />")
                             End If

@@ -51,6 +51,9 @@ Public Class Issue4Tests
         html = client.GetText("Page=DSPATIENTFILE&PT_NO=TP2&DoCode=TD2&dsslno=4999&imgCode=4105")
         Assert.That(html, Does.Contain("Kenji Sato"))
         Assert.That(html, Does.Not.Contain("DivFileList"))
+
+        html = client.GetText("Page=DSPATIENTFILE&PT_NO=TP1&DoCode=TD1&dsslno=968001&imgCode=968001")
+        Assert.That(html, Does.Contain("X-ray &lt; 1 week &amp; CT"))
     End Sub
 
     <Test>

@@ -120,6 +120,9 @@ Public Class Issue6Tests
         html = client.GetText("Page=SURGERYREQUESTDETAILS&PT_NO=TP2&DoCode=TD2&SrSlno=6999")
         Assert.That(html, Does.Contain("Kenji Sato"))
         Assert.That(html, Does.Not.Contain("Procedure to be performed"))
+
+        html = client.GetText("Page=SURGERYREQUESTDETAILS&PT_NO=TP1&DoCode=TD1&SrSlno=968001")
+        Assert.That(html, Does.Contain("Suture &lt; 3-0 &amp; dressing"))
     End Sub
 
     <Test>
