@@ -124,7 +124,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_ADMISSIONREASON")) Then
-                    strHtml = strHtml.Replace("[ReasonOfAdmission]", valDischargeSummary.Rows(0)("ODC_ADMISSIONREASON"))
+                    strHtml = strHtml.Replace("[ReasonOfAdmission]", Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_ADMISSIONREASON").ToString()))
                 Else
                     strHtml = strHtml.Replace("[ReasonOfAdmission]", "")
                     strHtml = strHtml.Replace("[tradmname]", "display:none;")
@@ -132,7 +132,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_COMORBID")) Then
-                    strHtml = strHtml.Replace("[CoMorbid]", valDischargeSummary.Rows(0)("ODC_COMORBID"))
+                    strHtml = strHtml.Replace("[CoMorbid]", Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_COMORBID").ToString()))
                 Else
                     strHtml = strHtml.Replace("[CoMorbid]", "")
                     strHtml = strHtml.Replace("[trcomorbid]", "display:none;")
@@ -140,7 +140,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_FINDINGS")) Then
-                    strHtml = strHtml.Replace("[SignificantFindings]", valDischargeSummary.Rows(0)("ODC_FINDINGS"))
+                    strHtml = strHtml.Replace("[SignificantFindings]", Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_FINDINGS").ToString()))
                 Else
                     strHtml = strHtml.Replace("[SignificantFindings]", "")
                     strHtml = strHtml.Replace("[trsignificant]", "display:none;")
@@ -148,7 +148,7 @@ Partial Class EMR_PrintPreview
                 End If
 
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_DISCHARGECONDITION")) Then
-                    strHtml = strHtml.Replace("[ConditiononDischarge]", valDischargeSummary.Rows(0)("ODC_DISCHARGECONDITION"))
+                    strHtml = strHtml.Replace("[ConditiononDischarge]", Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_DISCHARGECONDITION").ToString()))
                 Else
                     strHtml = strHtml.Replace("[ConditiononDischarge]", "")
 
@@ -158,7 +158,7 @@ Partial Class EMR_PrintPreview
 
 
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_OTHERINSTRUCTION")) Then
-                    strHtml = strHtml.Replace("[otherInstructions]", valDischargeSummary.Rows(0)("ODC_OTHERINSTRUCTION"))
+                    strHtml = strHtml.Replace("[otherInstructions]", Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_OTHERINSTRUCTION").ToString()))
                 Else
                     strHtml = strHtml.Replace("[otherInstructions]", "")
                     strHtml = strHtml.Replace("[trotherInstructions]", "display:none;")
@@ -213,7 +213,7 @@ Partial Class EMR_PrintPreview
                 End If
                 strHtml = strHtml.Replace("[ModeOfTrans]", referban)
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_Transportationothdesc")) Then
-                    strHtml = strHtml.Replace("[others]", "&nbsp; : &nbsp;" & valDischargeSummary.Rows(0)("ODC_Transportationothdesc"))
+                    strHtml = strHtml.Replace("[others]", "&nbsp; : &nbsp;" & Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_Transportationothdesc").ToString()))
                 Else
                     strHtml = strHtml.Replace("[others]", "")
                 End If
@@ -567,6 +567,7 @@ Partial Class EMR_PrintPreview
                     strHtml = strHtml.Replace("[Hospital]", "")
                 End If
                 strHtml = strHtml.Replace("[Arrivaldate]", "")
+                strHtml = strHtml.Replace("[DateOfAdmission]", "")
                 strHtml = strHtml.Replace("[Discahrgedate]", "")
                 strHtml = strHtml.Replace("[ReasonOfAdmission]", "")
                 strHtml = strHtml.Replace("[CoMorbid]", "")
@@ -576,6 +577,7 @@ Partial Class EMR_PrintPreview
                 strHtml = strHtml.Replace("[procedureandTreatmentName]", "")
                 strHtml = strHtml.Replace("[procedureandTreatment]", "")
                 strHtml = strHtml.Replace("[ConditiononDischarge]", "")
+                strHtml = strHtml.Replace("[otherInstructions]", "")
                 strHtml = strHtml.Replace("[followup]", "")
                 strHtml = strHtml.Replace("[InsOnMed]", "")
                 strHtml = strHtml.Replace("[InsOnDiet]", "")

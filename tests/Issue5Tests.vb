@@ -227,6 +227,9 @@ Public Class Issue5Tests
         html = client.GetText("Page=EMR_ERDISCHARGESUMMARY&PT_NO=TP2&VisitNo=5NOVISIT&DoCode=TD2&visitdate=20/11/2026")
         Assert.That(html, Does.Contain("Kenji Sato"))
         Assert.That(html, Does.Contain("<tr style=""display:none;""><td class=""DisHead"">Reason for admission</td></tr>"))
+
+        html = client.GetText("Page=EMR_ERDISCHARGESUMMARY&PT_NO=TP1&VisitNo=16DV1&DoCode=TD1&visitdate=03/12/2026")
+        Assert.That(html, Does.Contain("BP &lt; 140 &amp; stable"))
     End Sub
 
     <Test>
