@@ -115,6 +115,7 @@ Partial Class EMR_PrintPreview
                     ReadData = ReadData.Replace("[Ward]", IIf(IsDBNull(DtAdmisnHis.Rows(0)("nsc_desc")), "", DtAdmisnHis.Rows(0)("nsc_desc")))
                     ReadData = ReadData.Replace("[Bed]", IIf(IsDBNull(DtAdmisnHis.Rows(0)("BDC_NO")), "", DtAdmisnHis.Rows(0)("BDC_NO")))
                 Else
+                    ReadData = ReadData.Replace("[IPNO]", "")
                     ReadData = ReadData.Replace("[Ward]", "")
                     ReadData = ReadData.Replace("[Bed]", "")
                 End If
@@ -270,6 +271,7 @@ Partial Class EMR_PrintPreview
                     ReadData = ReadData.Replace("[Ward]", IIf(IsDBNull(DtAdmisnHis.Rows(0)("nsc_desc")), "", DtAdmisnHis.Rows(0)("nsc_desc")))
                     ReadData = ReadData.Replace("[Bed]", IIf(IsDBNull(DtAdmisnHis.Rows(0)("BDC_NO")), "", DtAdmisnHis.Rows(0)("BDC_NO")))
                 Else
+                    ReadData = ReadData.Replace("[IPNO]", "")
                     ReadData = ReadData.Replace("[Ward]", "")
                     ReadData = ReadData.Replace("[Bed]", "")
                 End If

@@ -110,6 +110,7 @@ Partial Public Class EMR_PrintPreview
                     strEMR = strEMR.Replace("[Ward]", IIf(IsDBNull(dtWard.Rows(0).Item("nsc_desc")), "", dtWard.Rows(0).Item("nsc_desc")))
                     strEMR = strEMR.Replace("[Bed]", IIf(IsDBNull(dtWard.Rows(0).Item("BDC_NO")), "", dtWard.Rows(0).Item("BDC_NO")))
                 Else
+                    strEMR = strEMR.Replace("[IPNO]", "")
                     strEMR = strEMR.Replace("[Ward]", "")
                     strEMR = strEMR.Replace("[Bed]", "")
                 End If
@@ -258,6 +259,7 @@ Partial Public Class EMR_PrintPreview
                     strEMR = strEMR.Replace("[Ward]", IIf(IsDBNull(dtWard.Rows(0).Item("nsc_desc")), "", dtWard.Rows(0).Item("nsc_desc")))
                     strEMR = strEMR.Replace("[Bed]", IIf(IsDBNull(dtWard.Rows(0).Item("BDC_NO")), "", dtWard.Rows(0).Item("BDC_NO")))
                 Else
+                    strEMR = strEMR.Replace("[IPNO]", "")
                     strEMR = strEMR.Replace("[Ward]", "")
                     strEMR = strEMR.Replace("[Bed]", "")
                 End If
