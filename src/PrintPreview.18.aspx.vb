@@ -76,7 +76,7 @@ Partial Public Class EMR_PrintPreview
             DrSettingsDto = clsSettingBLL.GetDoctorSettings(Request("DoCode"))
 
             oCriteria.Add("DoCode", "=", Request("DoCode"), "")
-            objdoctor = clsdoctorBLL.Retrieve(oCriteria).ElementAtOrDefault(0)
+            objdoctor = If(clsdoctorBLL.Retrieve(oCriteria).ElementAtOrDefault(0), New DoctorDto)
             strTemplate = strTemplate.Replace("[DoctorName]", Server.HtmlEncode(objdoctor.DocName.ToString()))
             strTemplate = strTemplate.Replace("[DocQualification]", Server.HtmlEncode(objdoctor.DocQualification.ToString()))
             strTemplate = strTemplate.Replace("[Speciality]", Server.HtmlEncode(objdoctor.Speciality.ToString()))
