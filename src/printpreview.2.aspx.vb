@@ -150,7 +150,7 @@ Partial Public Class EMR_PrintPreview
                 strScreenHTML.AppendLine("   <td><b>Other Advices</b></td>")
                 strScreenHTML.AppendLine("   </tr>")
                 strScreenHTML.AppendLine("    <tr>")
-                strScreenHTML.AppendLine("   <td style='white-space:Normal;word-break: break-word;'>" & OpConsult.OtherPrescriptionAdvices.ToString.Replace(Chr(13) & Chr(10), "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</td>")
+                strScreenHTML.AppendLine("   <td style='white-space:Normal;word-break: break-word;'>" & HttpUtility.HtmlEncode(OpConsult.OtherPrescriptionAdvices.ToString).Replace(Chr(13) & Chr(10), "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</td>")
                 strScreenHTML.AppendLine("   </tr>")
                 strScreenHTML.AppendLine("</table>")
             End If
@@ -300,7 +300,7 @@ Partial Public Class EMR_PrintPreview
                                         strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & row("Period").ToString() & " " & row("PeriodTypeDesc").ToString() & "</td>")
 
                                     Case "Remarks"
-                                        strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & row("Remarks").ToString() & "</td>")
+                                        strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & HttpUtility.HtmlEncode(row("Remarks").ToString()) & "</td>")
 
                                     Case "TotalQty"
                                         strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & row("Total_Qty").ToString() & "</td>")
@@ -506,7 +506,7 @@ Partial Public Class EMR_PrintPreview
                         strScreenHTML.AppendLine("<td class='TableData EMRPrescPeriod'>" & strpdf & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
                         If Not IsDBNull(row("Remarks")) Then
 
-                            strScreenHTML.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'>" & StrConv(row("Remarks"), VbStrConv.ProperCase) & "</td>")
+                            strScreenHTML.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'>" & HttpUtility.HtmlEncode(StrConv(row("Remarks"), VbStrConv.ProperCase)) & "</td>")
                         Else
                             strScreenHTML.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'></td>")
                         End If
@@ -562,7 +562,7 @@ Partial Public Class EMR_PrintPreview
 
                             strScreenHTML.AppendLine("<td style='white-space: normal;word-break: break-word;'> ")
                         End If
-                        strScreenHTML.AppendLine("<b>" & row("ICD_CODE") & "</b> - " & row("ICD_DESC") & "</td></tr>")
+                        strScreenHTML.AppendLine("<b>" & HttpUtility.HtmlEncode(row("ICD_CODE").ToString()) & "</b> - " & HttpUtility.HtmlEncode(row("ICD_DESC").ToString()) & "</td></tr>")
 
                     Next
 
@@ -576,7 +576,7 @@ Partial Public Class EMR_PrintPreview
                             strScreenHTML.AppendLine("   <td class='EMRPrescDiagnosis' colspan='2' style='color: #000; background-color: #DDDDDD; height: 25px; margin-bottom: 5px;font-weight: bold;' >Other Diagnosis </td>")
                             strScreenHTML.AppendLine("</tr>")
                             strScreenHTML.AppendLine("<tr>")
-                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;' colspan='2' >" & OpConsult.OtherDiagnosis.ToString.Replace(Chr(10), "<br/>") & "</td>")
+                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;' colspan='2' >" & HttpUtility.HtmlEncode(OpConsult.OtherDiagnosis.ToString).Replace(Chr(10), "<br/>") & "</td>")
                             strScreenHTML.AppendLine("</tr>")
                         Else
                             strScreenHTML.AppendLine("<tr>")
@@ -584,7 +584,7 @@ Partial Public Class EMR_PrintPreview
                             strScreenHTML.AppendLine("</tr>")
                             strScreenHTML.AppendLine("<tr>")
                             strScreenHTML.AppendLine("   <td style='width:130px;'>Other Diagnosis </td>")
-                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;'  >" & OpConsult.OtherDiagnosis.ToString.Replace(Chr(10), "<br/>") & "</td>")
+                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;'  >" & HttpUtility.HtmlEncode(OpConsult.OtherDiagnosis.ToString).Replace(Chr(10), "<br/>") & "</td>")
                             strScreenHTML.AppendLine("</tr>")
                         End If
 
@@ -640,7 +640,7 @@ Partial Public Class EMR_PrintPreview
             End If
             For Each row As Data.DataRow In dtScreen1.Rows
                 strScreenHTML.AppendLine("    <tr>")
-                strScreenHTML.AppendLine("   <td style='white-space: pre-wrap;'>" & intItms & ". " & StrConv(row("ALGYTYPE") & " (" & row("OtherAllergy") & ") ", VbStrConv.ProperCase) & "</td>")
+                strScreenHTML.AppendLine("   <td style='white-space: pre-wrap;'>" & intItms & ". " & HttpUtility.HtmlEncode(StrConv(row("ALGYTYPE") & " (" & row("OtherAllergy") & ") ", VbStrConv.ProperCase)) & "</td>")
                 strScreenHTML.AppendLine("   </tr>")
                 intItms = intItms + 1
             Next
@@ -651,7 +651,7 @@ Partial Public Class EMR_PrintPreview
 
 
             If OpConsult.SignAuthorized = "Y" Then
-                strScreenText = strScreenText.Replace("[SignDoCode]", Request("DoCode"))
+                strScreenText = strScreenText.Replace("[SignDoCode]", HttpUtility.HtmlEncode(Request("DoCode")))
                 Dim sigdoc As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
                 Dim dt As New Data.DataTable
                 Dim bytSig() As Byte

@@ -66,6 +66,14 @@ Public Class Issue3Tests
         html = client.GetText("Page=PRESCRIPTIONDET&PT_NO=TP2&OpnKey=3104&DoCode=TD2")
         Assert.That(html, Does.Contain("No medicines needed."))
         Assert.That(html, Does.Not.Contain("tblOppresc"))
+
+        ' Free text and the signing doctor's code holding '<' or '&' print as written.
+        html = client.GetText("Page=PRESCRIPTIONDET&PT_NO=TP1&OpnKey=966001&DoCode=16BO%26G&ShowDiag=Y")
+        Assert.That(html, Does.Contain("BP &lt; 140 &amp; stable"))
+        Assert.That(html, Does.Contain(">Hold if BP &lt; 100<"))
+        Assert.That(html, Does.Contain("Hypertensive CKD &lt; stage 5"))
+        Assert.That(html, Does.Contain("Hypertension &amp; CKD"))
+        Assert.That(html, Does.Contain("data-docode=""16BO&amp;G"""))
     End Sub
 
     <Test>
