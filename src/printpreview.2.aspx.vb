@@ -502,6 +502,8 @@ Partial Public Class EMR_PrintPreview
                             Else
                                 strpdf = ""
                             End If
+                        Else
+                            strpdf = ""
                         End If
                         strScreenHTML.AppendLine("<td class='TableData EMRPrescPeriod'>" & strpdf & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
                         If Not IsDBNull(row("Remarks")) Then
@@ -517,7 +519,8 @@ Partial Public Class EMR_PrintPreview
                             Else
                                 strstatus = ""
                             End If
-
+                        Else
+                            strstatus = ""
                         End If
                         strScreenHTML.AppendLine("<td class='TableData EMRPrescQty' style='text-align:right;' >" & strstatus & "</td>")
                         strScreenHTML.AppendLine("</tr>")
