@@ -99,7 +99,7 @@ Partial Public Class EMR_PrintPreview
                         If row.Item("PFILEID") = Val(PFILEID) Then
                             Details.AppendLine(" <div id='imgFile' style='float:left;page-break-inside:avoid;margin-left:10px;width:" & imgWidth & ";text-align:center;border: none;' >")
                             Details.AppendLine(" <input  style='margin-left:10px;max-width:595px;max-height:542px;' type='image' src='" & HospitalSettingsDto.WebImagePath & "/" & PatLogicalFolderName & "/" & row.Item("FTPFILENAME") & "' id='' />")
-                            Details.AppendLine("<div style='text-align:center;white-space: normal;'><br /><b>" & row.Item("DESCRIPTION") & " <b />")
+                            Details.AppendLine("<div style='text-align:center;white-space: normal;'><br /><b>" & HttpUtility.HtmlEncode(row.Item("DESCRIPTION").ToString()) & " <b />")
 
                             If Not IsDBNull(row.Item("DOCDATE")) Then
                                 Details.AppendLine("<br /><b>Document Date:" & gen.GetDateString(row.Item("DOCDATE"), "dd/MM/yyyy") & "<b />")
@@ -123,10 +123,10 @@ Partial Public Class EMR_PrintPreview
             For Each drRow As DataRow In objLabrad.Rows
                 If Not IsDBNull(drRow("DESCRIPTION")) Then
                     If drRow("DESCRIPTION").ToString().ToUpper().Trim = "Treatment Plan".ToUpper().Trim Then
-                        TreatmentPlan = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Treatment Plan </div><br /><div style='color:#090808'>" & drRow("REMARKS") & "</div></div>"
+                        TreatmentPlan = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Treatment Plan </div><br /><div style='color:#090808'>" & HttpUtility.HtmlEncode(drRow("REMARKS").ToString()) & "</div></div>"
                     End If
                     If drRow("DESCRIPTION").ToString().ToUpper().Trim = "Doctor Recommendation".ToUpper().Trim Then
-                        DoctorRecom = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Doctor Recommendation </div>" & drRow("REMARKS") & "</div>"
+                        DoctorRecom = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Doctor Recommendation </div>" & HttpUtility.HtmlEncode(drRow("REMARKS").ToString()) & "</div>"
                     End If
                 End If
             Next

@@ -38,8 +38,8 @@ Partial Public Class EMR_PrintPreview
         End If
 
         For Each row As DataRow In lstOpConsult.Rows
-            sb.AppendLine("<tr><td>" & row("DESCRIPTION") & " " & IIf(Val(row("Period")) > 0, "(" & row("Period") & " " & GetPeriodType(row("PERIODTYPE")) & ")", "") & "</td>")
-            sb.AppendLine("<td>" & row("REMARKS") & "</td></tr>")
+            sb.AppendLine("<tr><td>" & HttpUtility.HtmlEncode(row("DESCRIPTION").ToString()) & " " & IIf(Val(row("Period")) > 0, "(" & row("Period") & " " & GetPeriodType(row("PERIODTYPE")) & ")", "") & "</td>")
+            sb.AppendLine("<td>" & HttpUtility.HtmlEncode(row("REMARKS").ToString()) & "</td></tr>")
         Next
 
         lstOpConsult = objEmrItemBLL.LoadCompExam(Val(sOpnKey), "2", "", "", "", "", 0)
@@ -51,13 +51,13 @@ Partial Public Class EMR_PrintPreview
         If lstOpConsult.Rows.Count > 0 Then
 
             For Each row As DataRow In lstOpConsult.Rows
-                sb.AppendLine("<tr><td  align='left'>" & row("DESCRIPTION") & "</td>")
-                sb.AppendLine("<td align='left' >" & row("REMARKS") & "</td></tr>")
+                sb.AppendLine("<tr><td  align='left'>" & HttpUtility.HtmlEncode(row("DESCRIPTION").ToString()) & "</td>")
+                sb.AppendLine("<td align='left' >" & HttpUtility.HtmlEncode(row("REMARKS").ToString()) & "</td></tr>")
             Next
 
         ElseIf objOpcDto.HistoryOfComplaints.Length > 0 Then
 
-            sb.AppendLine("<tr><td colspan='2' align='left' >" & objOpcDto.HistoryOfComplaints & "</td></tr>")
+            sb.AppendLine("<tr><td colspan='2' align='left' >" & HttpUtility.HtmlEncode(objOpcDto.HistoryOfComplaints) & "</td></tr>")
 
         End If
 
@@ -98,7 +98,7 @@ Partial Public Class EMR_PrintPreview
                 sb.AppendLine("   <td>&nbsp;</td>")
             End If
 
-            sb.AppendLine("<td><b>" & row("ICD_CODE") & "</b> - " & row("ICD_DESC") & "</td></tr>")
+            sb.AppendLine("<td><b>" & HttpUtility.HtmlEncode(row("ICD_CODE").ToString()) & "</b> - " & HttpUtility.HtmlEncode(row("ICD_DESC").ToString()) & "</td></tr>")
 
         Next
 

@@ -33,6 +33,13 @@ Public Class Issue4Tests
         html = client.GetText("Page=PATIENTFILE&PT_NO=TP1&VisitNo=4T9&DoCode=TD1&physlno=4101&imgCode=4101")
         Assert.That(html, Does.Contain("Old CT head"))
         Assert.That(html, Does.Not.Contain("Tension-type headache"))
+
+        ' Complaints, plan, diagnosis and file descriptions holding '<' or '&' print as written.
+        html = client.GetText("Page=PATIENTFILE&PT_NO=TP1&VisitNo=16BV2&DoCode=TD1&physlno=4101&imgCode=966001")
+        For Each expected In {"Chest pain &amp; breathlessness (2 Days)", ">Lasts &lt; 5 minutes<", "Worse on stairs &amp; at night",
+                              ">Salt &lt; 5 g &amp; rest<", "Angina &amp; dyspnoea", "ECG &amp; echo report"}
+            Assert.That(html, Does.Contain(expected))
+        Next
     End Sub
 
     <Test>
