@@ -61,6 +61,7 @@ Partial Public Class EMR_PrintPreview
 
         End If
 
+        sb.AppendLine("</table>")
         LoadComplaints = sb.ToString()
 
     End Function
