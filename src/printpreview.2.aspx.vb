@@ -666,7 +666,7 @@ Partial Public Class EMR_PrintPreview
                     If IsValidImage(bytSig) Then
                         Dim ms As New System.IO.MemoryStream(bytSig)
                         Dim imgTemp As New System.Web.UI.HtmlControls.HtmlImage
-                        imgstr1 = "data:image//png;base64," & System.Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
+                        imgstr1 = "data:image/png;base64," & System.Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
                         imgTemp.Src = imgstr1
                         ImgStr.AppendLine("<img src='" & imgstr1 & "'  alt='' />")
                     End If

@@ -205,7 +205,7 @@ Partial Public Class EMR_PrintPreview
                             If IsValidImage(sSignature) Then
                                 Dim ms As New MemoryStream(sSignature)
                                 Dim htmlImg As New HtmlImage
-                                Dim str As String = "data:image//png;base64," & Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
+                                Dim str As String = "data:image/png;base64," & Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
                                 htmlImg.Src = str
                                 sbSig.AppendLine("<img src='" & str & "'  alt='' />")
                             End If

@@ -51,7 +51,7 @@ Public Class Issue3Tests
         ' No member ID on the insurance: its policy number stands in.
         Assert.That(html, Does.Contain("OM-999"))
         Assert.That(html, Does.Contain("Review On 19/03/2026 Token 3-T9"))
-        Assert.That(html, Does.Contain("data:image//png;base64,iVBORw0KGgo"))
+        Assert.That(html, Does.Contain("data:image/png;base64,iVBORw0KGgo"))
         Assert.That(html, Does.Contain("3ERX-1"))
 
         html = client.GetText("Page=PRESCRIPTIONDET&PT_NO=TP2&OpnKey=3102&DoCode=TD2&ShowDiag=Y")
@@ -120,7 +120,7 @@ Public Class Issue3Tests
         Assert.That(html, Does.Contain("Sick Leave Certificate"))
         Assert.That(html, Does.Contain("needs rest from 05/03/2026"))
         Assert.That(html, Does.Contain("Reg No: TR-1"))
-        Assert.That(html, Does.Contain("data:image//png;base64,"))
+        Assert.That(html, Does.Contain("data:image/png;base64,"))
         html = client.GetText("Page=CERTIFICATEPRINT&PT_NO=TP2&CertID=3102&DoCode=TD2")
         Assert.That(html, Does.Contain("Fitness Certificate"))
         Assert.That(html, Does.Contain("Kenji Sato is fit to work"))
