@@ -716,7 +716,7 @@ Partial Public Class EMR_PrintPreview
                 If Request("PharmacyMailID") <> "" Then
                     Dim litvarbinfo1 = New System.IO.MemoryStream(Pdfbytes)
 
-                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, litvarbinfo1, strFileName) Then
+                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, litvarbinfo1, strFileName) AndAlso ChkBudj <> "PRESCEMAILERROR" Then
                         ChkBudj = "PRESCEMAILSENT"
                     Else
                         ChkBudj = "PRESCEMAILERROR"

@@ -564,7 +564,7 @@ Partial Class EMR_PrintPreview
                 If Request("LabMailID") <> "" Then
                     Dim FileInfo1 = New MemoryStream(ReportBytes11)
 
-                    If objGenFun.SendAttachedMail(Request("LabMailID"), "Investigation_Patient ID  : " + Request("pt_no") + "_" + strDoVisit, htmlcode.ToString(), "", "", True, FileInfo1, pdfname) Then
+                    If objGenFun.SendAttachedMail(Request("LabMailID"), "Investigation_Patient ID  : " + Request("pt_no") + "_" + strDoVisit, htmlcode.ToString(), "", "", True, FileInfo1, pdfname) AndAlso strMailReturn <> "INVGSTEMAILERROR" Then
                         strMailReturn = "INVGSTEMAILSENT"
                     Else
                         strMailReturn = "INVGSTEMAILERROR"
