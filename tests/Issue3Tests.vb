@@ -51,7 +51,7 @@ Public Class Issue3Tests
         ' No member ID on the insurance: its policy number stands in.
         Assert.That(html, Does.Contain("OM-999"))
         Assert.That(html, Does.Contain("Review On 19/03/2026 Token 3-T9"))
-        Assert.That(html, Does.Contain("data:image//png;base64,iVBORw0KGgo"))
+        Assert.That(html, Does.Contain("data:image/png;base64,iVBORw0KGgo"))
         Assert.That(html, Does.Contain("3ERX-1"))
 
         html = client.GetText("Page=PRESCRIPTIONDET&PT_NO=TP2&OpnKey=3102&DoCode=TD2&ShowDiag=Y")
@@ -66,6 +66,14 @@ Public Class Issue3Tests
         html = client.GetText("Page=PRESCRIPTIONDET&PT_NO=TP2&OpnKey=3104&DoCode=TD2")
         Assert.That(html, Does.Contain("No medicines needed."))
         Assert.That(html, Does.Not.Contain("tblOppresc"))
+
+        ' Free text and the signing doctor's code holding '<' or '&' print as written.
+        html = client.GetText("Page=PRESCRIPTIONDET&PT_NO=TP1&OpnKey=966001&DoCode=16BO%26G&ShowDiag=Y")
+        Assert.That(html, Does.Contain("BP &lt; 140 &amp; stable"))
+        Assert.That(html, Does.Contain(">Hold if BP &lt; 100<"))
+        Assert.That(html, Does.Contain("Hypertensive CKD &lt; stage 5"))
+        Assert.That(html, Does.Contain("Hypertension &amp; CKD"))
+        Assert.That(html, Does.Contain("data-docode=""16BO&amp;G"""))
     End Sub
 
     <Test>
@@ -112,7 +120,7 @@ Public Class Issue3Tests
         Assert.That(html, Does.Contain("Sick Leave Certificate"))
         Assert.That(html, Does.Contain("needs rest from 05/03/2026"))
         Assert.That(html, Does.Contain("Reg No: TR-1"))
-        Assert.That(html, Does.Contain("data:image//png;base64,"))
+        Assert.That(html, Does.Contain("data:image/png;base64,"))
         html = client.GetText("Page=CERTIFICATEPRINT&PT_NO=TP2&CertID=3102&DoCode=TD2")
         Assert.That(html, Does.Contain("Fitness Certificate"))
         Assert.That(html, Does.Contain("Kenji Sato is fit to work"))
