@@ -51,18 +51,18 @@ Partial Public Class EMR_PrintPreview
             dtPatient = objPatientBll.GetPatientById(Request("PT_NO"), "", "", "", "")
             If dtPatient.Rows.Count > 0 Then
                 SourceHtml = SourceHtml.Replace("[PatientID]", dtPatient.Rows(0)("PT_NO"))
-                SourceHtml = SourceHtml.Replace("[PatientName]", StrConv(dtPatient.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase))
+                SourceHtml = SourceHtml.Replace("[PatientName]", Server.HtmlEncode(StrConv(dtPatient.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)))
 
                 If Not IsDBNull(dtPatient.Rows(0)("PTC_LOADD1")) And Not IsDBNull(dtPatient.Rows(0)("PTC_LOADD2")) Then
-                    SourceHtml = SourceHtml.Replace("[Address1]", dtPatient.Rows(0)("PTC_LOADD1").ToString + "," + dtPatient.Rows(0)("PTC_LOADD2").ToString)
+                    SourceHtml = SourceHtml.Replace("[Address1]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_LOADD1").ToString + "," + dtPatient.Rows(0)("PTC_LOADD2").ToString))
                 Else
-                    SourceHtml = SourceHtml.Replace("[Address1]", dtPatient.Rows(0)("PTC_LOADD1").ToString + dtPatient.Rows(0)("PTC_LOADD2").ToString)
+                    SourceHtml = SourceHtml.Replace("[Address1]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_LOADD1").ToString + dtPatient.Rows(0)("PTC_LOADD2").ToString))
                 End If
                 If Not IsDBNull(dtPatient.Rows(0)("PTC_LOADD3")) And Not IsDBNull(dtPatient.Rows(0)("PTC_LOADD4")) Then
 
-                    SourceHtml = SourceHtml.Replace("[Address2]", dtPatient.Rows(0)("PTC_LOADD3").ToString + "," + dtPatient.Rows(0)("PTC_LOADD4").ToString)
+                    SourceHtml = SourceHtml.Replace("[Address2]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_LOADD3").ToString + "," + dtPatient.Rows(0)("PTC_LOADD4").ToString))
                 Else
-                    SourceHtml = SourceHtml.Replace("[Address2]", dtPatient.Rows(0)("PTC_LOADD3").ToString + dtPatient.Rows(0)("PTC_LOADD4").ToString)
+                    SourceHtml = SourceHtml.Replace("[Address2]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_LOADD3").ToString + dtPatient.Rows(0)("PTC_LOADD4").ToString))
 
                 End If
 
@@ -311,7 +311,7 @@ Partial Public Class EMR_PrintPreview
             sb.Clear()
             dtdata = objPhysioSch.Physiotherapy(Request("PhysioCode"))
             If dtdata IsNot Nothing AndAlso dtdata.Rows.Count > 0 Then
-                sb.AppendLine(dtdata.Rows(0)("TREATMENT").ToString())
+                sb.AppendLine(Server.HtmlEncode(dtdata.Rows(0)("TREATMENT").ToString()))
                 SourceHtml = SourceHtml.Replace("[Treatment]", sb.ToString())
             Else
                 SourceHtml = SourceHtml.Replace("[Treatment]", String.Empty)
