@@ -142,6 +142,8 @@ Partial Class EMR_PrintPreview
 
                             strDetails.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: top; padding: 5px;'>" & HttpUtility.HtmlEncode(dr("Procedure").ToString()) & "</td>")
 
+                        Else
+                            strDetails.AppendLine("<td class='TableData'></td>")
                         End If
                         If Not IsDBNull(dr("Machine")) Then
 
@@ -176,6 +178,8 @@ Partial Class EMR_PrintPreview
 
                             strDetails.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; white-space:pre-wrap;vertical-align: top; padding: 5px;'>" & HttpUtility.HtmlEncode(dr("Result").ToString()) & "</td>")
 
+                        Else
+                            strDetails.AppendLine("<td class='TableData'></td>")
                         End If
 
                         If Not IsDBNull(dr("Advice")) Then
@@ -203,6 +207,8 @@ Partial Class EMR_PrintPreview
 
                             strDetails.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; vertical-align: top; padding: 5px;'>" & sb.ToString() & "</td>")
 
+                        Else
+                            strDetails.AppendLine("<td class='TableData'></td>")
                         End If
 
                         strDetails.AppendLine("</tr>")
@@ -487,6 +493,8 @@ Partial Class EMR_PrintPreview
                                     If Not IsDBNull(dr("Procedure")) Then
 
                                         strDetails.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify;width:20%; white-space:pre-wrap;vertical-align: top;'>" & HttpUtility.HtmlEncode(dr("Procedure").ToString()) & "</td>")
+                                    Else
+                                        strDetails.AppendLine("<td class='TableData' style='width:20%;'></td>")
                                     End If
 
                                     If Not IsDBNull(dr("Machine")) Then
@@ -519,6 +527,8 @@ Partial Class EMR_PrintPreview
                                     If Not IsDBNull(dr("Result")) Then
 
                                         strDetails.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify;width:20%; white-space:pre-wrap;vertical-align: top;'>" & HttpUtility.HtmlEncode(dr("Result").ToString()) & "</td>")
+                                    Else
+                                        strDetails.AppendLine("<td class='TableData' style='width:20%;'></td>")
                                     End If
 
                                     If Not IsDBNull(dr("Advice")) Then
@@ -545,6 +555,8 @@ Partial Class EMR_PrintPreview
 
                                         strDetails.AppendLine("<td class='TableData' style='font-weight: bold; color :#311515;text-align:justify; vertical-align: top;width:20%;'>" & sb.ToString() & "</td>")
 
+                                    Else
+                                        strDetails.AppendLine("<td class='TableData' style='width:20%;'></td>")
                                     End If
                                     strDetails.AppendLine("</tr>")
 
@@ -568,12 +580,22 @@ Partial Class EMR_PrintPreview
 
             strDetails.Clear()
             ' The previous-results view shows per-note dates and sessions inside [Details]. The
-            ' single-note date and session placeholders are blanked here.
+            ' single-note date and session placeholders are blanked here, and so are the details
+            ' and request fields when the days hold no note.
             html = html.Replace("[capResultDate]", String.Empty)
             html = html.Replace("[ResultDate]", String.Empty)
             html = html.Replace("[CapSession]", String.Empty)
             html = html.Replace("[Session]", String.Empty)
             html = html.Replace("[REFDOCTOR]", String.Empty)
+            html = html.Replace("[Details]", String.Empty)
+            html = html.Replace("[capStartDate]", String.Empty)
+            html = html.Replace("[StartDate]", String.Empty)
+            html = html.Replace("[capDuration]", String.Empty)
+            html = html.Replace("[Duration]", String.Empty)
+            html = html.Replace("[CAPREQDATE]", String.Empty)
+            html = html.Replace("[REQDATE]", String.Empty)
+            html = html.Replace("[CAPREQDOCTOR]", String.Empty)
+            html = html.Replace("[REQDOCTOR]", String.Empty)
             strDetails.Clear()
 
             Dim tmpRemarks As New StringBuilder
