@@ -244,6 +244,7 @@ Partial Class EMR_PrintPreview
                         sbPhysiotherapy.AppendLine("</tr>")
 
                         sbHeader = CDate(dtPhysiotherapyResult.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                        _intPreviousVal = If(IsDBNull(dtPhysiotherapyResult.Rows(i)("sessioncode")), 0, CInt(dtPhysiotherapyResult.Rows(i)("sessioncode")))
                         intPreviousVisits = 0
                     Next
                     If noNull = 1 Then
@@ -333,10 +334,8 @@ Partial Class EMR_PrintPreview
                         End If
                         sbPhysiotherapy.AppendLine("</tr>")
                         sbHeader = CDate(dtPhysiotherapyResult.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-                        ' CInt of a null sessioncode throws, which ends the whole preview in the
-                        ' Catch below. This layout therefore needs sessioncode on every result
-                        ' row.
-                        _intPreviousVal = CInt(dtPhysiotherapyResult.Rows(i)("sessioncode"))
+                        ' A null sessioncode counts as no session (0).
+                        _intPreviousVal = If(IsDBNull(dtPhysiotherapyResult.Rows(i)("sessioncode")), 0, CInt(dtPhysiotherapyResult.Rows(i)("sessioncode")))
                         intPreviousVisits = 0
                     Next
                     If noNull = 1 Then
