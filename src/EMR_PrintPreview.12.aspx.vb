@@ -197,14 +197,14 @@ Partial Class EMR_PrintPreview
                             ' is empty in that case.
                             If (Valid = True) Then
                                 sbPrescDetails.AppendLine("<td class='TableData'>" & strfrequency & "</td>")
-
-                                If (Not IsDBNull(dr2("UOM"))) Then
-                                    sbPrescDetails.AppendLine("<td class='TableData'>" & Server.HtmlEncode(StrConv(dr2("UOM"), vbProperCase)) & "</td>")
-                                Else
-                                    sbPrescDetails.AppendLine("<td class='TableData'></td>")
-                                End If
                             Else
                                 sbPrescDetails.AppendLine("<td class='TableData'>" & Dosage & "</td>")
+                            End If
+
+                            If (Not IsDBNull(dr2("UOM"))) Then
+                                sbPrescDetails.AppendLine("<td class='TableData'>" & Server.HtmlEncode(StrConv(dr2("UOM"), vbProperCase)) & "</td>")
+                            Else
+                                sbPrescDetails.AppendLine("<td class='TableData'></td>")
                             End If
 
                             ' For multi-frequency orders, the per-dose quantity lines fill the

@@ -226,11 +226,13 @@ Partial Public Class EMR_PrintPreview
                                 sbDisch.AppendLine("</tr>")
                             Else
                                 If cnt1 > 0 Then
-                                    If firstDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) = CDate(dtPresc.Rows(cnt1 - 1)("PrescDate")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) AndAlso dtPresc.Rows(cnt1 - 1)("PrescDate") <> dr3("PrescDate") Then
+                                    ' Rows come in date order, so the row before this one in the
+                                    ' table is the previous row of this date.
+                                    If firstDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) = CDate(dtPresc.Rows(dtPresc.Rows.IndexOf(dr3) - 1)("PrescDate")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) AndAlso dtPresc.Rows(dtPresc.Rows.IndexOf(dr3) - 1)("PrescDate") <> dr3("PrescDate") Then
                                         sbDisch.AppendLine("<tr>")
                                         sbDisch.AppendLine("<td class='TableData' style='font-weight: bold;color:rgb(196, 192, 101);'>" & secondDate.ToString("hh:mm:ss tt") & " </td>")
                                         sbDisch.AppendLine("</tr>")
-                                    ElseIf dtPresc.Rows(cnt1)("PrescDate") <> dr3("PrescDate") Then
+                                    ElseIf dtPresc.Rows(dtPresc.Rows.IndexOf(dr3))("PrescDate") <> dr3("PrescDate") Then
                                         sbDisch.AppendLine("<tr>")
                                         sbDisch.AppendLine("<td class='TableData' style='font-weight: bold;color:rgb(196, 192, 101);'>" & secondDate.ToString("hh:mm:ss tt") & " </td>")
                                         sbDisch.AppendLine("</tr>")
@@ -269,10 +271,10 @@ Partial Public Class EMR_PrintPreview
                                 Next
                                 If MultiDosage Then
                                     sbDisch.AppendLine("<td class='TableData'>" & strDosage & "</td>")
-                                    sbDisch.AppendLine("<td class='TableData'>" & HtmlText(dr3("UOM")) & "</td>")
                                 Else
                                     sbDisch.AppendLine("<td class='TableData'>" & HtmlText(IIf(IsDBNull(dr3("Dosage")), "", dr3("Dosage"))) & "</td>")
                                 End If
+                                sbDisch.AppendLine("<td class='TableData'>" & HtmlText(dr3("UOM")) & "</td>")
                                 sbDisch.AppendLine("<td class='TableData'>" & strFrequency & "</td>")
                             Else
                                 sbDisch.AppendLine("<td class='TableData'>" & HtmlText(IIf(IsDBNull(dr3("Dosage")), "", dr3("Dosage"))) & "</td>")

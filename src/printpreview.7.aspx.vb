@@ -195,13 +195,13 @@ Cont:
 
                             If dosevalue = True Then
                                 sb.AppendLine("<td class='TableData'>" & drdose & "</td>")
-                                If Not IsDBNull(dr("UOM")) Then
-                                    sb.AppendLine("<td class='TableData'>" & EncodeCell(StrConv(dr("UOM"), VbStrConv.ProperCase)) & "</td>")
-                                Else
-                                    sb.AppendLine("<td class='TableData'></td>")
-                                End If
                             Else
                                 sb.AppendLine("<td class='TableData'>" & dosage & "</td>")
+                            End If
+                            If Not IsDBNull(dr("UOM")) Then
+                                sb.AppendLine("<td class='TableData'>" & EncodeCell(StrConv(dr("UOM"), VbStrConv.ProperCase)) & "</td>")
+                            Else
+                                sb.AppendLine("<td class='TableData'></td>")
                             End If
 
                             ' The session lines take the place of the Frequency column.
