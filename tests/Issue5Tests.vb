@@ -162,6 +162,11 @@ Public Class Issue5Tests
 
         html = client.GetText("Page=DISCHARGEPRESCRIPTION&PT_NO=TP2&IPNo=5NOIP&DoCode=TD2")
         Assert.That(html, Does.Contain("Prescriptions not found"))
+
+        ' The second day's two medicines of 09:00 under one time; a zero dose of several: the single dose and its UOM.
+        html = client.GetText("Page=DISCHARGEPRESCRIPTION&PT_NO=16CP1&IPNo=16CIP1&DoCode=TD1")
+        Assert.That(Regex.Matches(html, "rgb\(196, 192, 101\)").Count, [Is].EqualTo(3))
+        Assert.That(html, Does.Match("16C FOUR</td>\s*<td class='TableData'>2</td>\s*<td class='TableData'>TABLET</td>\s*<td class='TableData'>Morning 5Days"))
     End Sub
 
     <Test>
@@ -243,6 +248,10 @@ Public Class Issue5Tests
 
         html = client.GetText("Page=POSTOPORDERS&PT_NO=TP2&IPNo=5NOIP&DoCode=TD2")
         Assert.That(html, Does.Contain("Post Op Orders not found"))
+
+        ' A zero dose among several: the single dose, then its UOM.
+        html = client.GetText("Page=POSTOPORDERS&PT_NO=16CP1&IPNo=16CIP1&DoCode=TD1")
+        Assert.That(html, Does.Match("16C MORPHINE</td>\s*<td class='TableData'>2</td>\s*<td class='TableData'>Mg</td>\s*<td class='TableData'>Morning"))
     End Sub
 
     <Test>

@@ -30,6 +30,10 @@ Public Class Issue8Tests
         html = client.GetText("Page=PHYSIOTHERAPYPREVIEW&PT_NO=TP1&PhysioCode=811&Resultdate=02/09/2026&phycnt=9")
         Assert.That(html, Does.Contain("Marta Lopez"))
         Assert.That(html, Does.Not.Contain("Sl.No"))
+
+        ' A procedure row without procedure, machine, note or therapist: each empty cell kept in its column.
+        html = client.GetText("Page=PHYSIOTHERAPYPREVIEW&PT_NO=16CP1&PhysioCode=967001&Resultdate=05/10/2026&phycnt=1")
+        Assert.That(html, Does.Match(">1</td>\s*(<td class='TableData'></td>\s*){3}<td [^>]*>Walk daily</td>\s*<td class='TableData'></td>\s*</tr>"))
     End Sub
 
     <Test>
@@ -55,6 +59,11 @@ Public Class Issue8Tests
         html = client.GetText("Page=PHYSIOTHERAPYPREVRESULTS&PT_NO=TP1&PhysioCode=811&FromDate=01/01/2020&ToDate=02/01/2020")
         Assert.That(html, Does.Contain("Marta Lopez"))
         Assert.That(html, Does.Not.Contain("Note Date :"))
+        Assert.That(html, Does.Not.Match("\[(Details|capStartDate|StartDate|capDuration|Duration|CAPREQDATE|REQDATE|CAPREQDOCTOR|REQDOCTOR)\]"))
+
+        ' A procedure row without procedure, machine, note or therapist: each empty cell kept in its column.
+        html = client.GetText("Page=PHYSIOTHERAPYPREVRESULTS&PT_NO=16CP1&PhysioCode=967001&FromDate=01/10/2026&ToDate=31/10/2026")
+        Assert.That(html, Does.Match(">1</td>\s*(<td class='TableData' style='width:\d+%;'></td>\s*){3}<td [^>]*>Walk daily</td>\s*<td class='TableData' style='width:20%;'></td>\s*</tr>"))
     End Sub
 
     <Test>
@@ -82,6 +91,11 @@ Public Class Issue8Tests
         html = client.GetText("Page=PHYSIOTHERAPYREQPREVIEW&PT_NO=TP2&PhysioCode=811&OPIP=OP")
         Assert.That(html, Does.Contain("Kenji Sato"))
         Assert.That(html, Does.Not.Contain("Five kilograms"))
+
+        ' An address and a treatment holding '<' and '&' print as the text they are.
+        html = client.GetText("Page=PHYSIOTHERAPYREQPREVIEW&PT_NO=16CP1&PhysioCode=967001&OPIP=OP&VisitNo=16CV1&DoCode=TD1")
+        Assert.That(html, Does.Contain("12 Elm St &amp; 3rd Ave,Flat 4"))
+        Assert.That(html, Does.Contain("Heat pack &lt; 20 min &amp; rest"))
     End Sub
 
     <Test>
