@@ -59,7 +59,7 @@ Partial Public Class EMR_PrintPreview
 
             If Request("DoCode") <> "" Then
                 criteria.Add("DoCode", "=", Request("DoCode"), "")
-                DoctorInfo = drDoctor.Retrieve(criteria).ElementAtOrDefault(0)
+                DoctorInfo = If(drDoctor.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
                 st = st.Replace("[DoctorName]", DoctorInfo.DocName.ToString())
                 st = st.Replace("[DocQualification]", DoctorInfo.DocQualification.ToString())
                 st = st.Replace("[Speciality]", DoctorInfo.Speciality.ToString())
@@ -313,7 +313,7 @@ Partial Public Class EMR_PrintPreview
 
         If Len(Request("DoCode")) > 0 Then
             criteria.Add("DoCode", "=", Request("DoCode"), "")
-            DoctorInfo = drDoctor.Retrieve(criteria).ElementAtOrDefault(0)
+            DoctorInfo = If(drDoctor.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
             _FileData = _FileData.Replace("[DoctorName]", DoctorInfo.Salutation.Replace(".", "") & "." & DoctorInfo.DocName.ToString())
             _FileData = _FileData.Replace("[DocQualification]", DoctorInfo.DocQualification.ToString())
             _FileData = _FileData.Replace("[Speciality]", DoctorInfo.Speciality.ToString())
@@ -321,7 +321,7 @@ Partial Public Class EMR_PrintPreview
             _FileData = _FileData.Replace("[DoCode]", Server.HtmlEncode(Request("DoCode")))
         ElseIf Len(DocCode) > 0 Then
             criteria.Add("DoCode", "=", DocCode, "")
-            DoctorInfo = drDoctor.Retrieve(criteria).ElementAtOrDefault(0)
+            DoctorInfo = If(drDoctor.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
             _FileData = _FileData.Replace("[DoctorName]", DoctorInfo.Salutation.Replace(".", "") & "." & DoctorInfo.DocName.ToString())
             _FileData = _FileData.Replace("[DocQualification]", DoctorInfo.DocQualification.ToString())
             _FileData = _FileData.Replace("[Speciality]", DoctorInfo.Speciality.ToString())
