@@ -213,6 +213,12 @@ Public Class Issue7Tests
         Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>None"))
         Assert.That(html, Does.Not.Contain("Isotretinoin</td>"))
         Assert.That(html, Does.Not.Contain("Fluence"))
+
+        ' No consultation of the doctor, or of the key, in the visit: the same defaults.
+        html = client.GetText("Page=LASERHAIRREMOVAL&PT_NO=TP1&DoCode=TD2&visitno=7V6&opnkey=")
+        Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>None"))
+        html = client.GetText("Page=LASERHAIRREMOVAL&PT_NO=TP1&DoCode=TD1&visitno=7V6&opnkey=969009")
+        Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>None"))
     End Sub
 
     <Test>
