@@ -38,10 +38,11 @@ Partial Public Class EMR_PrintPreview
             HtmlReader.Close()
             dtPatient = patient.GetPatientById(Request("PT_NO"), "", "", "", "")
             dtDoctorDetails = ODoctor.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
+            If dtDoctorDetails.Rows.Count = 0 Then dtDoctorDetails.Rows.Add(dtDoctorDetails.NewRow())
             If dtPatient.Rows.Count > 0 Then
                 objGenFunction.HospitalInformation(StrHtml, "")
                 StrHtml = StrHtml.Replace("[PatientID]", dtPatient.Rows(0)("PT_NO"))
-                StrHtml = StrHtml.Replace("[PatientName]", StrConv(dtPatient.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase))
+                StrHtml = StrHtml.Replace("[PatientName]", Server.HtmlEncode(StrConv(dtPatient.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)))
                 StrHtml = StrHtml.Replace("[Sex]", GetGender(dtPatient.Rows(0)("PTC_SEX")))
                 StrHtml = StrHtml.Replace("[Age]", dtPatient.Rows(0)("PtAge").ToString())
                 If IsDBNull(dtPatient.Rows(0)("PTD_DOB")) Then
@@ -56,13 +57,13 @@ Partial Public Class EMR_PrintPreview
                     StrHtml = StrHtml.Replace("[DoVisit]", "")
                 End If
                 PrintDate = Date.Now()
-                StrHtml = StrHtml.Replace("[Mobile]", dtPatient.Rows(0)("PTC_MOBILE").ToString())
-                StrHtml = StrHtml.Replace("[Mobile]", dtPatient.Rows(0)("PTC_MOBILE").ToString())
+                StrHtml = StrHtml.Replace("[Mobile]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_MOBILE").ToString()))
+                StrHtml = StrHtml.Replace("[Mobile]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_MOBILE").ToString()))
                 StrHtml = StrHtml.Replace("[DoctorName]", dtDoctorDetails.Rows(0)("DocName").ToString())
                 StrHtml = StrHtml.Replace("[DoctorNameBelow]", "Electronically signed by <strong style='white-space: pre-wrap;'>" + "Dr. " + dtDoctorDetails.Rows(0)("DocName").ToString() + ", " + dtDoctorDetails.Rows(0)("DocQualification").ToString() + ", " + dtDoctorDetails.Rows(0)("DocSpeciality").ToString() + "</strong> on " + PrintDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 StrHtml = StrHtml.Replace("[DocQualification]", dtDoctorDetails.Rows(0)("DocQualification").ToString())
                 StrHtml = StrHtml.Replace("[Speciality]", dtDoctorDetails.Rows(0)("DocSpeciality").ToString())
-                StrHtml = StrHtml.Replace("[Nationality]", dtPatient.Rows(0)("PTC_NATIONALITY").ToString())
+                StrHtml = StrHtml.Replace("[Nationality]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_NATIONALITY").ToString()))
                 StrHtml = StrHtml.Replace("[PrintDate]", PrintDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 If IsDBNull(dtPatient.Rows(0)("PTD_DATE")) Then
                     strRegDate = ""
@@ -86,7 +87,7 @@ Partial Public Class EMR_PrintPreview
             StrHtml = StrHtml.Replace("[Head]", "Radiology Order")
             Dim dtVisitDate As Date
             dtRadOrder = blRadOrder.GetSavedData(Request("pt_no"), Request("VisitNo"), Request("DoCode"), Nothing)
-            dtRadOrder = dtRadOrder.Select("", "Vsd_date").CopyToDataTable
+            If dtRadOrder.Rows.Count > 0 Then dtRadOrder = dtRadOrder.Select("", "Vsd_date").CopyToDataTable
             objGenFunction.ConvertToDate(Request("VisitDate"), dtVisitDate, "dd/MM/yyyy")
             If dtRadOrder.Rows.Count > 0 Then
                 BuilderMain.AppendLine("<table id='GraphRadTable' class='TableData' width='100%'>")
@@ -117,13 +118,13 @@ Partial Public Class EMR_PrintPreview
                     End If
                     BuilderMain.AppendLine("<tr>")
                     BuilderMain.AppendLine("<td>" & Slno & "</td>")
-                    BuilderMain.AppendLine("<td>" & RadRow("cpt_code") & "</td>")
-                    BuilderMain.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' ><label class='GraphTd'>" & RadRow("Organs") & "</label>")
-                    BuilderMain.AppendLine("<br/><b>CPT Desc :</b>" & RadRow("pdc_desc") & "</td>")
-                    BuilderMain.AppendLine("<td>" & RadRow("Direction") & "</td>")
+                    BuilderMain.AppendLine("<td>" & Server.HtmlEncode(RadRow("cpt_code").ToString) & "</td>")
+                    BuilderMain.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' ><label class='GraphTd'>" & Server.HtmlEncode(RadRow("Organs").ToString) & "</label>")
+                    BuilderMain.AppendLine("<br/><b>CPT Desc :</b>" & Server.HtmlEncode(RadRow("pdc_desc").ToString) & "</td>")
+                    BuilderMain.AppendLine("<td>" & Server.HtmlEncode(RadRow("Direction").ToString) & "</td>")
                     BuilderMain.AppendLine("<td style='display:none;'>" & RadRow("TotalView") & "</td>")
-                    BuilderMain.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & RadRow("ClinicalInfo") & "</td>")
-                    BuilderMain.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & RadRow("Instructions") & "</td>")
+                    BuilderMain.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & Server.HtmlEncode(RadRow("ClinicalInfo").ToString) & "</td>")
+                    BuilderMain.AppendLine("<td style='white-space:pre-wrap;word-break: break-all;' class='GraphTd'>" & Server.HtmlEncode(RadRow("Instructions").ToString) & "</td>")
                     BuilderMain.AppendLine("<td style='text-align:right;display:none;'>" & RadRow("PDN_RATE") & "</td>")
                     BuilderMain.AppendLine("</tr>")
                     VSdate = RadRow("vsd_date")
@@ -234,14 +235,14 @@ Partial Public Class EMR_PrintPreview
                     ConsOpBased = ConsOpBased + "<div style='position:absolute;right:10px; width:50%; float:right;margin-top:-10px'>"
                     If Not IsDBNull(dtLabD.Rows(0).Item("DoctorViewRemarks")) Then
                         ConsOpBased = ConsOpBased + "    <span class='TLabel'>Doctor Viewed Remarks</span> "
-                        ConsOpBased = ConsOpBased + "    <span class='TValue'>" & Trim(dtLabD.Rows(0).Item("DoctorViewRemarks")) & "</span> "
+                        ConsOpBased = ConsOpBased + "    <span class='TValue'>" & Server.HtmlEncode(Trim(dtLabD.Rows(0).Item("DoctorViewRemarks"))) & "</span> "
                     End If
                     If Not IsDBNull(dtLabD.Rows(0).Item("PatientInformRemarks")) Then
                         If ConsOpBased.ToString.Length > 0 Then
                             ConsOpBased = ConsOpBased + "<br/>"
                         End If
                         ConsOpBased = ConsOpBased + "    <span class='TLabel'>Patient Informed Remarks</span> "
-                        ConsOpBased = ConsOpBased + "   <span class='TValue'>" & Trim(dtLabD.Rows(0).Item("PatientInformRemarks")) & "</span> "
+                        ConsOpBased = ConsOpBased + "   <span class='TValue'>" & Server.HtmlEncode(Trim(dtLabD.Rows(0).Item("PatientInformRemarks"))) & "</span> "
                     End If
                     ConsOpBased = ConsOpBased + "</div>"
                 End If
@@ -278,7 +279,7 @@ Partial Public Class EMR_PrintPreview
         Catch ex As Exception
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             RunScript("ShowError('Error','Failed to Load LoadRadiologyFormatI');", False)
-            Return False
+            Return ""
         End Try
     End Function
     Private Sub LoadRadiologyPrintFormatI()
@@ -304,10 +305,11 @@ Partial Public Class EMR_PrintPreview
             HtmlReader.Close()
             dtPatient = patient.GetPatientById(Request("PT_NO"), "", "", "", "")
             dtDoctorDetails = ODoctor.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
+            If dtDoctorDetails.Rows.Count = 0 Then dtDoctorDetails.Rows.Add(dtDoctorDetails.NewRow())
             If dtPatient.Rows.Count > 0 Then
                 objGenFunction.HospitalInformation(StrHtml, "")
                 StrHtml = StrHtml.Replace("[PatientID]", dtPatient.Rows(0)("PT_NO"))
-                StrHtml = StrHtml.Replace("[PatientName]", StrConv(dtPatient.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase))
+                StrHtml = StrHtml.Replace("[PatientName]", Server.HtmlEncode(StrConv(dtPatient.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)))
                 StrHtml = StrHtml.Replace("[Sex]", GetGender(dtPatient.Rows(0)("PTC_SEX")))
                 StrHtml = StrHtml.Replace("[Age]", dtPatient.Rows(0)("PtAge").ToString())
                 If IsDBNull(dtPatient.Rows(0)("PTD_DOB")) Then
@@ -322,12 +324,12 @@ Partial Public Class EMR_PrintPreview
                     StrHtml = StrHtml.Replace("[DoVisit]", "")
                 End If
 
-                StrHtml = StrHtml.Replace("[Mobile]", dtPatient.Rows(0)("PTC_MOBILE").ToString())
+                StrHtml = StrHtml.Replace("[Mobile]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_MOBILE").ToString()))
 
                 StrHtml = StrHtml.Replace("[DoctorName]", dtDoctorDetails.Rows(0)("DocName").ToString())
                 StrHtml = StrHtml.Replace("[DocQualification]", dtDoctorDetails.Rows(0)("DocQualification").ToString())
                 StrHtml = StrHtml.Replace("[Speciality]", dtDoctorDetails.Rows(0)("DocSpeciality").ToString())
-                StrHtml = StrHtml.Replace("[Nationality]", dtPatient.Rows(0)("PTC_NATIONALITY").ToString())
+                StrHtml = StrHtml.Replace("[Nationality]", Server.HtmlEncode(dtPatient.Rows(0)("PTC_NATIONALITY").ToString()))
 
                 StrHtml = StrHtml.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 If IsDBNull(dtPatient.Rows(0)("PTD_DATE")) Then

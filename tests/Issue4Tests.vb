@@ -160,6 +160,15 @@ Public Class Issue4Tests
         ' A visit date that is not a date: every order counts as a future one.
         html = client.GetText("Page=RADIOLOGYORDER&PT_NO=TP2&DoCode=TD2&VisitNo=4T2&VisitDate=15-06-2026")
         Assert.That(html.IndexOf("Future Orders"), [Is].GreaterThan(0).And.LessThan(html.IndexOf("Test Right Knee")))
+
+        html = client.GetText("Page=RADIOLOGYORDER&PT_NO=16EP1&DoCode=TD2&VisitNo=16EV1&VisitDate=01/12/2026")
+        Assert.That(html, Does.Contain("Pain &lt; 2 weeks &amp; swelling"))
+        Assert.That(html, Does.Contain("Weight bearing &amp; lateral"))
+
+        ' A visit without orders: the patient, no orders.
+        html = client.GetText("Page=RADIOLOGYORDER&PT_NO=16EP1&DoCode=TD2&VisitNo=16EV9&VisitDate=01/12/2026")
+        Assert.That(html, Does.Contain("Rosa Klein"))
+        Assert.That(html, Does.Not.Contain("GraphRadTable"))
     End Sub
 
     <Test>
