@@ -56,7 +56,7 @@ Partial Public Class EMR_PrintPreview
             End If
             If dtData.Rows.Count > 0 Then
                 strhtml = strhtml.Replace("[PTNO]", dtData.Rows(0).Item("pt_no"))
-                strhtml = strhtml.Replace("[PTNAME]", dtData.Rows(0).Item("ptname"))
+                strhtml = strhtml.Replace("[PTNAME]", Server.HtmlEncode(dtData.Rows(0).Item("ptname").ToString))
                 If Not IsDBNull(dtData.Rows(0).Item("ptn_yearage")) Then
                     strhtml = strhtml.Replace("[AGE]", dtData.Rows(0).Item("ptn_yearage") & "Y")
                 Else
@@ -71,7 +71,7 @@ Partial Public Class EMR_PrintPreview
                 strhtml = strhtml.Replace("[MEDICALOFFICER]", dtData.Rows(0).Item("doc_name"))
                 strhtml = strhtml.Replace("[DEPARTMENT]", dtData.Rows(0).Item("department"))
                 If Not IsDBNull(dtData.Rows(0).Item("ptc_mobile")) Then
-                    strhtml = strhtml.Replace("[MOBILE]", dtData.Rows(0).Item("ptc_mobile"))
+                    strhtml = strhtml.Replace("[MOBILE]", Server.HtmlEncode(dtData.Rows(0).Item("ptc_mobile").ToString))
                 Else
                     strhtml = strhtml.Replace("[MOBILE]", "")
                 End If
@@ -82,7 +82,7 @@ Partial Public Class EMR_PrintPreview
                 If Not IsDBNull(dtData.Rows(0).Item("ptc_loadd3")) Then
                     address = address & "," & dtData.Rows(0).Item("ptc_loadd3")
                 End If
-                strhtml = strhtml.Replace("[ADDRESS]", address)
+                strhtml = strhtml.Replace("[ADDRESS]", Server.HtmlEncode(address))
                 If Not IsDBNull(dtData.Rows(0).Item("SPHRIGHT_PLUS")) Or Not IsDBNull(dtData.Rows(0).Item("SP_RIGHT_VAL")) Then
                     If Not IsDBNull(dtData.Rows(0).Item("SPHRIGHT_PLUS")) Then
                         strhtml = strhtml.Replace("[SPHDVR]", dtData.Rows(0).Item("SPHRIGHT_PLUS").ToString & Convert.ToDecimal((dtData.Rows(0).Item("SP_RIGHT_VAL"))).ToString("0.00"))
@@ -115,7 +115,7 @@ Partial Public Class EMR_PrintPreview
                         strhtml = strhtml.Replace("[SPHNVR]", dtData.Rows(0).Item("NEAR_RIGHT_PLUS").ToString & Convert.ToDecimal((dtData.Rows(0).Item("RIGHT_NEAR"))).ToString("0.00"))
                         strhtml = strhtml.Replace("[SPHNVRADD]", "(Add)")
                     Else
-                        strhtml = strhtml.Replace("[SPHNVR]", Convert.ToDecimal((dtData.Rows(0).Item("RIGHT_NEAR"))).ToString("0.00"))
+                        strhtml = strhtml.Replace("[SPHNVR]", "")
                         strhtml = strhtml.Replace("[SPHNVRADD]", "")
                     End If
                 Else
@@ -190,24 +190,24 @@ Partial Public Class EMR_PrintPreview
                     strhtml = strhtml.Replace("[AXISNVL]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("ANT_LEFT_REMARK")) Then
-                    strhtml = strhtml.Replace("[LEFTEYEREMARKS]", dtData.Rows(0).Item("ANT_LEFT_REMARK"))
+                    strhtml = strhtml.Replace("[LEFTEYEREMARKS]", Server.HtmlEncode(dtData.Rows(0).Item("ANT_LEFT_REMARK").ToString))
                 Else
                     strhtml = strhtml.Replace("[LEFTEYEREMARKS]", "")
                 End If
 
                 If Not IsDBNull(dtData.Rows(0).Item("ANT_RIGHT_REMARK")) Then
-                    strhtml = strhtml.Replace("[RIGHTEYEREMARKS]", dtData.Rows(0).Item("ANT_RIGHT_REMARK"))
+                    strhtml = strhtml.Replace("[RIGHTEYEREMARKS]", Server.HtmlEncode(dtData.Rows(0).Item("ANT_RIGHT_REMARK").ToString))
                 Else
                     strhtml = strhtml.Replace("[RIGHTEYEREMARKS]", "")
                 End If
 
                 If Not IsDBNull(dtData.Rows(0).Item("eec_IncreaseFact")) Then
-                    strhtml = strhtml.Replace("[INCFACT]", dtData.Rows(0).Item("eec_IncreaseFact"))
+                    strhtml = strhtml.Replace("[INCFACT]", Server.HtmlEncode(dtData.Rows(0).Item("eec_IncreaseFact").ToString))
                 Else
                     strhtml = strhtml.Replace("[INCFACT]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_Bifocals")) Then
-                    strhtml = strhtml.Replace("[BIFOCALS]", dtData.Rows(0).Item("eec_Bifocals"))
+                    strhtml = strhtml.Replace("[BIFOCALS]", Server.HtmlEncode(dtData.Rows(0).Item("eec_Bifocals").ToString))
                 Else
                     strhtml = strhtml.Replace("[BIFOCALS]", "")
                 End If
@@ -217,32 +217,32 @@ Partial Public Class EMR_PrintPreview
                     strhtml = strhtml.Replace("[IPD]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_Tint")) Then
-                    strhtml = strhtml.Replace("[TINT]", dtData.Rows(0).Item("eec_Tint"))
+                    strhtml = strhtml.Replace("[TINT]", Server.HtmlEncode(dtData.Rows(0).Item("eec_Tint").ToString))
                 Else
                     strhtml = strhtml.Replace("[TINT]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_Advice")) Then
-                    strhtml = strhtml.Replace("[ADVICE]", dtData.Rows(0).Item("eec_Advice"))
+                    strhtml = strhtml.Replace("[ADVICE]", Server.HtmlEncode(dtData.Rows(0).Item("eec_Advice").ToString))
                 Else
                     strhtml = strhtml.Replace("[ADVICE]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_nvlVision")) Then
-                    strhtml = strhtml.Replace("[VISIONNVL]", dtData.Rows(0).Item("eec_nvlVision"))
+                    strhtml = strhtml.Replace("[VISIONNVL]", Server.HtmlEncode(dtData.Rows(0).Item("eec_nvlVision").ToString))
                 Else
                     strhtml = strhtml.Replace("[VISIONNVL]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_dvlVision")) Then
-                    strhtml = strhtml.Replace("[VISIONDVL]", dtData.Rows(0).Item("eec_dvlVision"))
+                    strhtml = strhtml.Replace("[VISIONDVL]", Server.HtmlEncode(dtData.Rows(0).Item("eec_dvlVision").ToString))
                 Else
                     strhtml = strhtml.Replace("[VISIONDVL]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_dvrVision")) Then
-                    strhtml = strhtml.Replace("[VISIONDVR]", dtData.Rows(0).Item("eec_dvrVision"))
+                    strhtml = strhtml.Replace("[VISIONDVR]", Server.HtmlEncode(dtData.Rows(0).Item("eec_dvrVision").ToString))
                 Else
                     strhtml = strhtml.Replace("[VISIONDVR]", "")
                 End If
                 If Not IsDBNull(dtData.Rows(0).Item("eec_nvrVision")) Then
-                    strhtml = strhtml.Replace("[VISIONNVR]", dtData.Rows(0).Item("eec_nvrVision"))
+                    strhtml = strhtml.Replace("[VISIONNVR]", Server.HtmlEncode(dtData.Rows(0).Item("eec_nvrVision").ToString))
                 Else
                     strhtml = strhtml.Replace("[VISIONNVR]", "")
                 End If
@@ -289,7 +289,7 @@ Partial Public Class EMR_PrintPreview
             If dtData.Rows.Count > 0 Then
                 For Each dr As DataRow In dtData.Rows
                     dataString = dataString & "<img src='" & objhos.WebImagePath & "/" & Server.HtmlEncode(Request("Pt_no")) & "/" & Server.HtmlEncode(dr("Phy_DESC").ToString()) & "/" & Server.HtmlEncode(dr("FILENAME").ToString()) & "' /><br />"
-                    dataString = dataString & "<div>" & dr("Description") & "</div><br /><br />"
+                    dataString = dataString & "<div>" & Server.HtmlEncode(dr("Description").ToString()) & "</div><br /><br />"
                 Next
             End If
             Dim IsPdf As String = "N"

@@ -144,6 +144,12 @@ Public Class Issue7Tests
         html = client.GetText("Page=SPECTACLEPRESCRIPTIONOLD&pt_no=TP2&VisitNo=TIP2&DoCode=TD2&OPIP=IP&EyeCode=7001")
         Assert.That(html, Does.Not.Contain("MARTA LOPEZ"))
         Assert.That(html, Does.Not.Contain("Early cataract"))
+
+        ' A right near sign without its value.
+        html = client.GetText("Page=SPECTACLEPRESCRIPTIONOLD&pt_no=16EP1&VisitNo=16EE1&DoCode=TD2&OPIP=IP&EyeCode=969001")
+        Assert.That(html, Does.Contain("-1.50"))
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
+        Assert.That(html, Does.Contain("Cornea clear &amp; quiet"))
     End Sub
 
     <Test>
@@ -237,6 +243,9 @@ Public Class Issue7Tests
         html = client.GetText("Page=GRAPHICALASESS&Pt_No=TP1&VisitNo=7V4&DoCode=TD2")
         Assert.That(html, Does.Contain("Marta Lopez"))
         Assert.That(html, Does.Not.Contain("<img src='/TP1"))
+
+        html = client.GetText("Page=GRAPHICALASESS&Pt_No=16EP1&VisitNo=16EV1&DoCode=TD2")
+        Assert.That(html, Does.Contain("<div>Effusion &lt; 5 mm &amp; no tear</div>"))
     End Sub
 
 End Class
