@@ -48,6 +48,7 @@ Partial Public Class EMR_PrintPreview
             Dim OpConsultDto As New OpConsultDto
 
             DoctorInfo = DoctorBLL.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
+            If DoctorInfo.Rows.Count = 0 Then DoctorInfo.Rows.Add(DoctorInfo.NewRow())
 
             If HospitalInfo.Rows.Count > 0 Then
 
@@ -61,18 +62,18 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 htmlTemplate = htmlTemplate.Replace("[PatientID]", HospitalInfo.Rows(0)("PT_NO"))
-                htmlTemplate = htmlTemplate.Replace("[PatientName]", StrConv(HospitalInfo.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase))
+                htmlTemplate = htmlTemplate.Replace("[PatientName]", Server.HtmlEncode(StrConv(HospitalInfo.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)))
 
                 If Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD1")) And Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD2")) Then
-                    htmlTemplate = htmlTemplate.Replace("[Address1]", HospitalInfo.Rows(0)("PTC_LOADD1").ToString & "," & HospitalInfo.Rows(0)("PTC_LOADD2").ToString)
+                    htmlTemplate = htmlTemplate.Replace("[Address1]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD1").ToString & "," & HospitalInfo.Rows(0)("PTC_LOADD2").ToString))
                 Else
-                    htmlTemplate = htmlTemplate.Replace("[Address1]", HospitalInfo.Rows(0)("PTC_LOADD1").ToString & HospitalInfo.Rows(0)("PTC_LOADD2").ToString)
+                    htmlTemplate = htmlTemplate.Replace("[Address1]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD1").ToString & HospitalInfo.Rows(0)("PTC_LOADD2").ToString))
                 End If
 
                 If Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD3")) And Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD4")) Then
-                    htmlTemplate = htmlTemplate.Replace("[Address2]", HospitalInfo.Rows(0)("PTC_LOADD3").ToString & "," & HospitalInfo.Rows(0)("PTC_LOADD4").ToString)
+                    htmlTemplate = htmlTemplate.Replace("[Address2]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD3").ToString & "," & HospitalInfo.Rows(0)("PTC_LOADD4").ToString))
                 Else
-                    htmlTemplate = htmlTemplate.Replace("[Address2]", HospitalInfo.Rows(0)("PTC_LOADD3").ToString & HospitalInfo.Rows(0)("PTC_LOADD4").ToString)
+                    htmlTemplate = htmlTemplate.Replace("[Address2]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD3").ToString & HospitalInfo.Rows(0)("PTC_LOADD4").ToString))
 
                 End If
 
@@ -91,17 +92,17 @@ Partial Public Class EMR_PrintPreview
                     htmlTemplate = htmlTemplate.Replace("[DoVisit]", "")
                 End If
 
-                htmlTemplate = htmlTemplate.Replace("[Home]", HospitalInfo.Rows(0)("PTC_LOPHONE").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Home]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOPHONE").ToString))
                 htmlTemplate = htmlTemplate.Replace("[Work]", HospitalInfo.Rows(0)("PT_NO"))
-                htmlTemplate = htmlTemplate.Replace("[Email]", HospitalInfo.Rows(0)("PTC_EMAIL").ToString)
-                htmlTemplate = htmlTemplate.Replace("[Mobile]", HospitalInfo.Rows(0)("PTC_MOBILE").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Email]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_EMAIL").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Mobile]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_MOBILE").ToString))
 
                 htmlTemplate = htmlTemplate.Replace("[DoctorName]", DoctorInfo.Rows(0)("SalutAlias").ToString & " " & DoctorInfo.Rows(0)("DocName").ToString)
                 htmlTemplate = htmlTemplate.Replace("[DSALU]", DoctorInfo.Rows(0)("SalutAlias").ToString)
                 htmlTemplate = htmlTemplate.Replace("[MEDICALOFFICER]", DoctorInfo.Rows(0)("DocName").ToString)
                 htmlTemplate = htmlTemplate.Replace("[DEPARTMENT]", DoctorInfo.Rows(0)("DocSpeciality").ToString)
                 Dim DoctorPrefix As String
-                DoctorPrefix = SettingBLL.GetDoctorSettings(DoctorInfo.Rows(0)("DoCode")).DefaultDocLabel
+                DoctorPrefix = SettingBLL.GetDoctorSettings(DoctorInfo.Rows(0)("DoCode").ToString).DefaultDocLabel
                 If DoctorPrefix.Length <= 0 Then
                     DoctorPrefix = "Doctor"
                 End If
@@ -110,21 +111,21 @@ Partial Public Class EMR_PrintPreview
                 htmlTemplate = htmlTemplate.Replace("[DocQualification]", DoctorInfo.Rows(0)("DocQualification").ToString)
                 htmlTemplate = htmlTemplate.Replace("[Speciality]", DoctorInfo.Rows(0)("DocSpeciality").ToString)
 
-                htmlTemplate = htmlTemplate.Replace("[SourceOfInromation]", HospitalInfo.Rows(0)("SOURCEOFINFORMATION").ToString)
+                htmlTemplate = htmlTemplate.Replace("[SourceOfInromation]", Server.HtmlEncode(HospitalInfo.Rows(0)("SOURCEOFINFORMATION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Nationality]", HospitalInfo.Rows(0)("PTC_NATIONALITY").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Nationality]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_NATIONALITY").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Religion]", HospitalInfo.Rows(0)("RELIGION").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Religion]", Server.HtmlEncode(HospitalInfo.Rows(0)("RELIGION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Region]", HospitalInfo.Rows(0)("REGION").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Region]", Server.HtmlEncode(HospitalInfo.Rows(0)("REGION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Occupation]", HospitalInfo.Rows(0)("OCCUPATION").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Occupation]", Server.HtmlEncode(HospitalInfo.Rows(0)("OCCUPATION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[MStatus]", HospitalInfo.Rows(0)("MARRITALSTATUS").ToString)
+                htmlTemplate = htmlTemplate.Replace("[MStatus]", Server.HtmlEncode(HospitalInfo.Rows(0)("MARRITALSTATUS").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[NextKin]", HospitalInfo.Rows(0)("NEXTOFKIN").ToString)
+                htmlTemplate = htmlTemplate.Replace("[NextKin]", Server.HtmlEncode(HospitalInfo.Rows(0)("NEXTOFKIN").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Relation]", HospitalInfo.Rows(0)("KINRELATION").ToString)
+                htmlTemplate = htmlTemplate.Replace("[Relation]", Server.HtmlEncode(HospitalInfo.Rows(0)("KINRELATION").ToString))
 
                 htmlTemplate = htmlTemplate.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture))
 

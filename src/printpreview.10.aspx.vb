@@ -69,7 +69,7 @@ Partial Public Class EMR_PrintPreview
             End If
             If adoRs.Rows.Count > 0 Then
                 PageSource = PageSource.Replace("[PTNO]", adoRs.Rows(0).Item("pt_no"))
-                PageSource = PageSource.Replace("[PTNAME]", adoRs.Rows(0).Item("ptname"))
+                PageSource = PageSource.Replace("[PTNAME]", Server.HtmlEncode(adoRs.Rows(0).Item("ptname").ToString))
 
 
                 If Not IsDBNull(adoRs.Rows(0).Item("ptn_yearage")) Then
@@ -86,7 +86,7 @@ Partial Public Class EMR_PrintPreview
                 PageSource = PageSource.Replace("[MEDICALOFFICER]", adoRs.Rows(0).Item("doc_name"))
                 PageSource = PageSource.Replace("[DEPARTMENT]", adoRs.Rows(0).Item("department"))
                 If Not IsDBNull(adoRs.Rows(0).Item("ptc_mobile")) Then
-                    PageSource = PageSource.Replace("[MOBILE]", adoRs.Rows(0).Item("ptc_mobile"))
+                    PageSource = PageSource.Replace("[MOBILE]", Server.HtmlEncode(adoRs.Rows(0).Item("ptc_mobile").ToString))
                 Else
                     PageSource = PageSource.Replace("[MOBILE]", "")
                 End If
@@ -98,7 +98,7 @@ Partial Public Class EMR_PrintPreview
                 If Not IsDBNull(adoRs.Rows(0).Item("ptc_loadd3")) Then
                     Address3 = (Address3 + ",") & adoRs.Rows(0).Item("ptc_loadd3")
                 End If
-                PageSource = PageSource.Replace("[ADDRESS]", Address3)
+                PageSource = PageSource.Replace("[ADDRESS]", Server.HtmlEncode(Address3))
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_dvrsph")) Then
                     If Convert.ToDecimal(adoRs.Rows(0).Item("eec_dvrsph").ToString()) > 0 Then
                         PageSource = PageSource.Replace("[SPHDVR]", "+" + Convert.ToDecimal(adoRs.Rows(0).Item("eec_dvrsph")).ToString("0.00"))
@@ -215,23 +215,23 @@ Partial Public Class EMR_PrintPreview
                     PageSource = PageSource.Replace("[AXISNVL]", "")
                 End If
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_nvlVision")) Then
-                    PageSource = PageSource.Replace("[VISIONNVL]", (adoRs.Rows(0).Item("eec_nvlVision")))
+                    PageSource = PageSource.Replace("[VISIONNVL]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_nvlVision").ToString))
                 Else
                     PageSource = PageSource.Replace("[VISIONNVL]", "")
                 End If
 
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_dvlVision")) Then
-                    PageSource = PageSource.Replace("[VISIONDVL]", (adoRs.Rows(0).Item("eec_dvlVision")))
+                    PageSource = PageSource.Replace("[VISIONDVL]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_dvlVision").ToString))
                 Else
                     PageSource = PageSource.Replace("[VISIONDVL]", "")
                 End If
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_dvrVision")) Then
-                    PageSource = PageSource.Replace("[VISIONDVR]", (adoRs.Rows(0).Item("eec_dvrVision")))
+                    PageSource = PageSource.Replace("[VISIONDVR]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_dvrVision").ToString))
                 Else
                     PageSource = PageSource.Replace("[VISIONDVR]", "")
                 End If
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_nvrVision")) Then
-                    PageSource = PageSource.Replace("[VISIONNVR]", (adoRs.Rows(0).Item("eec_nvrVision")))
+                    PageSource = PageSource.Replace("[VISIONNVR]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_nvrVision").ToString))
                 Else
                     PageSource = PageSource.Replace("[VISIONNVR]", "")
                 End If
@@ -242,13 +242,13 @@ Partial Public Class EMR_PrintPreview
                     PageSource = PageSource.Replace("[UserName]", "")
                 End If
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_IncreaseFact")) Then
-                    PageSource = PageSource.Replace("[INCFACT]", adoRs.Rows(0).Item("eec_IncreaseFact"))
+                    PageSource = PageSource.Replace("[INCFACT]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_IncreaseFact").ToString))
                 Else
                     PageSource = PageSource.Replace("[INCFACT]", "")
                 End If
 
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_Bifocals")) Then
-                    PageSource = PageSource.Replace("[BIFOCALS]", adoRs.Rows(0).Item("eec_Bifocals"))
+                    PageSource = PageSource.Replace("[BIFOCALS]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_Bifocals").ToString))
                 Else
                     PageSource = PageSource.Replace("[BIFOCALS]", "")
                 End If
@@ -260,13 +260,13 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_Tint")) Then
-                    PageSource = PageSource.Replace("[TINT]", adoRs.Rows(0).Item("eec_Tint"))
+                    PageSource = PageSource.Replace("[TINT]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_Tint").ToString))
                 Else
                     PageSource = PageSource.Replace("[TINT]", "")
                 End If
 
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_Advice")) Then
-                    PageSource = PageSource.Replace("[ADVICE]", adoRs.Rows(0).Item("eec_Advice"))
+                    PageSource = PageSource.Replace("[ADVICE]", Server.HtmlEncode(adoRs.Rows(0).Item("eec_Advice").ToString))
                 Else
                     PageSource = PageSource.Replace("[ADVICE]", "")
                 End If
@@ -322,6 +322,7 @@ Partial Public Class EMR_PrintPreview
             Dim objOpConsultBLL As OpConsultBLL = New OpConsultBLL()
             Dim objOpConsultDto As OpConsultDto = New OpConsultDto()
             adoRs1 = objDR.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
+            If adoRs1.Rows.Count = 0 Then adoRs1.Rows.Add(adoRs1.NewRow())
 
             If adoRs.Rows.Count > 0 Then
                 GF.HospitalInformation(PageSource, "")
@@ -331,18 +332,18 @@ Partial Public Class EMR_PrintPreview
                     PageSource = PageSource.Replace("[Patient Treatment Summary]", "Patient Treatment Summary")
                 End If
                 PageSource = PageSource.Replace("[PatientID]", adoRs.Rows(0).Item("PT_NO"))
-                PageSource = PageSource.Replace("[PatientName]", StrConv(adoRs.Rows(0).Item("PTC_PTNAME"), VbStrConv.ProperCase))
+                PageSource = PageSource.Replace("[PatientName]", Server.HtmlEncode(StrConv(adoRs.Rows(0).Item("PTC_PTNAME"), VbStrConv.ProperCase)))
 
 
                 If Not IsDBNull(adoRs.Rows(0).Item("PTC_LOADD1")) And Not IsDBNull(adoRs.Rows(0).Item("PTC_LOADD2")) Then
-                    PageSource = PageSource.Replace("[Address1]", adoRs.Rows(0).Item("PTC_LOADD1").ToString + "," + adoRs.Rows(0).Item("PTC_LOADD2").ToString)
+                    PageSource = PageSource.Replace("[Address1]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_LOADD1").ToString + "," + adoRs.Rows(0).Item("PTC_LOADD2").ToString))
                 Else
-                    PageSource = PageSource.Replace("[Address1]", adoRs.Rows(0).Item("PTC_LOADD1").ToString + adoRs.Rows(0).Item("PTC_LOADD2").ToString)
+                    PageSource = PageSource.Replace("[Address1]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_LOADD1").ToString + adoRs.Rows(0).Item("PTC_LOADD2").ToString))
                 End If
                 If Not IsDBNull(adoRs.Rows(0).Item("PTC_LOADD3")) And Not IsDBNull(adoRs.Rows(0).Item("PTC_LOADD4")) Then
-                    PageSource = PageSource.Replace("[Address2]", adoRs.Rows(0).Item("PTC_LOADD3").ToString + "," + adoRs.Rows(0).Item("PTC_LOADD4").ToString)
+                    PageSource = PageSource.Replace("[Address2]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_LOADD3").ToString + "," + adoRs.Rows(0).Item("PTC_LOADD4").ToString))
                 Else
-                    PageSource = PageSource.Replace("[Address2]", adoRs.Rows(0).Item("PTC_LOADD3").ToString + adoRs.Rows(0).Item("PTC_LOADD4").ToString)
+                    PageSource = PageSource.Replace("[Address2]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_LOADD3").ToString + adoRs.Rows(0).Item("PTC_LOADD4").ToString))
                 End If
                 PageSource = PageSource.Replace("[Sex]", GetGender(adoRs.Rows(0).Item("PTC_SEX")))
                 PageSource = PageSource.Replace("[Age]", adoRs.Rows(0).Item("PtAge"))
@@ -357,30 +358,30 @@ Partial Public Class EMR_PrintPreview
                     PageSource = PageSource.Replace("[DoVisit]", "")
                 End If
 
-                PageSource = PageSource.Replace("[Home]", adoRs.Rows(0).Item("PTC_LOPHONE").ToString())
+                PageSource = PageSource.Replace("[Home]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_LOPHONE").ToString()))
                 PageSource = PageSource.Replace("[Work]", adoRs.Rows(0).Item("PT_NO"))
-                PageSource = PageSource.Replace("[Email]", adoRs.Rows(0).Item("PTC_EMAIL").ToString())
-                PageSource = PageSource.Replace("[Mobile]", adoRs.Rows(0).Item("PTC_MOBILE").ToString())
+                PageSource = PageSource.Replace("[Email]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_EMAIL").ToString()))
+                PageSource = PageSource.Replace("[Mobile]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_MOBILE").ToString()))
 
                 PageSource = PageSource.Replace("[DoctorName]", adoRs1.Rows(0).Item("SalutAlias").ToString() & " " & adoRs1.Rows(0).Item("DocName").ToString())
                 PageSource = PageSource.Replace("[DSALU]", adoRs1.Rows(0).Item("SalutAlias").ToString())
                 PageSource = PageSource.Replace("[MEDICALOFFICER]", adoRs1.Rows(0).Item("DocName").ToString())
                 PageSource = PageSource.Replace("[DEPARTMENT]", adoRs1.Rows(0).Item("DocSpeciality").ToString())
-                Dim pdLabelSetting As String = objSettings.GetDoctorSettings(adoRs1.Rows(0).Item("DoCode")).DefaultDocLabel
+                Dim pdLabelSetting As String = objSettings.GetDoctorSettings(adoRs1.Rows(0).Item("DoCode").ToString).DefaultDocLabel
                 If (pdLabelSetting.Length <= 0) Then
                     pdLabelSetting = "Doctor"
                 End If
                 PageSource = PageSource.Replace("[Doctor Label]", pdLabelSetting)
                 PageSource = PageSource.Replace("[DocQualification]", adoRs1.Rows(0).Item("DocQualification").ToString())
                 PageSource = PageSource.Replace("[Speciality]", adoRs1.Rows(0).Item("DocSpeciality").ToString())
-                PageSource = PageSource.Replace("[SourceOfInromation]", adoRs.Rows(0).Item("SOURCEOFINFORMATION").ToString())
-                PageSource = PageSource.Replace("[Nationality]", adoRs.Rows(0).Item("PTC_NATIONALITY").ToString())
-                PageSource = PageSource.Replace("[Religion]", adoRs.Rows(0).Item("RELIGION").ToString())
-                PageSource = PageSource.Replace("[Region]", adoRs.Rows(0).Item("REGION").ToString())
-                PageSource = PageSource.Replace("[Occupation]", adoRs.Rows(0).Item("OCCUPATION").ToString())
-                PageSource = PageSource.Replace("[MStatus]", adoRs.Rows(0).Item("MARRITALSTATUS").ToString())
-                PageSource = PageSource.Replace("[NextKin]", adoRs.Rows(0).Item("NEXTOFKIN").ToString())
-                PageSource = PageSource.Replace("[Relation]", adoRs.Rows(0).Item("KINRELATION").ToString())
+                PageSource = PageSource.Replace("[SourceOfInromation]", Server.HtmlEncode(adoRs.Rows(0).Item("SOURCEOFINFORMATION").ToString()))
+                PageSource = PageSource.Replace("[Nationality]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_NATIONALITY").ToString()))
+                PageSource = PageSource.Replace("[Religion]", Server.HtmlEncode(adoRs.Rows(0).Item("RELIGION").ToString()))
+                PageSource = PageSource.Replace("[Region]", Server.HtmlEncode(adoRs.Rows(0).Item("REGION").ToString()))
+                PageSource = PageSource.Replace("[Occupation]", Server.HtmlEncode(adoRs.Rows(0).Item("OCCUPATION").ToString()))
+                PageSource = PageSource.Replace("[MStatus]", Server.HtmlEncode(adoRs.Rows(0).Item("MARRITALSTATUS").ToString()))
+                PageSource = PageSource.Replace("[NextKin]", Server.HtmlEncode(adoRs.Rows(0).Item("NEXTOFKIN").ToString()))
+                PageSource = PageSource.Replace("[Relation]", Server.HtmlEncode(adoRs.Rows(0).Item("KINRELATION").ToString()))
                 PageSource = PageSource.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture))
                 Dim strpdate As String
                 If IsDBNull(adoRs.Rows(0).Item("PTD_DATE")) Then

@@ -124,6 +124,10 @@ Public Class Issue7Tests
         html = client.GetText("Page=SPECTACLEPRESCRIPTION&pt_no=TP1&VisitNo=7E1&OPIP=OP")
         Assert.That(html, Does.Contain("SPECTACLE PRESCRIPTION"))
         Assert.That(html, Does.Not.Contain("MARTA LOPEZ"))
+
+        html = client.GetText("Page=SPECTACLEPRESCRIPTION&pt_no=16EP1&VisitNo=16EE1&DoCode=TD2&OPIP=IP&EyeCode=969001")
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
+        Assert.That(html, Does.Contain("Drops 4 times a day &amp; review &lt; 2 weeks"))
     End Sub
 
     <Test>
@@ -172,6 +176,9 @@ Public Class Issue7Tests
         html = client.GetText("Page=EYEEXAMSUMMARY&Pt_No=TP2&VisitNo=TIP2&DoCode=TD2&Type=OP&VisitDate=21/11/2026")
         Assert.That(html, Does.Contain("Kenji Sato"))
         Assert.That(html, Does.Not.Contain("Eye Examination -"))
+
+        html = client.GetText("Page=EYEEXAMSUMMARY&Pt_No=16EP1&VisitNo=16EE1&DoCode=TD2&Type=IP&VisitDate=01/12/2026")
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
     End Sub
 
     <Test>
@@ -191,6 +198,9 @@ Public Class Issue7Tests
         html = client.GetText("Page=EYEEXAMINSUMMARY&Pt_No=TP1&VisitNo=7E1&DoCode=TD2&VisitDate=04/05/2026")
         Assert.That(html, Does.Contain("Marta Lopez"))
         Assert.That(html, Does.Not.Contain("Eye Examination -"))
+
+        html = client.GetText("Page=EYEEXAMINSUMMARY&Pt_No=16EP1&VisitNo=16EE1&DoCode=TD2&VisitDate=01/12/2026")
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
     End Sub
 
     <Test>
