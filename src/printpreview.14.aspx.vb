@@ -91,7 +91,7 @@ Partial Class EMR_PrintPreview
                             htmlStr.AppendLine("<td>")
                             htmlStr.AppendLine("<div class='TSDashBoard ThirtyPerW LGBorder  W98' style='box-sizing: border-box;'>")
                             htmlStr.AppendLine("<h4>Diagnosis</h4>")
-                            htmlStr.AppendLine("<div class='' style='margin-bottom: 0px;white-space:pre-wrap;word-break:break-word;padding:8px;'>" & objoutput.OtherDiagnosis & "")
+                            htmlStr.AppendLine("<div class='' style='margin-bottom: 0px;white-space:pre-wrap;word-break:break-word;padding:8px;'>" & Server.HtmlEncode(objoutput.OtherDiagnosis) & "")
                             htmlStr.AppendLine("</div>")
                             htmlStr.AppendLine("</div>")
                             htmlStr.AppendLine("</td>")
@@ -132,13 +132,13 @@ Partial Class EMR_PrintPreview
                             Else
                                 htmlStr.AppendLine("<td class='TableData'></td>")
                             End If
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("PP_GESTAGE") & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("PP_GESTAGE").ToString()) & "</td>")
                             htmlStr.AppendLine("<td class='TableData'>" & dr("PP_BIRTHWT") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("PP_DELTYPE") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("PP_BIRTHPLACE") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("PP_DURATION") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("PPC_CURRSTATUS") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr("PP_COMMENTS") & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("PP_DELTYPE").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("PP_BIRTHPLACE").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("PP_DURATION").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("PPC_CURRSTATUS").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & Server.HtmlEncode(dr("PP_COMMENTS").ToString()) & "</td>")
                             htmlStr.AppendLine("</tr>")
                             iCount = iCount + 1
 
@@ -189,23 +189,23 @@ Partial Class EMR_PrintPreview
                             htmlStr.AppendLine("<td class='TableData'>" & dr("AC_DATE") & "</td>")
                             htmlStr.AppendLine("<td class='TableData'>" & IIf(Val(dr("AC_WEIGHT").ToString()) = 0, "", dr("AC_WEIGHT")) & "</td>")
 
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("AC_BP") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr("ACC_COMPLAINTS").ToString() & "</td>")
-                            htmlStr.AppendLine("<td class='TableData' style='text-align:center;'>" & dr("AC_GESTAGEU") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat' style='text-align:center;'>" & dr("AC_GESTAGE") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("AC_FUNDALHT") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & dr("AC_URINESUG") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & dr("AC_HB") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("AC_PRESENTN") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("AC_FH") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & dr("ACC_LIQUORSTATE") & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("AC_BP").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & Server.HtmlEncode(dr("ACC_COMPLAINTS").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData' style='text-align:center;'>" & Server.HtmlEncode(dr("AC_GESTAGEU").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat' style='text-align:center;'>" & Server.HtmlEncode(dr("AC_GESTAGE").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("AC_FUNDALHT").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & Server.HtmlEncode(dr("AC_URINESUG").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & Server.HtmlEncode(dr("AC_HB").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("AC_PRESENTN").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("AC_FH").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & Server.HtmlEncode(dr("ACC_LIQUORSTATE").ToString()) & "</td>")
 
-                            htmlStr.AppendLine("<td class='TableData'>" & dr("AC_ODEMAFT") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & dr("AND_RETVISIT") & "</td>")
+                            htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("AC_ODEMAFT").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & Server.HtmlEncode(dr("AND_RETVISIT").ToString()) & "</td>")
 
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat' style='text-align:center;'>" & dr("AC_SIGN") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & dr("AC_HRISK") & "</td>")
-                            htmlStr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & dr("AC_COMM") & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat' style='text-align:center;'>" & Server.HtmlEncode(dr("AC_SIGN").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData clsNewFormat'>" & Server.HtmlEncode(dr("AC_HRISK").ToString()) & "</td>")
+                            htmlStr.AppendLine("<td class='TableData' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>" & Server.HtmlEncode(dr("AC_COMM").ToString()) & "</td>")
                             htmlStr.AppendLine("</tr>")
                         Next
                         htmlStr.AppendLine("</table>")
@@ -246,15 +246,15 @@ Partial Class EMR_PrintPreview
                             htmlStr.AppendLine("</tr>")
                             htmlStr.AppendLine("<tr class='clsNewFormat'>")
                             htmlStr.AppendLine("<td>Menarche Year</td>")
-                            htmlStr.AppendLine("<td>: " & ANTROW("ANN_MENARCH") & "</td>")
+                            htmlStr.AppendLine("<td>: " & Server.HtmlEncode(ANTROW("ANN_MENARCH").ToString()) & "</td>")
                             htmlStr.AppendLine("<td>Marital Year</td>")
-                            htmlStr.AppendLine("<td>: " & ANTROW("ANN_MARITAL") & "</td>")
+                            htmlStr.AppendLine("<td>: " & Server.HtmlEncode(ANTROW("ANN_MARITAL").ToString()) & "</td>")
 
                             htmlStr.AppendLine("</tr>")
                             If Not IsDBNull(ANTROW("LMP_CYCLE")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Previous cycles</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("LMP_CYCLE") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("LMP_CYCLE").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             htmlStr.AppendLine("<tr>")
@@ -318,60 +318,60 @@ Partial Class EMR_PrintPreview
                             If Not IsDBNull(ANTROW("ANC_MEDICALHIST")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Medical History</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_MEDICALHIST") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_MEDICALHIST").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("ANC_AANEMIA")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Anaemia</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_AANEMIA") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_AANEMIA").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_UTI")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>UTI</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_UTI") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_UTI").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("ANC_TORCHINFEC")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>TORCH Infections</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_TORCHINFEC") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_TORCHINFEC").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_OTHERS")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Others</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_OTHERS") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_OTHERS").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("MICTURITION")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Micturition</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("MICTURITION") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("MICTURITION").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("bowels")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Bowels</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("bowels") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("bowels").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("FLOW")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Flow</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("FLOW") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("FLOW").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("DYMENO")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Dysmenorrhoea</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DYMENO") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DYMENO").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
@@ -425,59 +425,59 @@ Partial Class EMR_PrintPreview
                                 htmlStr.AppendLine("<tr>")
 
                                 htmlStr.AppendLine("<td>Head/Neck/Thyroid</td>")
-                                htmlStr.AppendLine("<td colspan='3'>:" & ANTROW("PE_HEAD_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(ANTROW("PE_HEAD_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_ENT")) AndAlso ANTROW("PE_ENT") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>ENT</td>")
-                                htmlStr.AppendLine("<td colspan='3'> :" & ANTROW("PE_ENT_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'> :" & Server.HtmlEncode(ANTROW("PE_ENT_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("PE_TEETH")) AndAlso ANTROW("PE_TEETH") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Teeth</td>")
-                                htmlStr.AppendLine("<td colspan='3'>" & ":" & ANTROW("PE_TEETH_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>" & ":" & Server.HtmlEncode(ANTROW("PE_TEETH_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("PE_BREAST")) AndAlso ANTROW("PE_BREAST") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Breast/Nipple</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("PE_BREAST_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("PE_BREAST_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_RESP")) AndAlso ANTROW("PE_RESP") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Respiratory System</td>")
-                                htmlStr.AppendLine("<td colspan='3'>" & ":" & ANTROW("PE_RESP_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>" & ":" & Server.HtmlEncode(ANTROW("PE_RESP_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_ABDOMEN")) AndAlso ANTROW("PE_ABDOMEN") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Abdomen</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("PE_ABDOMEN_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("PE_ABDOMEN_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("PE_CYTOLOGY")) AndAlso ANTROW("PE_CYTOLOGY") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>CVS</td>")
-                                htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("PE_CYTOLOGY_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("PE_CYTOLOGY_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("PE_NEURO")) AndAlso ANTROW("PE_NEURO") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Neurology</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("PE_NEURO_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("PE_NEURO_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_HEART")) AndAlso ANTROW("PE_HEART") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Heart/Vascular</td>")
-                                htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("PE_HEART_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("PE_HEART_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
@@ -487,39 +487,39 @@ Partial Class EMR_PrintPreview
                             If Not IsDBNull(ANTROW("PE_PELVIS")) AndAlso ANTROW("PE_PELVIS") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Vulva</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("PE_PELVIS_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("PE_PELVIS_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_VAGINA")) AndAlso ANTROW("PE_VAGINA") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Vagina</td>")
-                                htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("PE_VAGINA_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("PE_VAGINA_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_FORNICES")) AndAlso ANTROW("PE_FORNICES") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Fornices</td>")
-                                htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("PE_FORNICES_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("PE_FORNICES_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_UTERUS")) AndAlso ANTROW("PE_UTERUS") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Uterus</td>")
-                                htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("PE_UTERUS_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("PE_UTERUS_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
                             If Not IsDBNull(ANTROW("PE_CERVIX")) AndAlso ANTROW("PE_CERVIX") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Cervix</td>")
-                                htmlStr.AppendLine("<td colspan='3'>" & ":" & ANTROW("PE_CERVIX_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>" & ":" & Server.HtmlEncode(ANTROW("PE_CERVIX_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("PE_ADNEXA")) AndAlso ANTROW("PE_ADNEXA") = "Y" Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>Adnexa</td>")
 
-                                htmlStr.AppendLine("<td colspan='3'>" & ":" & ANTROW("PE_ADNEXA_REM") & "</td>")
+                                htmlStr.AppendLine("<td colspan='3'>" & ":" & Server.HtmlEncode(ANTROW("PE_ADNEXA_REM").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
 
@@ -612,123 +612,123 @@ Partial Class EMR_PrintPreview
                                 If Not IsDBNull(ANTROW("US_GESTAGE")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Gest age</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_GESTAGE") & " " & ANTROW("US_AGEDURATION") & " " & ANTROW("US_GESTAGEDAYS") & " Days</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_GESTAGE").ToString()) & " " & Server.HtmlEncode(ANTROW("US_AGEDURATION").ToString()) & " " & Server.HtmlEncode(ANTROW("US_GESTAGEDAYS").ToString()) & " Days</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
                                 If Not IsDBNull(ANTROW("US_AMNOFLUID")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Amnotic fluid</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_AMNOFLUID") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_AMNOFLUID").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_PRESENTATION")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Presentations</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_PRESENTATION") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_PRESENTATION").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("ANC_MATURITY")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Maturity</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_MATURITY") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_MATURITY").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_PLASANTA")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Placenta</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_PLASANTA") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_PLASANTA").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_BPD")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>BPD</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_BPD") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_BPD").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_FL")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>FL</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_FL") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_FL").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_AC")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>AC</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_AC") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_AC").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_EFW")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>EFW</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_EFW") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_EFW").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_CRL")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>CRL</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_CRL") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_CRL").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_PL")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>PL</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_PL") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_PL").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_GS")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>GS</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_GS") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_GS").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_YS")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>YS</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_YS") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_YS").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_NT")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>NT</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_NT") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_NT").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_HC")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>HC</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_HC") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_HC").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_AFI")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>AFI</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_AFI") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_AFI").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
                                 If Not IsDBNull(ANTROW("US_FH")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>FH</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("US_FH") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("US_FH").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("ANC_DOPPLER")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Doppler</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_DOPPLER") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_DOPPLER").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("ANC_RATIO")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Ratio's</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_RATIO") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_RATIO").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("ANC_ECTOPIC")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Ectopic</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("ANC_ECTOPIC") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("ANC_ECTOPIC").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
@@ -736,13 +736,13 @@ Partial Class EMR_PrintPreview
                                 If Not IsDBNull(ANTROW("US_COMMENTS")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Comments</td>")
-                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & ANTROW("US_COMMENTS") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & Server.HtmlEncode(ANTROW("US_COMMENTS").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("US_GENDER")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Gender Description</td>")
-                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & ANTROW("US_GENDER") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & Server.HtmlEncode(ANTROW("US_GENDER").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
@@ -796,13 +796,13 @@ Partial Class EMR_PrintPreview
                                 If Not IsDBNull(ANTROW("DA_ANTENOTES")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Antenatal Notes</td>")
-                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & ANTROW("DA_ANTENOTES") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & Server.HtmlEncode(ANTROW("DA_ANTENOTES").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DA_GENETIC")) Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Genetic Counselling</td>")
-                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & ANTROW("DA_GENETIC") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3' style='word-wrap: break-word; text-overflow: ellipsis;white-space: pre-wrap;word-break: break-all;'>: " & Server.HtmlEncode(ANTROW("DA_GENETIC").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
@@ -921,152 +921,152 @@ Partial Class EMR_PrintPreview
                                 If Not IsDBNull(ANTROW("DT_SMOKE")) AndAlso ANTROW("DT_SMOKE") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Smoking</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_SMOKEREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_SMOKEREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_ALCOHOL")) AndAlso ANTROW("DT_ALCOHOL") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Alcohol</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>:" & ANTROW("DT_ALCOHOLREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(ANTROW("DT_ALCOHOLREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_DRUG")) AndAlso ANTROW("DT_DRUG") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Drug use</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_DRUGREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_DRUGREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_WORKPLAN")) AndAlso ANTROW("DT_WORKPLAN") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Work plan</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_WORKPLANREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_WORKPLANREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_EXERCISE")) AndAlso ANTROW("DT_EXERCISE") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Exercise</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("DT_EXERCISEREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("DT_EXERCISEREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
                                 If Not IsDBNull(ANTROW("DT_COITUS")) AndAlso ANTROW("DT_COITUS") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Coitus</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_COITUSREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_COITUSREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_REST")) AndAlso ANTROW("DT_REST") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Rest</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_RESTREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_RESTREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_TRAVEL")) AndAlso ANTROW("DT_TRAVEL") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Travel</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("DT_TRAVELREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("DT_TRAVELREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_PREMATURE")) AndAlso ANTROW("DT_PREMATURE") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Premature labour</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("DT_PREMATUREREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("DT_PREMATUREREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_PREGNANCY")) AndAlso ANTROW("DT_PREGNANCY") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Pregnancy Complications</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_PREGNANCYREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_PREGNANCYREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_PRENATAL")) AndAlso ANTROW("DT_PRENATAL") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Prenatal classes</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_PRENATALREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_PRENATALREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_DENTAL")) AndAlso ANTROW("DT_DENTAL") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Dental care</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_DENTALREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_DENTALREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("ANC_RSKJVD")) AndAlso ANTROW("ANC_RSKJVD") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Risk of IVD</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("ANC_RSKJVDREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("ANC_RSKJVDREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_BREASTFEED")) AndAlso ANTROW("DT_BREASTFEED") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Breast feeding</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>" & ":" & ANTROW("DT_BREASTFEEDREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>" & ":" & Server.HtmlEncode(ANTROW("DT_BREASTFEEDREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_NUTRITION")) AndAlso ANTROW("DT_NUTRITION") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Nutrition</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_NUTRITIONREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_NUTRITIONREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_DIET")) AndAlso ANTROW("DT_DIET") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Diet</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("DT_DIETREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("DT_DIETREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_BREASTCARE")) AndAlso ANTROW("DT_BREASTCARE") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Breast care</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_BREASTCAREREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_BREASTCAREREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_FMCOUNTS")) AndAlso ANTROW("DT_FMCOUNTS") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>FM Counts</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("DT_FMCOUNTSREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("DT_FMCOUNTSREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_PAINRELIEF")) AndAlso ANTROW("DT_PAINRELIEF") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Pain relief</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_PAINRELIEFREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_PAINRELIEFREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_DELIVERYTYPE")) AndAlso ANTROW("DT_DELIVERYTYPE") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Delivery type</td>")
-                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & ANTROW("DT_DELIVERYTYPEREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'> " & ":" & Server.HtmlEncode(ANTROW("DT_DELIVERYTYPEREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_LABOURSUPP")) AndAlso ANTROW("DT_LABOURSUPP") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Labour support</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_LABOURSUPPREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_LABOURSUPPREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_EARLYDISCHARGE")) AndAlso ANTROW("DT_EARLYDISCHARGE") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Early discharge</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_EARLYDISCHARGEREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_EARLYDISCHARGEREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_CIRCUMREM")) AndAlso ANTROW("DT_CIRCUMREM") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Circumcision</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>:" & ANTROW("DT_CIRCUMREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(ANTROW("DT_CIRCUMREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("DT_ROOM")) AndAlso ANTROW("DT_ROOM") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Room -in</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>: " & ANTROW("DT_ROOMREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_ROOMREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
                                 If Not IsDBNull(ANTROW("ANC_DTOTHER")) AndAlso ANTROW("ANC_DTOTHER") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Others</td>")
-                                    htmlStr.AppendLine("<td colspan='3'>:" & ANTROW("ANC_DTOTHERSREM") & "</td>")
+                                    htmlStr.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(ANTROW("ANC_DTOTHERSREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
 
@@ -1113,21 +1113,21 @@ Partial Class EMR_PrintPreview
                                 htmlStr.AppendLine("<td class='TableData'>" & i & "</td>")
                                 htmlStr.AppendLine("<td class='TableData'>" & dr("ORD_Date").ToString() & "</td>")
 
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_BloodGroup").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_Haemoglobin").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_Urine").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_RBS").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_GCT").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_GTT").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_HBSAG").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_HIV").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_VRDL").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_TSH").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_Platelet").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_HCV").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_HBA1C").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_FBS").ToString() & "</td>")
-                                htmlStr.AppendLine("<td class='TableData'>" & dr("ORC_PPBS").ToString() & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_BloodGroup").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_Haemoglobin").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_Urine").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_RBS").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_GCT").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_GTT").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_HBSAG").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_HIV").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_VRDL").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_TSH").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_Platelet").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_HCV").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_HBA1C").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_FBS").ToString()) & "</td>")
+                                htmlStr.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr("ORC_PPBS").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             Next
                             htmlStr.AppendLine("</table>")
@@ -1136,11 +1136,11 @@ Partial Class EMR_PrintPreview
 
                         htmlStr.AppendLine("<tr>")
                         htmlStr.AppendLine("<td style='width:15%;'>Investigation Remarks :</td>")
-                        htmlStr.AppendLine("<td style='width:85%;'>" & ANTROW("ANC_REVIEW").ToString() & "</td>")
+                        htmlStr.AppendLine("<td style='width:85%;'>" & Server.HtmlEncode(ANTROW("ANC_REVIEW").ToString()) & "</td>")
                         htmlStr.AppendLine("</tr>")
                         htmlStr.AppendLine("<tr>")
                         htmlStr.AppendLine("<td style='width:15%;'>DM/NIPT :</td>")
-                        htmlStr.AppendLine("<td style='width:85%;'>" & ANTROW("ACC_NIPT").ToString() & "</td>")
+                        htmlStr.AppendLine("<td style='width:85%;'>" & Server.HtmlEncode(ANTROW("ACC_NIPT").ToString()) & "</td>")
                         htmlStr.AppendLine("</tr>")
                         If Not IsDBNull(ANTROW("AND_TD1")) Then
                             htmlStr.AppendLine("<tr>")
@@ -1187,37 +1187,37 @@ Partial Class EMR_PrintPreview
                             If Not IsDBNull(ANTROW("ANC_USG1")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td style='width:15%;'>1<sup>st</sup></td>")
-                                htmlStr.AppendLine("<td style='width:85%;'>" & ANTROW("ANC_USG1") & "</td>")
+                                htmlStr.AppendLine("<td style='width:85%;'>" & Server.HtmlEncode(ANTROW("ANC_USG1").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_USG2")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>2<sup>st</sup></td>")
-                                htmlStr.AppendLine("<td>" & ANTROW("ANC_USG2") & "</td>")
+                                htmlStr.AppendLine("<td>" & Server.HtmlEncode(ANTROW("ANC_USG2").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_USG3")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>3<sup>st</sup></td>")
-                                htmlStr.AppendLine("<td>" & ANTROW("ANC_USG3") & "</td>")
+                                htmlStr.AppendLine("<td>" & Server.HtmlEncode(ANTROW("ANC_USG3").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_USG4")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>4<sup>st</sup></td>")
-                                htmlStr.AppendLine("<td>" & ANTROW("ANC_USG4") & "</td>")
+                                htmlStr.AppendLine("<td>" & Server.HtmlEncode(ANTROW("ANC_USG4").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_USG5")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>5<sup>st</sup></td>")
-                                htmlStr.AppendLine("<td>" & ANTROW("ANC_USG5") & "</td>")
+                                htmlStr.AppendLine("<td>" & Server.HtmlEncode(ANTROW("ANC_USG5").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_USG6")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td>6<sup>st</sup></td>")
-                                htmlStr.AppendLine("<td>" & ANTROW("ANC_USG6") & "</td>")
+                                htmlStr.AppendLine("<td>" & Server.HtmlEncode(ANTROW("ANC_USG6").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             htmlStr.AppendLine("</table>")
@@ -1287,13 +1287,13 @@ Partial Class EMR_PrintPreview
                             If Not IsDBNull(ANTROW("ANC_COUNSELING")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td style='width:15%;'>Counseling</td>")
-                                htmlStr.AppendLine("<td style='width:85%;'>" & ANTROW("ANC_COUNSELING") & "</td>")
+                                htmlStr.AppendLine("<td style='width:85%;'>" & Server.HtmlEncode(ANTROW("ANC_COUNSELING").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             If Not IsDBNull(ANTROW("ANC_FOLLOWUP")) Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td style='width:15%;'>Review/Follow up </td>")
-                                htmlStr.AppendLine("<td style='width:85%;'>" & ANTROW("ANC_FOLLOWUP") & "</td>")
+                                htmlStr.AppendLine("<td style='width:85%;'>" & Server.HtmlEncode(ANTROW("ANC_FOLLOWUP").ToString()) & "</td>")
                                 htmlStr.AppendLine("</tr>")
                             End If
                             htmlStr.AppendLine("</table>")
@@ -1303,9 +1303,9 @@ Partial Class EMR_PrintPreview
                         End If
                     End If
                     If dtSummaryData IsNot Nothing AndAlso dtSummaryData.Rows.Count > 0 Then
-                        Dim drSummary As DataRow = dtSummaryData.Rows(0)
+                        Dim drSummary As DataRow = row
 
-                        GynaePath += "<tr>"
+                        GynaePath = "<tr>"
                         GynaePath += "<td>"
                         GynaePath += "                       <div class='SubText'>"
                         GynaePath += "                           GYNAECOLOGY</div>"
@@ -1323,7 +1323,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Breast"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNBREAST").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNBREAST").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
 
                         End If
@@ -1332,7 +1332,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Per Abdomen"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNPERABDOMEN").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNPERABDOMEN").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNSUI").ToString().Trim() <> "" Then
@@ -1348,7 +1348,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Vulva"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNVULVA").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNVULVA").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNVAGINA").ToString().Trim() <> "" Then
@@ -1356,7 +1356,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Vagina"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNVAGINA").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNVAGINA").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNSPECULAUM").ToString().Trim() <> "" Then
@@ -1364,7 +1364,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Per Speculum"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNSPECULAUM").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNSPECULAUM").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNVIGINALEXAM").ToString().Trim() <> "" Then
@@ -1372,7 +1372,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Per Vaginal Examination"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNVIGINALEXAM").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNVIGINALEXAM").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNFORCINES").ToString().Trim() <> "" Then
@@ -1380,7 +1380,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Forcines"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNFORCINES").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNFORCINES").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNDIAGNOSIS").ToString().Trim() <> "" Then
@@ -1388,7 +1388,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Diagnosis"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNDIAGNOSIS").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNDIAGNOSIS").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNSPCOMMENTS").ToString().Trim() <> "" Then
@@ -1396,7 +1396,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Special Comments"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNSPCOMMENTS").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNSPCOMMENTS").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNADVICE").ToString().Trim() <> "" Then
@@ -1404,7 +1404,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Advice"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNADVICE").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNADVICE").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         If drSummary.Item("ANC_GYNFOLLOWUP").ToString().Trim() <> "" Then
@@ -1412,7 +1412,7 @@ Partial Class EMR_PrintPreview
                             GynaePath += "                          <td>"
                             GynaePath += "                              Follow up"
                             GynaePath += "                          </td>"
-                            GynaePath += "                          <td>" & drSummary.Item("ANC_GYNFOLLOWUP").ToString() & "</td>"
+                            GynaePath += "                          <td>" & Server.HtmlEncode(drSummary.Item("ANC_GYNFOLLOWUP").ToString()) & "</td>"
                             GynaePath += "                      </tr>"
                         End If
                         GynaePath += "                      <tr>"
@@ -1519,7 +1519,7 @@ Partial Class EMR_PrintPreview
                 InfertilityPath += "<div class='SubText'>INFERTILITY</div>"
                 For iLoop As Integer = 0 To dtinfert.Rows.Count - 1
                     If Request("EntryFrom") = "RANGEWISE" Or Request("EntryFrom") = "SHOWALL" Then
-                        htmlStr.AppendLine("<br/><br/><div class='SubText'> " & If(IsDBNull(dtinfert.Rows(iLoop)("VSD_DATE")), "", CDate(dtinfert.Rows(iLoop)("VSD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)) & "</div><br />")
+                        InfertilityPath += "<br/><br/><div class='SubText'> " & If(IsDBNull(dtinfert.Rows(iLoop)("VSD_DATE")), "", CDate(dtinfert.Rows(iLoop)("VSD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)) & "</div><br />"
                     End If
                     InfertilityPath += "   <div id='divInfertility' style='width: 100%; padding: 10px;"
                     InfertilityPath += "                       box-sizing: border-box;'>"
@@ -1528,31 +1528,31 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Chief Complaints"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td style='width: 80%;'>" & dtinfert.Rows(iLoop).Item("IFC_CHIEFCOMPLAINT").ToString() & "</td>"
+                    InfertilityPath += "                               <td style='width: 80%;'>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_CHIEFCOMPLAINT").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Married Life"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_MARRIEDLIFR").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_MARRIEDLIFR").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Medical History"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_MEDICALHISTORY").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_MEDICALHISTORY").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Surgical History"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_SURGICALHISTORY").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_SURGICALHISTORY").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Previous Infertility Treatment"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_PREVTREATMENT").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_PREVTREATMENT").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                       <div class='SubText'>"
@@ -1591,7 +1591,7 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Remarks"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_CYCLEREMARKS").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_CYCLEREMARKS").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                       <div class='SubText'>"
@@ -1627,19 +1627,19 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   LCB"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_LCB").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_LCB").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Family History"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_FAMILYHISTORY").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_FAMILYHISTORY").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Drug History"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_DRUGHISTORY").ToString() & " </td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_DRUGHISTORY").ToString()) & " </td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                       <div class='SubText'>"
@@ -1662,7 +1662,7 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Remarks"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_INFERTREMARKS").ToString() & " </td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_INFERTREMARKS").ToString()) & " </td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
@@ -1675,13 +1675,13 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Past Medical History"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_PASTMEDHISTORY").ToString() & " </td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_PASTMEDHISTORY").ToString()) & " </td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Past Surgical History"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_PASTSURGHISTORY").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_PASTSURGHISTORY").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                       <div class='SubText'>"
@@ -1721,7 +1721,7 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                                   Height "
                     InfertilityPath += "                                   " & dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString() & " cm"
                     InfertilityPath += "                               </td>"
-                    Dim dBMI As Double
+                    Dim dBMI As Double = 0
                     Dim dHtinmt As Double
                     If Val(dtinfert.Rows(iLoop).Item("IFN_WEIGHT").ToString()) > 0 And Val(dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString()) > 0 Then
 
@@ -1740,19 +1740,19 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   General Examination"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_GENERALEXAM").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_GENERALEXAM").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Breast Examination"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_BREASTEXAM").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_BREASTEXAM").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Abdominal Examination"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_ABDOMINALEXAM").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_ABDOMINALEXAM").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                       <div class='SubText'>"
@@ -1769,31 +1769,31 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Remarks"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_LOCALREMARKS").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_LOCALREMARKS").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Vulva"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_VULVA").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_VULVA").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Vagina"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_VAGINA").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_VAGINA").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Per Speculum"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_PERSPECULUM").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_PERSPECULUM").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Per Vaginal Examination"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_PERVIGINALEXAM").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_PERVIGINALEXAM").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                       <div class='SubText'>"
@@ -1803,25 +1803,25 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Blood"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td style='width: 20%;'>" & dtinfert.Rows(iLoop).Item("IFC_BLOOD").ToString() & "</td>"
+                    InfertilityPath += "                               <td style='width: 20%;'>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_BLOOD").ToString()) & "</td>"
                     InfertilityPath += "                               <td style='width: 10%; text-align: right;'>"
                     InfertilityPath += "                                   Urine"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td style='width: 20%;'>" & dtinfert.Rows(iLoop).Item("IFC_URINE").ToString() & "</td>"
+                    InfertilityPath += "                               <td style='width: 20%;'>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_URINE").ToString()) & "</td>"
                     InfertilityPath += "                               <td style='width: 10%; text-align: right;'>"
                     InfertilityPath += "                                   USG"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td style='width: 20%;'>" & dtinfert.Rows(iLoop).Item("IFC_USG").ToString() & "</td>"
+                    InfertilityPath += "                               <td style='width: 20%;'>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_USG").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Semen Analysis"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td style='width: 20%;'>" & dtinfert.Rows(iLoop).Item("IFC_SEMEN").ToString() & "</td>"
+                    InfertilityPath += "                               <td style='width: 20%;'>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_SEMEN").ToString()) & "</td>"
                     InfertilityPath += "                               <td style='width: 10%; text-align: right;'>"
                     InfertilityPath += "                                   HSG"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td style='width: 20%;'>" & dtinfert.Rows(iLoop).Item("IFC_HSG").ToString() & "</td>"
+                    InfertilityPath += "                               <td style='width: 20%;'>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_HSG").ToString()) & "</td>"
                     InfertilityPath += "                               <td style='width: 10%;'>"
                     InfertilityPath += "                               </td>"
                     InfertilityPath += "                               <td>"
@@ -1833,7 +1833,7 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Diagnsosis"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_DISGNOSIS").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_DISGNOSIS").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
@@ -1906,13 +1906,13 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                               <td style='width: 20%;'>"
                     InfertilityPath += "                                   Advice"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_ADVICE").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_ADVICE").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                           <tr>"
                     InfertilityPath += "                               <td>"
                     InfertilityPath += "                                   Follow up"
                     InfertilityPath += "                               </td>"
-                    InfertilityPath += "                               <td>" & dtinfert.Rows(iLoop).Item("IFC_FOLLOWUP").ToString() & "</td>"
+                    InfertilityPath += "                               <td>" & Server.HtmlEncode(dtinfert.Rows(iLoop).Item("IFC_FOLLOWUP").ToString()) & "</td>"
                     InfertilityPath += "                           </tr>"
                     InfertilityPath += "                       </table>"
                     InfertilityPath += "                   </div>"

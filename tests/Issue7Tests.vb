@@ -90,6 +90,13 @@ Public Class Issue7Tests
         Assert.That(html, Does.Contain("Normal breasts"))
         Assert.That(html, Does.Contain("INFERTILITY"))
         Assert.That(html, Does.Contain("Positive urine pregnancy test"))
+        Assert.That(html, Does.Contain("Breech &amp; 2.4 kg"))
+
+        ' All notes and all infertility visits: each note its own gynaecology, each visit its day and its own BMI.
+        html = client.GetText("Page=ANTENATALSUMMARY&PT_NO=TP1&DoCode=TD1&CallFrom=SHOWALL&EntryFrom=SHOWALL")
+        Assert.That(html.Split({"Normal breasts"}, StringSplitOptions.None).Length, [Is].EqualTo(2))
+        Assert.That(html, Does.Contain("<div class='SubText'> 10/06/2026</div>"))
+        Assert.That(html, Does.Match("BMI\s+28\.13 .*BMI\s+0\.00 "))
 
         html = client.GetText("Page=ANTENATALSUMMARY&PT_NO=TP1&DoCode=TD1&CallFrom=RANGEWISE&Fromdate=01/09/2026&ToDate=30/09/2026")
         Assert.That(html, Does.Contain("Pregnancy 13 weeks"))
