@@ -101,9 +101,9 @@ Partial Public Class EMR_PrintPreview
 
             If Len(Request("DoCode")) > 0 Then
                 doctorCriteria.Add("DoCode", "=", Request("DoCode"), "")
-                ' ElementAtOrDefault yields Nothing when no doctor matches the code. The next line
-                ' then throws, control goes to the Catch, and the preview is not filled.
-                objDoctor = objBLLDoctor.Retrieve(doctorCriteria).ElementAtOrDefault(0)
+                ' ElementAtOrDefault yields Nothing when no doctor matches the code. The empty
+                ' DoctorDto made above then stands in, so the doctor placeholders print blank.
+                objDoctor = If(objBLLDoctor.Retrieve(doctorCriteria).ElementAtOrDefault(0), objDoctor)
                 content = content.Replace("[DoctorName]", HtmlText(objDoctor.DocName.ToString()))
                 content = content.Replace("[DocQualification]", HtmlText(objDoctor.DocQualification.ToString()))
                 content = content.Replace("[Speciality]", HtmlText(objDoctor.Speciality.ToString()))
