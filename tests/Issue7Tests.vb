@@ -90,6 +90,13 @@ Public Class Issue7Tests
         Assert.That(html, Does.Contain("Normal breasts"))
         Assert.That(html, Does.Contain("INFERTILITY"))
         Assert.That(html, Does.Contain("Positive urine pregnancy test"))
+        Assert.That(html, Does.Contain("Breech &amp; 2.4 kg"))
+
+        ' All notes and all infertility visits: each note its own gynaecology, each visit its day and its own BMI.
+        html = client.GetText("Page=ANTENATALSUMMARY&PT_NO=TP1&DoCode=TD1&CallFrom=SHOWALL&EntryFrom=SHOWALL")
+        Assert.That(html.Split({"Normal breasts"}, StringSplitOptions.None).Length, [Is].EqualTo(2))
+        Assert.That(html, Does.Contain("<div class='SubText'> 10/06/2026</div>"))
+        Assert.That(html, Does.Match("BMI\s+28\.13 .*BMI\s+0\.00 "))
 
         html = client.GetText("Page=ANTENATALSUMMARY&PT_NO=TP1&DoCode=TD1&CallFrom=RANGEWISE&Fromdate=01/09/2026&ToDate=30/09/2026")
         Assert.That(html, Does.Contain("Pregnancy 13 weeks"))
@@ -124,6 +131,10 @@ Public Class Issue7Tests
         html = client.GetText("Page=SPECTACLEPRESCRIPTION&pt_no=TP1&VisitNo=7E1&OPIP=OP")
         Assert.That(html, Does.Contain("SPECTACLE PRESCRIPTION"))
         Assert.That(html, Does.Not.Contain("MARTA LOPEZ"))
+
+        html = client.GetText("Page=SPECTACLEPRESCRIPTION&pt_no=16EP1&VisitNo=16EE1&DoCode=TD2&OPIP=IP&EyeCode=969001")
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
+        Assert.That(html, Does.Contain("Drops 4 times a day &amp; review &lt; 2 weeks"))
     End Sub
 
     <Test>
@@ -144,6 +155,12 @@ Public Class Issue7Tests
         html = client.GetText("Page=SPECTACLEPRESCRIPTIONOLD&pt_no=TP2&VisitNo=TIP2&DoCode=TD2&OPIP=IP&EyeCode=7001")
         Assert.That(html, Does.Not.Contain("MARTA LOPEZ"))
         Assert.That(html, Does.Not.Contain("Early cataract"))
+
+        ' A right near sign without its value.
+        html = client.GetText("Page=SPECTACLEPRESCRIPTIONOLD&pt_no=16EP1&VisitNo=16EE1&DoCode=TD2&OPIP=IP&EyeCode=969001")
+        Assert.That(html, Does.Contain("-1.50"))
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
+        Assert.That(html, Does.Contain("Cornea clear &amp; quiet"))
     End Sub
 
     <Test>
@@ -166,6 +183,9 @@ Public Class Issue7Tests
         html = client.GetText("Page=EYEEXAMSUMMARY&Pt_No=TP2&VisitNo=TIP2&DoCode=TD2&Type=OP&VisitDate=21/11/2026")
         Assert.That(html, Does.Contain("Kenji Sato"))
         Assert.That(html, Does.Not.Contain("Eye Examination -"))
+
+        html = client.GetText("Page=EYEEXAMSUMMARY&Pt_No=16EP1&VisitNo=16EE1&DoCode=TD2&Type=IP&VisitDate=01/12/2026")
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
     End Sub
 
     <Test>
@@ -185,6 +205,9 @@ Public Class Issue7Tests
         html = client.GetText("Page=EYEEXAMINSUMMARY&Pt_No=TP1&VisitNo=7E1&DoCode=TD2&VisitDate=04/05/2026")
         Assert.That(html, Does.Contain("Marta Lopez"))
         Assert.That(html, Does.Not.Contain("Eye Examination -"))
+
+        html = client.GetText("Page=EYEEXAMINSUMMARY&Pt_No=16EP1&VisitNo=16EE1&DoCode=TD2&VisitDate=01/12/2026")
+        Assert.That(html, Does.Contain("Rose &amp; Crown Lane"))
     End Sub
 
     <Test>
@@ -213,6 +236,12 @@ Public Class Issue7Tests
         Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>None"))
         Assert.That(html, Does.Not.Contain("Isotretinoin</td>"))
         Assert.That(html, Does.Not.Contain("Fluence"))
+
+        ' No consultation of the doctor, or of the key, in the visit: the same defaults.
+        html = client.GetText("Page=LASERHAIRREMOVAL&PT_NO=TP1&DoCode=TD2&visitno=7V6&opnkey=")
+        Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>None"))
+        html = client.GetText("Page=LASERHAIRREMOVAL&PT_NO=TP1&DoCode=TD1&visitno=7V6&opnkey=969009")
+        Assert.That(html, Does.Contain("H/O Diabetes :</td><td><b>None"))
     End Sub
 
     <Test>
@@ -231,6 +260,9 @@ Public Class Issue7Tests
         html = client.GetText("Page=GRAPHICALASESS&Pt_No=TP1&VisitNo=7V4&DoCode=TD2")
         Assert.That(html, Does.Contain("Marta Lopez"))
         Assert.That(html, Does.Not.Contain("<img src='/TP1"))
+
+        html = client.GetText("Page=GRAPHICALASESS&Pt_No=16EP1&VisitNo=16EV1&DoCode=TD2")
+        Assert.That(html, Does.Contain("<div>Effusion &lt; 5 mm &amp; no tear</div>"))
     End Sub
 
 End Class
