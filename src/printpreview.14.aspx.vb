@@ -900,7 +900,7 @@ Partial Class EMR_PrintPreview
                                 bPhyExam = True
 
                             End If
-                            If Not IsDBNull(ANTROW("DT_CIRCUMREM")) AndAlso ANTROW("DT_CIRCUMREM") = "Y" Then
+                            If Not IsDBNull(ANTROW("DT_CIRCUM")) AndAlso ANTROW("DT_CIRCUM") = "Y" Then
                                 bPhyExam = True
 
                             End If
@@ -1051,7 +1051,7 @@ Partial Class EMR_PrintPreview
                                     htmlStr.AppendLine("<td colspan='3'>: " & Server.HtmlEncode(ANTROW("DT_EARLYDISCHARGEREM").ToString()) & "</td>")
                                     htmlStr.AppendLine("</tr>")
                                 End If
-                                If Not IsDBNull(ANTROW("DT_CIRCUMREM")) AndAlso ANTROW("DT_CIRCUMREM") = "Y" Then
+                                If Not IsDBNull(ANTROW("DT_CIRCUM")) AndAlso ANTROW("DT_CIRCUM") = "Y" Then
                                     htmlStr.AppendLine("<tr>")
                                     htmlStr.AppendLine("<td>Circumcision</td>")
                                     htmlStr.AppendLine("<td colspan='3'>:" & Server.HtmlEncode(ANTROW("DT_CIRCUMREM").ToString()) & "</td>")

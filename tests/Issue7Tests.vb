@@ -91,6 +91,7 @@ Public Class Issue7Tests
         Assert.That(html, Does.Contain("INFERTILITY"))
         Assert.That(html, Does.Contain("Positive urine pregnancy test"))
         Assert.That(html, Does.Contain("Breech &amp; 2.4 kg"))
+        Assert.That(html, Does.Match("<td>Circumcision</td>\s*<td colspan='3'>:Test circumcision after six weeks</td>"))
 
         ' All notes and all infertility visits: each note its own gynaecology, each visit its day and its own BMI.
         html = client.GetText("Page=ANTENATALSUMMARY&PT_NO=TP1&DoCode=TD1&CallFrom=SHOWALL&EntryFrom=SHOWALL")
