@@ -71,6 +71,7 @@ Partial Public Class EMR_PrintPreview
                 dtTemp = clsDoctor.GetLaserTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), "")
 
                 If dtTemp.Rows.Count = 0 Then
+                    dt.Clear()
                     dtTemp.Rows.Add(dtTemp.NewRow())
                 Else
                     If (dtTemp.Columns.Contains("OPN_KEY") AndAlso dtTemp.Rows(0)("OPN_KEY") Is DBNull.Value) Then
@@ -271,6 +272,7 @@ Partial Public Class EMR_PrintPreview
                 dtTemp = clsDoctor.GetLaserTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), Request("opnkey"))
 
                 If dtTemp.Rows.Count = 0 Then
+                    dt.Clear()
                     dtTemp.Rows.Add(dtTemp.NewRow())
                 Else
                     If (dtTemp.Columns.Contains("OPN_KEY") AndAlso dtTemp.Rows(0)("OPN_KEY") Is DBNull.Value) Then
