@@ -1,3 +1,6 @@
+Option Strict On
+Option Explicit On
+
 Partial Public Class EMR_PrintPreview
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState
