@@ -377,7 +377,7 @@ CREATE TABLE DYNAMIC_FORM_DATA (
     ICD_ENTDATE DATETIME NOT NULL
 );
 
--- Issue 6: certificates and request forms.
+-- Certificates and request forms.
 
 -- The hospital table under the name that generic single-field look-ups use (MH_CODE, MHC_DESC).
 CREATE VIEW MULTIHOSPITAL AS SELECT HO_CODE AS MH_CODE, MHC_DESC, MHC_ADDRESS1, MHC_ADDRESS2, MHC_PHONE, MHC_EMAIL FROM HOSPITAL;
@@ -1330,7 +1330,7 @@ CREATE TABLE IP_VITAL_SIGNS (
     USC_CODE TEXT REFERENCES USERS(USC_CODE)
 );
 
--- Specialty clinics (issue 7). The gynecology, infertility and antenatal records are written in an
+-- Specialty clinics. The gynecology, infertility and antenatal records are written in an
 -- outpatient consultation (OPN_KEY); the patient, visit, doctor and date are the consultation's.
 CREATE TABLE MARITAL_STATUS (
     MS_CODE TEXT PRIMARY KEY,

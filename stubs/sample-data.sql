@@ -15,7 +15,7 @@ INSERT INTO INFO_SOURCE VALUES ('S1', 'Television');
 INSERT INTO APPOINTMENT VALUES (501, 'H01', 'MORNING', 'S', 'Peter Novak', '22 Pine Lane, Riverside', '555-0311', 'p.novak@example.com', '555-0312', 'D02', 'M', '1975-02-03 00:00:00', 'S1', NULL);
 INSERT INTO WARD (NSC_CODE, nsc_desc) VALUES ('W1', 'General Ward A');
 INSERT INTO IP_ADMISSION (IP_NO, PT_NO, IPD_DATE, IPD_DISCHARGEDATE, DO_CODE, NSC_CODE, BDC_NO) VALUES ('IP9001', 'P1001', '2026-12-10 09:30:00', NULL, 'D01', 'W1', 'A-12');
--- Issue 6: certificates and request forms. U01 may print wound certificates as originals, U02 as duplicates.
+-- Certificates and request forms. U01 may print wound certificates as originals, U02 as duplicates.
 INSERT INTO MENU (CMENU_CODE, CMENU_UNIQUEID, CMENU_DESC, CMENU_MODULE, CMENU_TYPE) VALUES ('6M01', 'ACCWOUNDREGPRINTORG', 'Accident register: print original', 'WE', 'S');
 INSERT INTO MENU (CMENU_CODE, CMENU_UNIQUEID, CMENU_DESC, CMENU_MODULE, CMENU_TYPE) VALUES ('6M02', 'ACCWOUNDREGPRINTDUP', 'Accident register: print duplicate', 'WE', 'S');
 INSERT INTO MENU (CMENU_CODE, CMENU_UNIQUEID, CMENU_DESC, CMENU_MODULE, CMENU_TYPE) VALUES ('6M03', 'EMRPRINTPREVIEW', 'Print preview', 'WE', 'M');
@@ -86,7 +86,7 @@ INSERT INTO MOBAPP_SETTINGS (MSC_SLNO, MSC_HOSTIPADDRESS, msc_chatbotSendURL) VA
 INSERT INTO EMR_ITEM (EMI_SLNO, OPN_KEY, ITEM_TYPE, ITEM_CODE, DESCRIPTION, REMARKS, Period, PERIODTYPE) VALUES (3001, 3001, '1', '3C1', 'Cough', 'Dry, worse at night', 1, 2);
 INSERT INTO EMR_ITEM (EMI_SLNO, OPN_KEY, ITEM_TYPE, ITEM_CODE, DESCRIPTION, REMARKS, Period, PERIODTYPE) VALUES (3002, 3001, '1', '3C2', 'Fever', 'Up to 38.5 C', 3, 1);
 INSERT INTO EMR_ITEM (EMI_SLNO, OPN_KEY, ITEM_TYPE, ITEM_CODE, DESCRIPTION, REMARKS) VALUES (3003, 3001, '8', '3P1', 'Treatment Plan', 'Antibiotics for five days, review in two weeks');
--- Physiotherapy (issue 8): two outpatient requests and one inpatient request, their schedules and notes.
+-- Physiotherapy: two outpatient requests and one inpatient request, their schedules and notes.
 INSERT INTO PHYSIO_SESSION (PSC_CODE, PSC_DESC) VALUES (81, 'Morning');
 INSERT INTO PHYSIO_SESSION (PSC_CODE, PSC_DESC) VALUES (82, 'Evening');
 INSERT INTO PHYSIO_PROCEDURE (PDC_CODE, PDC_DESC) VALUES ('8P1', 'Ultrasound therapy');
@@ -116,7 +116,7 @@ INSERT INTO PHYSIO_NOTE_THERAPIST (PTD_SLNO, DO_CODE) VALUES (8002, 'D02');
 INSERT INTO PHYSIO_NOTE_THERAPIST (PTD_SLNO, DO_CODE) VALUES (8002, 'D01');
 INSERT INTO PHYSIO_NOTE_THERAPIST (PTD_SLNO, DO_CODE) VALUES (8003, 'D02');
 INSERT INTO PHYSIO_NOTE_THERAPIST (PTD_SLNO, DO_CODE) VALUES (8004, 'D02');
--- Dynamic forms (issue 8): a pain assessment form and the values saved for it at three consultations.
+-- Dynamic forms: a pain assessment form and the values saved for it at three consultations.
 INSERT INTO DYNAMIC_CONTROL_TYPE (EDC_CONTROLTYPE, EDC_PRINTHTML) VALUES ('NEWDIV', '<div class=''DynSection''><h4>[Label]</h4>[Children]</div>');
 INSERT INTO DYNAMIC_CONTROL_TYPE (EDC_CONTROLTYPE, EDC_PRINTHTML) VALUES ('JUMPCHECKBOX', '<div class=''DynField''><b>[Label]</b> : [Value]</div><div class=''DynJump'' style=''margin-left:20px;''>[Children]</div>');
 INSERT INTO DYNAMIC_CONTROL_TYPE (EDC_CONTROLTYPE, EDC_PRINTHTML) VALUES ('LABEL', '<div class=''DynLabel''>[Label]</div>');
@@ -138,7 +138,7 @@ INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_D
 INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_DATA, ICD_ENTDATE) VALUES (8006, 8008, 'P1002', '8OPN2', NULL, 'Avoid lifting above the head', '2026-10-05 09:30:00');
 INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_DATA, ICD_ENTDATE) VALUES (8007, 8002, 'P1001', NULL, '8ICN1', 'Chest wall', '2026-12-11 08:00:00');
 INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_DATA, ICD_ENTDATE) VALUES (8008, 8003, 'P1001', NULL, '8ICN1', '3', '2026-12-11 08:00:00');
--- Patient files, lab and radiology (issue 4): P1001's and P1002's document folders and files (the
+-- Patient files, lab and radiology: P1001's and P1002's document folders and files (the
 -- images sit under src/img/PatientFiles), a file of a discharge summary; lab bills of P1001 (a
 -- result of every kind) and P1002, radiology reports (RTF and HTML), radiology ordered on the body
 -- picture in visits 301 and 302, microbiology and MRI requests of the same visits.
@@ -241,7 +241,7 @@ INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (40
 INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (4002, 4001, 'S', 'MR ANGIOGRAPHY');
 INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (4003, 4001, 'O', 'CERVICAL SPINE SCREENING');
 INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (4004, 4002, 'R', 'RIGHT KNEE');
--- Inpatient prints (issue 5): a second admission (P1002), the doctors' rounds on both admissions
+-- Inpatient prints: a second admission (P1002), the doctors' rounds on both admissions
 -- (today's and yesterday's, so the Doctor's Orders of the day have rows) and what was ordered in
 -- them: ward medicines (one given at several times, one stopped, post-op orders) and investigations.
 INSERT INTO IP_ADMISSION (IP_NO, PT_NO, IPD_DATE, IPD_DISCHARGEDATE, DO_CODE, NSC_CODE, BDC_NO) VALUES ('5IP2', 'P1002', '2026-12-08 14:20:00', NULL, 'D02', 'W1', 'A-15');
@@ -258,7 +258,7 @@ INSERT INTO IP_PRESCRIPTION (IPP_SLNO, OPN_KEY, IP_NO, PrescDate, itemslno, Item
 INSERT INTO INVESTIGATION_ORDER (INV_SLNO, IP_NO, DISCHARGE, DO_CODE, INV_TYPE, INV_GROUP, Description, CPT, Qty, Remarks, IP_OPNKEY, ORDER_DATE) VALUES (5001, 'IP9001', 'N', 'D01', 1, 'Haematology', 'COMPLETE BLOOD COUNT', '85025', 1, 'Before 8 am', 5001, datetime('now', 'localtime', 'start of day', '+9 hours'));
 INSERT INTO INVESTIGATION_ORDER (INV_SLNO, IP_NO, DISCHARGE, DO_CODE, INV_TYPE, INV_GROUP, Description, CPT, Qty, Remarks, IP_OPNKEY, ORDER_DATE) VALUES (5002, 'IP9001', 'N', 'D01', 2, 'Radiology', 'CHEST X-RAY PORTABLE', '71045', 1, NULL, 5002, datetime('now', 'localtime', 'start of day', '-1 day', '+9 hours'));
 INSERT INTO INVESTIGATION_ORDER (INV_SLNO, IP_NO, DISCHARGE, DO_CODE, INV_TYPE, INV_GROUP, Description, CPT, Qty, Remarks, IP_OPNKEY, ORDER_DATE) VALUES (5003, '5IP2', 'N', 'D02', 2, 'Radiology', 'X-RAY LEFT FEMUR AP/LATERAL', '73552', 1, 'After the plaster', 5003, datetime('now', 'localtime', 'start of day', '+10 hours'));
--- Pre-discharge summaries (issue 5): the items the print shows, the summaries of both admissions
+-- Pre-discharge summaries: the items the print shows, the summaries of both admissions
 -- and the operation on P1002's.
 INSERT INTO CLINICAL_SUMMARY_TEMPLATE (DTC_SLNO, DTC_DISPLAYDESC, DTC_PREDISDBCOULMNNAME, DTC_ORDER) VALUES (501, 'Presenting Complaints', 'CS_COMPLAINTS', 1);
 INSERT INTO CLINICAL_SUMMARY_TEMPLATE (DTC_SLNO, DTC_DISPLAYDESC, DTC_PREDISDBCOULMNNAME, DTC_ORDER) VALUES (502, 'History', 'CS_HISTORY', 2);
@@ -269,7 +269,7 @@ INSERT INTO CLINICAL_SUMMARY_TEMPLATE (DTC_SLNO, DTC_DISPLAYDESC, DTC_PREDISDBCO
 INSERT INTO CLINICAL_SUMMARY (CS_SLNO, IP_NO, PT_NO, DO_CODE, OPN_KEY, CV_SLNO, CS_DATE, CS_COMPLAINTS, CS_HISTORY, CS_EXAMINATION, CS_INVESTIGATIONS, CS_COURSE, CS_CONDITION) VALUES (5001, 'IP9001', 'P1001', 'D01', 5001, '5CV1', '2026-12-14 17:00:00', 'Fever and productive cough for five days', 'Smoker, 10 pack-years', 'Crackles at the right base', 'Chest X-ray: right lower lobe consolidation', 'Improved on intravenous antibiotics', 'Stable, afebrile for 48 hours');
 INSERT INTO CLINICAL_SUMMARY (CS_SLNO, IP_NO, PT_NO, DO_CODE, OPN_KEY, CV_SLNO, CS_DATE, CS_COMPLAINTS, CS_HISTORY, CS_EXAMINATION, CS_INVESTIGATIONS, CS_COURSE, CS_CONDITION) VALUES (5002, '5IP2', 'P1002', 'D02', 5003, '5CV2', '2026-12-14 16:00:00', 'Pain and swelling of the left thigh after a fall', NULL, 'Deformity of the left thigh', 'X-ray: mid-shaft fracture of the left femur', 'Intramedullary nailing on 09/12/2026', 'Walking with a frame');
 INSERT INTO OPERATION_NOTE (OPR_SLNO, IP_NO, PT_NO, DO_CODE, OT_DATE, SP_CODE, SP_NAME, OPER_FINDINGS, DESC_PROC, POSTOPER) VALUES (5001, '5IP2', 'P1002', 'D02', '2026-12-09 08:30:00', '5SP1', 'Intramedullary nailing, left femur', 'Transverse mid-shaft fracture', 'Closed reduction and locked nailing', 'Fracture shaft of the left femur, fixed');
--- Discharge medication (issue 5): the discharge summaries of both admissions, their medicines (one
+-- Discharge medication: the discharge summaries of both admissions, their medicines (one
 -- taken at several times, one changed later), advice as text and as a list, and diagnoses.
 INSERT INTO DISCHARGE_SUMMARY (DS_SLNO, IP_NO, PT_NO, DO_CODE, CV_SLNO, TR_SLNO, DS_DATE, OthAdvice) VALUES (5001, 'IP9001', 'P1001', 'D01', '5CV1', NULL, '2026-12-15 11:00:00', 'Stop smoking.
 Review in the chest clinic after two weeks.');
@@ -285,11 +285,11 @@ INSERT INTO DISCHARGE_OTHER_ADVICE (DS_SLNO, OthItemSlno, IP_NO, OthMedName, Oth
 INSERT INTO DISCHARGE_DIAGNOSIS (DDG_SLNO, DS_SLNO, PT_NO, ICD_CODE, ICC_DESC, "PRIMARY", ODN_REPORT) VALUES (5001, 5001, 'P1001', 'J18.1', 'Lobar pneumonia, unspecified organism', 1, 0);
 INSERT INTO DISCHARGE_DIAGNOSIS (DDG_SLNO, DS_SLNO, PT_NO, ICD_CODE, ICC_DESC, "PRIMARY", ODN_REPORT) VALUES (5002, 5001, 'P1001', 'J44.9', 'Chronic obstructive pulmonary disease', 2, 1);
 INSERT INTO DISCHARGE_DIAGNOSIS (DDG_SLNO, DS_SLNO, PT_NO, ICD_CODE, ICC_DESC, "PRIMARY", ODN_REPORT) VALUES (5003, 5002, 'P1002', 'S72.3', 'Fracture of shaft of femur', 1, 0);
--- Admission histories (issue 5) of both admissions.
+-- Admission histories of both admissions.
 INSERT INTO ADMISSION_HISTORY (AH_SLNO, PT_NO, VISIT_NO, PAT_TYPE, DO_CODE, AHD_VSDDATE, AHC_EDDATE, AHC_COMPLAINTS, AHC_HISTORY, AHN_RESPIRATION, AHN_PULSE, AHN_SBP, AHN_DBP, AHN_TEMPRATURE, AHN_WEIGHT, AHC_EXAM, AHC_DIAGNOSIS, AHC_PLAN, AHC_ISOLATION, AHC_VITALSIGN, AHC_DIET, AHC_ACTIVITY, AHN_COST) VALUES (5001, 'P1001', 'IP9001', 'IP', 'D01', '2026-12-10 00:00:00', '2026-12-10 10:15:00', 'Fever for five days
 Cough with sputum', 'Smoker', 24, 104, 128, 82, 38.9, 78, 'Crackles at the right base', 'Community-acquired pneumonia', 'IV antibiotics, oxygen as needed', 'Droplet', 'Four-hourly', 'Soft diet', 'Bed rest', 45000);
 INSERT INTO ADMISSION_HISTORY (AH_SLNO, PT_NO, VISIT_NO, PAT_TYPE, DO_CODE, AHD_VSDDATE, AHC_EDDATE, AHC_COMPLAINTS, AHC_HISTORY, AHN_RESPIRATION, AHN_PULSE, AHN_SBP, AHN_DBP, AHN_TEMPRATURE, AHN_WEIGHT, AHC_EXAM, AHC_DIAGNOSIS, AHC_PLAN, AHC_ISOLATION, AHC_VITALSIGN, AHC_DIET, AHC_ACTIVITY, AHN_COST) VALUES (5002, 'P1002', '5IP2', 'IP', 'D02', '2026-12-08 00:00:00', '2026-12-08 15:00:00', 'Fall from a ladder, left thigh pain', NULL, 18, 96, 118, 76, 37.1, 61, 'Shortening of the left leg', 'Fracture shaft of the left femur', 'Nailing tomorrow', NULL, 'Hourly for 6 hours', 'Nil by mouth after midnight', 'Strict bed rest', 120000);
--- Emergency discharge summaries (issue 5): the emergency visits of P1001 and P1002, their nursing
+-- Emergency discharge summaries: the emergency visits of P1001 and P1002, their nursing
 -- assessments with the arrival times, diagnoses, infusions and medicines given (by nurse users with
 -- profiles) and the discharge summaries.
 INSERT INTO USER_PROFILE (US_CODE, UserShortName) VALUES ('U02', 'Nurse Omar');
@@ -306,15 +306,15 @@ INSERT INTO ER_MEDICATION (ERM_SLNO, OPN_KEY, EDIT_TIME, MedicineName, GenericNa
 INSERT INTO ER_MEDICATION (ERM_SLNO, OPN_KEY, EDIT_TIME, MedicineName, GenericName, Dosage, UOM, Route, DO_CODE, GIVEN_TIME, GIVEN_BY, CHECKED_BY) VALUES (5102, 5102, '2026-12-13 07:50:00', 'TAB. ACECLOFENAC', NULL, '100', 'MG', 'Oral', 'D02', '2026-12-13 07:55:00', 'U02', 'U01');
 INSERT INTO ER_DISCHARGE_SUMMARY (ODC_SLNO, PT_NO, VISIT_NO, DO_CODE, HO_CODE, ODC_DISDATE, ODC_ADMISSIONREASON, ODC_COMORBID, ODC_FINDINGS, ODC_DISCHARGECONDITION, ODC_OTHERINSTRUCTION, ODC_FOLLOWUPAPPREQ, ODC_MEDICATIONINSTRUCTION, ODC_DIETINSTRUCTION, ODC_HOMECAREINSTRUCTION, ODC_TRANSPORTATIONMODE, ODC_Transportationothdesc, ODC_SIGNAUTH) VALUES (5101, 'P1001', '5V1', 'D01', 'H01', '2026-12-13 02:00:00', 'Chest pain at rest', 'Smoker', 'ECG and troponin normal', 'Pain free', 'Avoid heavy meals at night', 'Y', 'Y', 'Y', 'N', '1', NULL, 'Y');
 INSERT INTO ER_DISCHARGE_SUMMARY (ODC_SLNO, PT_NO, VISIT_NO, DO_CODE, HO_CODE, ODC_DISDATE, ODC_ADMISSIONREASON, ODC_COMORBID, ODC_FINDINGS, ODC_DISCHARGECONDITION, ODC_OTHERINSTRUCTION, ODC_FOLLOWUPAPPREQ, ODC_MEDICATIONINSTRUCTION, ODC_DIETINSTRUCTION, ODC_HOMECAREINSTRUCTION, ODC_TRANSPORTATIONMODE, ODC_Transportationothdesc, ODC_SIGNAUTH) VALUES (5102, 'P1002', '5V2', 'D02', 'H01', '2026-12-13 09:30:00', 'Twisted right ankle', NULL, 'X-ray: no fracture', 'Walking with support', NULL, 'N', 'Y', NULL, 'Y', '2', 'Taxi', 'N');
--- Post-operative orders (issue 5) on P1001's admission too (P1002's ondansetron is one already).
+-- Post-operative orders on P1001's admission too (P1002's ondansetron is one already).
 INSERT INTO IP_PRESCRIPTION (IPP_SLNO, OPN_KEY, IP_NO, PrescDate, itemslno, ItemCode, MedicineName, Dosage, UOM, MultipleFreq, Frequency, Route, Period, PeriodTypeDesc, Total_Qty, Status, Presctype) VALUES (5006, 5002, 'IP9001', datetime('now', 'localtime', 'start of day', '-1 day', '+14 hours'), 2, '5M06', 'NEB. SALBUTAMOL 2.5 MG', 2.5, 'MG', 'true', NULL, 'Inhalation', 2, 'Days', 6, 3, 'Post-Op');
 INSERT INTO IP_PRESCRIPTION_DOSAGE (IMD_SLNO, OPN_KEY, IP_NO, ItemCode, Dose, DoseTime, Frequency, LINE_NO) VALUES (5003, 5002, 'IP9001', '5M06', 2.5, '14:00', 'Afternoon', 1);
 INSERT INTO IP_PRESCRIPTION_DOSAGE (IMD_SLNO, OPN_KEY, IP_NO, ItemCode, Dose, DoseTime, Frequency, LINE_NO) VALUES (5004, 5002, 'IP9001', '5M06', 2.5, '22:00', 'Night', 2);
--- Nursing assessment summaries (issue 5) on both admissions (the visit number of an inpatient is its IP number).
+-- Nursing assessment summaries on both admissions (the visit number of an inpatient is its IP number).
 INSERT INTO CAREDESK_SETTINGS (HO_CODE, CDS_ASSESSMENTAPPROVAL) VALUES ('H01', 'Y');
 INSERT INTO NURSE_ASSESSMENT (NA_SLNO, PT_NO, VISIT_NO, NA_TYPE, HO_CODE, OPN_KEY, DO_CODE, NA_ENTRYFROM, NA_DATE, NAD_ARRIVALTIME, NA_SUMMARY) VALUES (5103, 'P1001', 'IP9001', 'NURSEASSESSMENT', 'H01', NULL, 'D01', 'WARD', '2026-12-14 08:00:00', NULL, '<table><tr><td>Fall risk</td><td>Low</td></tr><tr><td>Pressure sores (Braden)</td><td>19</td></tr><tr><td>Pain score</td><td>2/10</td></tr></table>');
 INSERT INTO NURSE_ASSESSMENT (NA_SLNO, PT_NO, VISIT_NO, NA_TYPE, HO_CODE, OPN_KEY, DO_CODE, NA_ENTRYFROM, NA_DATE, NAD_ARRIVALTIME, NA_SUMMARY) VALUES (5104, 'P1002', '5IP2', 'NURSEASSESSMENT', 'H01', NULL, 'D02', 'WARD', '2026-12-14 09:00:00', NULL, '<table><tr><td>Fall risk</td><td>High, bed rails up</td></tr><tr><td>Pain score</td><td>5/10</td></tr></table>');
--- Anaesthesia records (issue 5): a bronchoscopy on P1001's admission and the femur nailing on
+-- Anaesthesia records: a bronchoscopy on P1001's admission and the femur nailing on
 -- P1002's, their people and items, monitoring slots, and the vital signs of both admissions (and of
 -- P1002's emergency visit, for the outpatient branch).
 INSERT INTO THEATRE (THC_CODE, THC_DESC) VALUES ('5T1', 'Main Theatre 1');
@@ -342,7 +342,7 @@ INSERT INTO ANAESTHESIA_MONITORING (AMD_SLNO, AN_CODE, AMD_TIMEFROM, AMD_TIMETO,
 INSERT INTO IP_VITAL_SIGNS (VTD_SLNO, IP_NO, VTD_DATE, Temperature, FarenHeat, Pulse, Respiration, SBP, DBP, PCO2, SPO2, ETCO2, HCO3, CVP, PH, USC_CODE) VALUES (5001, 'IP9001', '2026-12-13 10:30:00', 37.2, 98.96, 92, 20, 126, 80, 41, 95, 35, 24, NULL, 7.41, 'U02');
 INSERT INTO IP_VITAL_SIGNS (VTD_SLNO, IP_NO, VTD_DATE, Temperature, FarenHeat, Pulse, Respiration, SBP, DBP, PCO2, SPO2, ETCO2, HCO3, CVP, PH, USC_CODE) VALUES (5002, '5IP2', '2026-12-09 07:45:00', 36.8, 98.24, 88, 16, 112, 70, 38, 99, 33, 23, 8, 7.39, 'U02');
 INSERT INTO VITAL_SIGNS (VT_SLNO, PT_NO, VISIT_TYPE, VISIT_NO, ENT_DATE, Temperature, UNIT_TEMP, Pulse, Respiration, SBP, DBP, HR, SPO2, CRT, VT_CANCELLED) VALUES (5001, 'P1002', 1, '5V2', '2026-12-13 07:35:00', 37, 'C', 90, 18, 122, 78, 90, 98, 2, 'N');
--- Specialty clinics (issue 7): Aisha Khan's (P1002) infertility visit 71V1 and antenatal visits 71V2 and
+-- Specialty clinics: Aisha Khan's (P1002) infertility visit 71V1 and antenatal visits 71V2 and
 -- 71V3 with their gynecology, infertility and antenatal records; laser hair removal of P1002 (71V1) and
 -- John Smith (P1001, 71V4); eye examinations with spectacle prescriptions of both (71E1, 71E2 and, on
 -- admission IP9001, an old-format one); saved images.

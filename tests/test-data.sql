@@ -12,7 +12,7 @@ INSERT INTO WARD (NSC_CODE, nsc_desc) VALUES ('TW1', 'Test Ward');
 INSERT INTO IP_ADMISSION (IP_NO, PT_NO, IPD_DATE, IPD_DISCHARGEDATE, DO_CODE, NSC_CODE, BDC_NO) VALUES ('TIP1', 'TP1', '2026-12-01 08:00:00', NULL, 'TD1', 'TW1', 'B-7');
 INSERT INTO IP_ADMISSION (IP_NO, PT_NO, IPD_DATE, IPD_DISCHARGEDATE, DO_CODE, NSC_CODE, BDC_NO) VALUES ('5IP1', 'TP1', '2026-11-01 08:00:00', '2026-11-03 10:00:00', 'TD1', 'TW1', 'B-5');
 INSERT INTO IP_ADMISSION (IP_NO, PT_NO, IPD_DATE, IPD_DISCHARGEDATE, DO_CODE, NSC_CODE, BDC_NO) VALUES ('TIP2', 'TP2', '2026-11-20 10:00:00', '2026-11-25 12:00:00', 'TD2', 'TW1', 'B-9');
--- Issue 6: certificates and request forms. 6U1 prints wound certificates as originals, 6U2 as duplicates.
+-- Certificates and request forms. 6U1 prints wound certificates as originals, 6U2 as duplicates.
 INSERT INTO USERS (USC_CODE, USC_NAME, HO_CODE) VALUES ('6U1', 'olga original', 'T01');
 INSERT INTO USERS (USC_CODE, USC_NAME, HO_CODE) VALUES ('6U2', 'dora duplicate', 'T01');
 INSERT INTO MENU (CMENU_CODE, CMENU_UNIQUEID, CMENU_DESC, CMENU_MODULE, CMENU_TYPE) VALUES ('6M1', 'ACCWOUNDREGPRINTORG', 'Accident register: print original', 'WE', 'S');
@@ -48,7 +48,7 @@ INSERT INTO CONSENT_PROCEDURE (CP_SLNO, CONSENT_CODE, CP_TYPE, description) VALU
 INSERT INTO CONSENT_PROCEDURE (CP_SLNO, CONSENT_CODE, CP_TYPE, description) VALUES (6003, 6002, 'S', 'Calf wound debridement');
 INSERT INTO REFERENCE_REQUEST (VRQ_SLNO, PT_NO, DO_CODE, CMODULE, VRD_VISITDATE, VREQTODATE, VREQTODOCODE, VRC_REQTYPE, VISITREMARKS, ReplyRemark) VALUES (6001, 'TP1', 'TD1', 'EMR', '2026-12-02 00:00:00', '11:15 AM', 'TD2', 'U', 'Thumb numbness: nerve injury?', 'Digital nerve intact.');
 INSERT INTO REFERENCE_REQUEST (VRQ_SLNO, PT_NO, DO_CODE, CMODULE, VRD_VISITDATE, VREQTODATE, VREQTODOCODE, VRC_REQTYPE, VISITREMARKS, ReplyRemark) VALUES (6002, 'TP2', 'TD2', 'EMR', '2026-11-18 00:00:00', '03:30 PM', 'TD1', 'E', 'Chest pain during the stay.', NULL);
--- Outpatient slips (issue 3): TP1's consultation 3101 with medicines (one taken at several times,
+-- Outpatient slips: TP1's consultation 3101 with medicines (one taken at several times,
 -- one with its frequency in the regional language), its review visit 3103 with a token; TP2's
 -- consultation 3102 and 3104 without medicines; diagnoses, allergies, investigations (and one for
 -- after TIP1's discharge), certificates, vaccinations, the portal user and the chat-bot settings.
@@ -78,7 +78,7 @@ INSERT INTO IMMUNIZATION (IMM_SLNO, PT_NO, IMM_TYPE, VACC_CODE, AGE, VACCINATION
 INSERT INTO IMMUNIZATION (IMM_SLNO, PT_NO, IMM_TYPE, VACC_CODE, AGE, VACCINATION, DUE_DATE, END_DUEDATE, GIVEN_DATE, IMM_OPTIONAL) VALUES (3104, 'TP2', 'NIS', '3V4', '10 Years', 'Tdap', '1980-09-20 00:00:00', '1980-10-20 00:00:00', '1980-09-25 00:00:00', 'N');
 INSERT INTO PORTAL_SETTINGS (HO_CODE, PSC_DEFPORTALUSCODE) VALUES ('T01', 'TU1');
 INSERT INTO MOBAPP_SETTINGS (MSC_SLNO, MSC_HOSTIPADDRESS, msc_chatbotSendURL) VALUES (3, 'http://127.0.0.1:8471', 'http://127.0.0.1:8525/SendMessage');
--- Issue 8: physiotherapy requests of TP1 (outpatient) and TP2 (inpatient, TIP2), and a dynamic form.
+-- Physiotherapy requests of TP1 (outpatient) and TP2 (inpatient, TIP2), and a dynamic form.
 INSERT INTO PHYSIO_SESSION (PSC_CODE, PSC_DESC) VALUES (83, 'Dawn Session');
 INSERT INTO PHYSIO_PROCEDURE (PDC_CODE, PDC_DESC) VALUES ('8T1', 'Test Traction');
 INSERT INTO PHYSIO_PROCEDURE (PDC_CODE, PDC_DESC) VALUES ('8T2', 'Test Cryotherapy');
@@ -112,7 +112,7 @@ INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_D
 INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_DATA, ICD_ENTDATE) VALUES (8102, 8103, 'TP1', '8TOPN1', NULL, 'Yes', '2026-09-01 11:00:00');
 INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_DATA, ICD_ENTDATE) VALUES (8103, 8104, 'TP1', '8TOPN1', NULL, 'Inner value', '2026-09-01 11:00:00');
 INSERT INTO DYNAMIC_FORM_DATA (ICC_SLNO, EDN_SLNO, PT_NO, OPNKEY, ICNSLNO, ICC_DATA, ICD_ENTDATE) VALUES (8104, 8105, 'TP2', NULL, '8TICN2', 'Beta value', '2026-11-22 08:00:00');
--- Issue 4: TP1's visit 4T1 and TP2's visit 4T2 (complaints, diagnoses), their document folders
+-- Patient files, lab and radiology: TP1's visit 4T1 and TP2's visit 4T2 (complaints, diagnoses), their document folders
 -- and files, files of discharge summaries 4101 and 4102; lab bills of TP1 (Haemoglobin low,
 -- urea normal, an RTF smear report with its impression, interpretation and addenda, a test
 -- without result yet) and TP2 (urea high), CT and X-ray reports (RTF and HTML); radiology
@@ -176,7 +176,7 @@ INSERT INTO MRI_REQUEST (MR_SLNO, PT_NO, DO_CODE, VISIT_SLNO, MR_REQDATE, Diagno
 INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (4101, 4101, 'R', 'BRAIN WITH CONTRAST');
 INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (4102, 4101, 'S', 'MR VENOGRAPHY');
 INSERT INTO MRI_REQUEST_STUDY (MRS_SLNO, MR_SLNO, MRI_TYPE, MRI_DESC) VALUES (4103, 4102, 'R', 'INTERNAL AUDITORY CANALS');
--- Issue 5: inpatient prints. Doctor's rounds: TIP1 today (two medicines, one at several times, an
+-- Inpatient prints. Doctor's rounds: TIP1 today (two medicines, one at several times, an
 -- investigation) and on 02/12/2026 (a stopped medicine, a post-op order, an investigation); TIP2
 -- today (only a stopped medicine, an investigation) and on 22/11/2026 (medicines, a post-op order).
 INSERT INTO IP_CONSULTATION (OPN_KEY, IP_NO, PT_NO, DO_CODE, ICN_DATE, CV_SLNO, TR_SLNO, IPOthrAdvice) VALUES (5101, 'TIP1', 'TP1', 'TD1', datetime('now', 'localtime', 'start of day', '+8 hours'), '5TCV1', NULL, 'Test advice: daily weight');
@@ -251,7 +251,7 @@ INSERT INTO ANAESTHESIA_MONITORING (AMD_SLNO, AN_CODE, AMD_TIMEFROM, AMD_TIMETO,
 INSERT INTO IP_VITAL_SIGNS (VTD_SLNO, IP_NO, VTD_DATE, Temperature, FarenHeat, Pulse, Respiration, SBP, DBP, PCO2, SPO2, ETCO2, HCO3, CVP, PH, USC_CODE) VALUES (5101, 'TIP1', '2026-12-02 12:30:00', 36.9, 98.42, 141, 22, 104, 66, 40, 96, 34, 22, NULL, 7.38, 'TU1');
 INSERT INTO VITAL_SIGNS (VT_SLNO, PT_NO, VISIT_TYPE, VISIT_NO, ENT_DATE, Temperature, UNIT_TEMP, Pulse, Respiration, SBP, DBP, HR, SPO2, CRT, VT_CANCELLED) VALUES (5101, 'TP2', 1, '5TV2', '2026-11-20 08:45:00', 37.4, 'C', 67, 14, 131, 84, 67, 97, 2, 'N');
 INSERT INTO VITAL_SIGNS (VT_SLNO, PT_NO, VISIT_TYPE, VISIT_NO, ENT_DATE, Temperature, UNIT_TEMP, Pulse, Respiration, SBP, DBP, HR, SPO2, CRT, VT_CANCELLED) VALUES (5102, 'TP2', 1, '5TV2', '2026-11-20 08:50:00', 37.4, 'C', 99, 14, 131, 84, 99, 97, 2, 'Y');
--- Issue 7: specialty clinics. TP1's infertility visit 7001 and antenatal visits 7002 and 7005 (each with
+-- Specialty clinics. TP1's infertility visit 7001 and antenatal visits 7002 and 7005 (each with
 -- a gynecology record, 7001 and 7002 with an infertility record), a visit 7004 with no record, laser hair
 -- removal of TP1 (7006) and TP2 (7003), eye examinations of TP1 and TP2 (one of TP2's on admission TIP2)
 -- and saved images.
@@ -290,11 +290,11 @@ INSERT INTO PATIENT_IMAGE (PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, 
 INSERT INTO PATIENT_IMAGE (PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, FILENAME, Description, PIM_DATE) VALUES (7002, 'TP2', '7V3', NULL, 'TD2', 'Body Chart', '7face.png', 'Treatment area marked on the jaw', '2026-07-01 09:10:00');
 INSERT INTO PATIENT_IMAGE (PIM_SLNO, PT_NO, VISIT_NO, IP_NO, DO_CODE, Phy_DESC, FILENAME, Description, PIM_DATE) VALUES (7003, 'TP2', NULL, 'TIP2', 'TD2', 'Ward Chart', '7knee.png', 'Knee swelling on admission', '2026-11-20 11:00:00');
 
--- Issue 11: a culture result of TP2's lab bill 4102, collected on 12 June (a day that reads as a month too)
+-- Page-wide parts: a culture result of TP2's lab bill 4102, collected on 12 June (a day that reads as a month too)
 INSERT INTO LAB_PROCEDURE (PD_CODE, PG_CODE, PDC_DESC, PDC_PRINT, PDC_REPTYPE, PDN_ORDER) VALUES ('11TM', '4TG2', 'SPUTUM CULTURE', 'Test Sputum Culture', 'M', 3);
 INSERT INTO LAB_BILL_ITEM (BMC_SLNO, BMC_CNT, PD_CODE, BMD_COLL, TSC_CHECKED) VALUES (4102, 3, '11TM', '2026-06-12 08:00:00', 'Y');
 INSERT INTO MICRO_RESULT (BMC_SLNO, BMC_CNT, MIC_DESC, SMC_DESC, MRC_FLUIDTYPE, MRC_CULTUREREPORT) VALUES (4102, 3, 'Test culture and sensitivity', 'Sputum', 'Expectorated', 'No growth');
--- Issue 12
+-- Print branches.
 -- TP2's vaccinations of schedule 12S: two 'At birth' ones due on two days, then a 'Seven weeks' one.
 INSERT INTO IMMUNIZATION (IMM_SLNO, PT_NO, IMM_TYPE, VACC_CODE, AGE, VACCINATION, DUE_DATE, END_DUEDATE, GIVEN_DATE, IMM_OPTIONAL) VALUES (12101, 'TP2', '12S', '12V1', 'At birth', 'Test OPV 0', '2019-08-23 00:00:00', '2019-09-06 00:00:00', NULL, 'N');
 INSERT INTO IMMUNIZATION (IMM_SLNO, PT_NO, IMM_TYPE, VACC_CODE, AGE, VACCINATION, DUE_DATE, END_DUEDATE, GIVEN_DATE, IMM_OPTIONAL) VALUES (12102, 'TP2', '12S', '12V2', 'At birth', 'Test HepB 0', '2019-09-01 00:00:00', '2019-09-15 00:00:00', NULL, 'N');

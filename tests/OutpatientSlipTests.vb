@@ -8,7 +8,7 @@ Imports System.Xml
 ''' their API pages with the HMAC check, and the WhatsApp, mail and PDF sends.
 ''' </summary>
 <TestFixture>
-Public Class Issue3Tests
+Public Class OutpatientSlipTests
 
     Private Shared Function RunFile(ByVal name As String) As String
         Dim filePath = Path.Combine(TestContext.CurrentContext.TestDirectory, "..", "..", ".run", name)

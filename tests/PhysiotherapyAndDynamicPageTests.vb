@@ -3,7 +3,7 @@
 ''' PHYSIOTHERAPYREQPREVIEW, PHYSIORESULTPRINT) and the dynamic form print (EMR_DYNAMICPAGEPRINT).
 ''' </summary>
 <TestFixture>
-Public Class Issue8Tests
+Public Class PhysiotherapyAndDynamicPageTests
 
     <Test>
     Public Sub PhysioPreview_ShowsEachPatientsNote()

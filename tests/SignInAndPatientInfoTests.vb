@@ -2,7 +2,7 @@
 ''' The sign-in check and the patient information prints (PATIENTINFO, PATIENTINFOFROM).
 ''' </summary>
 <TestFixture>
-Public Class FoundationTests
+Public Class SignInAndPatientInfoTests
 
     <Test>
     Public Sub NotSignedIn_IsSentToSignIn()

@@ -5,7 +5,7 @@ Imports System.IO
 ''' dates, the doctor's signature page, the anaesthesia chart's FusionCharts and PDFs with images.
 ''' </summary>
 <TestFixture>
-Public Class Issue11Tests
+Public Class PageWideTests
 
     <Test>
     Public Sub RegisteredScripts_ReachThePage()

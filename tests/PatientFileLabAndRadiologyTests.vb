@@ -4,7 +4,7 @@
 ''' and results stored as RTF.
 ''' </summary>
 <TestFixture>
-Public Class Issue4Tests
+Public Class PatientFileLabAndRadiologyTests
 
     Private Const Lab As String = "Page=LAB&DoCode=TD1&VisitNo=4T1&VisitDate=10/05/2026&PT_NO=TP1&Fdate=01/05/2026&Tdate=31/05/2026"
 

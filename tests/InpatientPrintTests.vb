@@ -7,7 +7,7 @@ Imports System.Text.RegularExpressions
 ''' ADMISSIONHISTORY, EMR_ERDISCHARGESUMMARY, POSTOPORDERS, NURSEASSESSMENTSUMMARY, ANASTHESIARECORD.
 ''' </summary>
 <TestFixture>
-Public Class Issue5Tests
+Public Class InpatientPrintTests
 
     Private Shared ReadOnly Today As String = Date.Today.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
 

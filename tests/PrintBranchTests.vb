@@ -5,7 +5,7 @@
 ''' template fields that the code fills only on some branches.
 ''' </summary>
 <TestFixture>
-Public Class Issue12Tests
+Public Class PrintBranchTests
 
     <Test>
     Public Sub Immunization_ListsTheScheduleByDueDay_WithEachAgeInOneGroup()
@@ -36,11 +36,11 @@ Public Class Issue12Tests
     <Test>
     Public Sub DoctorsOrders_AnInvalidFromDayGivesNoOrders()
         Dim client As New PageClient("TU1")
-        Dim html = Issue5Tests.PostPeriod(client, "Page=IPPRESCRIPTIONS&PT_NO=TP1&IPNo=TIP1&DoCode=TD1", "31/02/2026", "31/12/2099")
+        Dim html = InpatientPrintTests.PostPeriod(client, "Page=IPPRESCRIPTIONS&PT_NO=TP1&IPNo=TIP1&DoCode=TD1", "31/02/2026", "31/12/2099")
         Assert.That(html, Does.Contain("Prescription Details"))
         Assert.That(html, Does.Not.Contain("INJ. TEST CEFAZOLIN"))
         Assert.That(html, Does.Not.Contain("TAB. TEST OLDCILLIN"))
-        html = Issue5Tests.PostPeriod(client, "Page=IPINVESTIGATIONDETAILS&PT_NO=TP1&IPNo=TIP1&DoCode=TD1", "31/02/2026", "31/12/2099")
+        html = InpatientPrintTests.PostPeriod(client, "Page=IPINVESTIGATIONDETAILS&PT_NO=TP1&IPNo=TIP1&DoCode=TD1", "31/02/2026", "31/12/2099")
         Assert.That(html, Does.Contain("Investigation Details"))
         Assert.That(html, Does.Not.Contain("TEST CHEST X-RAY OLD"))
     End Sub

@@ -5,7 +5,7 @@
 ''' laser hair removal (LASERHAIRREMOVAL) and the graphical assessment (GRAPHICALASESS).
 ''' </summary>
 <TestFixture>
-Public Class Issue7Tests
+Public Class SpecialtyClinicTests
 
     <Test>
     Public Sub Gynecology_ShowsEachVisitsRecord()

@@ -7,7 +7,7 @@ Imports System.Text
 ''' electro-neurophysiology request.
 ''' </summary>
 <TestFixture>
-Public Class Issue6Tests
+Public Class CertificateAndRequestFormTests
 
     Private Const Wound As String = "Page=WOUNDCERTIFICATE&DoCode=&OPIP=&"
 
