@@ -17,7 +17,7 @@ Partial Public Class EMR_PrintPreview
         Dim strScreenHTML As New System.Text.StringBuilder
         Dim strCommonMethod As New GenFunction
 
-        Dim strpdf As String
+        Dim strPeriod As String
         Dim DoctorSettings As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto
         Dim fi As System.IO.FileInfo
         Dim reader As System.IO.StreamReader
@@ -29,11 +29,11 @@ Partial Public Class EMR_PrintPreview
 
         Dim PrintTables As PrintTable
 
-        strpdf = ""
+        strPeriod = ""
         Dim Review As String = ""
         Dim Review1 As String = ""
         Dim tok As String = ""
-        Dim strstatus As String = ""
+        Dim strTotalQty As String = ""
         Dim PrintTals As New PrintTableList()
         PrintTables = New PrintTable()
         Try
@@ -172,7 +172,7 @@ Partial Public Class EMR_PrintPreview
             dtScreen = prescription.LoadPrescription(Val(Request("OpnKey")), PrescRegLang, "", "", "")
             Dim dtTable As Data.DataTable = prescription.LoadMultiDosage(OpConsult.OpnKey, "", PrescRegLang, "")
             Dim count As Integer = 0
-            Dim Cal As Double = 0
+            Dim dblDosage As Double = 0
             PrintTables = PrintTals.GetPrintTable("[item List]")
             If dtScreen.Rows.Count > 0 Then
                 strScreenText = strScreenText.Replace("[ErxRefNo]", dtScreen.Rows(0)("ERXREFNO").ToString)
@@ -234,19 +234,19 @@ Partial Public Class EMR_PrintPreview
                                             If Not PdosageRow Is Nothing Then
                                                 Dim k As Integer = 0
                                                 For Each prow As Data.DataRow In PdosageRow
-                                                    Dim dShiftCloDosage As String = ""
+                                                    Dim strDurationType As String = ""
                                                     If prow(8) = "Days" Then
-                                                        dShiftCloDosage = "D"
+                                                        strDurationType = "D"
                                                     ElseIf prow(8) = "Months" Then
-                                                        dShiftCloDosage = "M"
+                                                        strDurationType = "M"
                                                     ElseIf prow(8) = "Hours" Then
-                                                        dShiftCloDosage = "H"
+                                                        strDurationType = "H"
                                                     ElseIf prow(8) = "Weeks" Then
-                                                        dShiftCloDosage = "W"
+                                                        strDurationType = "W"
                                                     End If
 
                                                     If k = 0 Then
-                                                        str1 = prow(7) & " " & prow(4) & "  " & dShiftCloDosage
+                                                        str1 = prow(7) & " " & prow(4) & "  " & strDurationType
 
                                                         If Not IsDBNull(prow(12)) Then
 
@@ -256,7 +256,7 @@ Partial Public Class EMR_PrintPreview
                                                         End If
 
                                                     Else
-                                                        str1 = str1 & prow(7) & "  " & prow(4) & "  " & dShiftCloDosage
+                                                        str1 = str1 & prow(7) & "  " & prow(4) & "  " & strDurationType
 
                                                         If Not IsDBNull(prow(12)) Then
                                                             str1 = str1 & " (" & prow(12) & ")" & "<br />"
@@ -338,9 +338,9 @@ Partial Public Class EMR_PrintPreview
                     For Each row As Data.DataRow In dtScreen.Rows
                         count = count + 1
                         If IsDBNull(row("Dosage")) = False Then
-                            Cal = Val(row("Dosage"))
+                            dblDosage = Val(row("Dosage"))
                         Else
-                            Cal = 0
+                            dblDosage = 0
                         End If
                         If row("DISCMEDICINE") = "Y" Then
                             strBG = "<label class='ClsPrescdisMedicine'>(Discharge medicine)</label>"
@@ -401,19 +401,19 @@ Partial Public Class EMR_PrintPreview
                             If Not PdosageRow Is Nothing Then
                                 Dim k As Integer = 0
                                 For Each prow As Data.DataRow In PdosageRow
-                                    Dim dShiftCloDosage As String = ""
+                                    Dim strDurationType As String = ""
                                     If prow(8) = "Days" Then
-                                        dShiftCloDosage = "D"
+                                        strDurationType = "D"
                                     ElseIf prow(8) = "Months" Then
-                                        dShiftCloDosage = "M"
+                                        strDurationType = "M"
                                     ElseIf prow(8) = "Hours" Then
-                                        dShiftCloDosage = "H"
+                                        strDurationType = "H"
                                     ElseIf prow(8) = "Weeks" Then
-                                        dShiftCloDosage = "W"
+                                        strDurationType = "W"
                                     End If
 
                                     If k = 0 Then
-                                        str1 = prow(7) & " " & prow(4) & "  " & dShiftCloDosage
+                                        str1 = prow(7) & " " & prow(4) & "  " & strDurationType
 
                                         If Not IsDBNull(prow(12)) Then
                                             str1 = str1 & " (" & prow(12) & ")" & "<br />"
@@ -422,7 +422,7 @@ Partial Public Class EMR_PrintPreview
                                         End If
 
                                     Else
-                                        str1 = str1 & prow(7) & "  " & prow(4) & "  " & dShiftCloDosage
+                                        str1 = str1 & prow(7) & "  " & prow(4) & "  " & strDurationType
 
                                         If Not IsDBNull(prow(12)) Then
                                             str1 = str1 & " (" & prow(12) & ")" & "<br />"
@@ -460,8 +460,8 @@ Partial Public Class EMR_PrintPreview
                                     End If
                                 Else
 
-                                    If Not Cal = 0 Then
-                                        strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'>" & Cal & "</td>")
+                                    If Not dblDosage = 0 Then
+                                        strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'>" & dblDosage & "</td>")
                                     Else
                                         strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'></td>")
                                     End If
@@ -481,8 +481,8 @@ Partial Public Class EMR_PrintPreview
                             If Request("HideUOMPrint") = "Y" Then
 
                             Else
-                                If Not Cal = 0 Then
-                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'>" & Cal & "</td>")
+                                If Not dblDosage = 0 Then
+                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'>" & dblDosage & "</td>")
                                 Else
                                     strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'></td>")
                                 End If
@@ -498,14 +498,14 @@ Partial Public Class EMR_PrintPreview
                         If Not IsDBNull(row("Period")) Then
                             If Val(row("Period")) > 0 Then
 
-                                strpdf = row("Period")
+                                strPeriod = row("Period")
                             Else
-                                strpdf = ""
+                                strPeriod = ""
                             End If
                         Else
-                            strpdf = ""
+                            strPeriod = ""
                         End If
-                        strScreenHTML.AppendLine("<td class='TableData EMRPrescPeriod'>" & strpdf & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
+                        strScreenHTML.AppendLine("<td class='TableData EMRPrescPeriod'>" & strPeriod & " " & IIf(IsDBNull(row("PeriodTypeDesc")), "", row("PeriodTypeDesc")) & "</td>")
                         If Not IsDBNull(row("Remarks")) Then
 
                             strScreenHTML.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'>" & HttpUtility.HtmlEncode(StrConv(row("Remarks"), VbStrConv.ProperCase)) & "</td>")
@@ -515,14 +515,14 @@ Partial Public Class EMR_PrintPreview
 
                         If Not IsDBNull(row("Total_Qty")) Then
                             If Val(row("Total_Qty")) > 0 Then
-                                strstatus = row("Total_Qty")
+                                strTotalQty = row("Total_Qty")
                             Else
-                                strstatus = ""
+                                strTotalQty = ""
                             End If
                         Else
-                            strstatus = ""
+                            strTotalQty = ""
                         End If
-                        strScreenHTML.AppendLine("<td class='TableData EMRPrescQty' style='text-align:right;' >" & strstatus & "</td>")
+                        strScreenHTML.AppendLine("<td class='TableData EMRPrescQty' style='text-align:right;' >" & strTotalQty & "</td>")
                         strScreenHTML.AppendLine("</tr>")
                     Next
                     strScreenHTML.AppendLine("</table>")
