@@ -137,9 +137,9 @@ Partial Public Class EMR_PrintPreview
             Else
                 strScreenText = strScreenText.Replace("[REGISTRATION]", "")
             End If
-            Dim uplwcon As Boolean = False
+            Dim blnUppercase As Boolean = False
             If strScreenText.Contains("<!--[Uppercase=Y]-->") Then
-                uplwcon = True
+                blnUppercase = True
             End If
             strScreenText = strScreenText.Replace("[DoVisit]", OpConsult.VisitDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
 
@@ -227,10 +227,10 @@ Partial Public Class EMR_PrintPreview
                                                 PdosageRow = dtTable.Select("ItemCode='" & row("ItemCode") & "'  AND VSNORDER='" & row("itemslno") & "'", "")
                                             End If
 
-                                            Dim str1 As String = ""
-                                            Dim str2 As String = ""
-                                            Dim value3 As Boolean = True
-                                            Dim colorValue As Boolean = False
+                                            Dim strFrequencies As String = ""
+                                            Dim strDosages As String = ""
+                                            Dim blnShowDosages As Boolean = True
+                                            Dim blnDosageFound As Boolean = False
                                             If Not PdosageRow Is Nothing Then
                                                 Dim k As Integer = 0
                                                 For Each prow As Data.DataRow In PdosageRow
@@ -246,47 +246,47 @@ Partial Public Class EMR_PrintPreview
                                                     End If
 
                                                     If k = 0 Then
-                                                        str1 = prow(7) & " " & prow(4) & "  " & strDurationType
+                                                        strFrequencies = prow(7) & " " & prow(4) & "  " & strDurationType
 
                                                         If Not IsDBNull(prow(12)) Then
 
-                                                            str1 = str1 & " (" & prow(12) & ")" & "<br />"
+                                                            strFrequencies = strFrequencies & " (" & prow(12) & ")" & "<br />"
                                                         Else
-                                                            str1 = str1 & "<br />"
+                                                            strFrequencies = strFrequencies & "<br />"
                                                         End If
 
                                                     Else
-                                                        str1 = str1 & prow(7) & "  " & prow(4) & "  " & strDurationType
+                                                        strFrequencies = strFrequencies & prow(7) & "  " & prow(4) & "  " & strDurationType
 
                                                         If Not IsDBNull(prow(12)) Then
-                                                            str1 = str1 & " (" & prow(12) & ")" & "<br />"
+                                                            strFrequencies = strFrequencies & " (" & prow(12) & ")" & "<br />"
                                                         Else
-                                                            str1 = str1 & "<br />"
+                                                            strFrequencies = strFrequencies & "<br />"
                                                         End If
                                                     End If
 
                                                     k = k + 1
                                                     If Val(prow(3)) > 0 Then
-                                                        colorValue = True
-                                                        value3 = True
+                                                        blnDosageFound = True
+                                                        blnShowDosages = True
                                                     Else
-                                                        If colorValue = True Then
-                                                            value3 = True
+                                                        If blnDosageFound = True Then
+                                                            blnShowDosages = True
                                                         Else
-                                                            value3 = False
+                                                            blnShowDosages = False
                                                         End If
                                                     End If
 
-                                                    str2 = str2 & prow(3) & "<br />"
+                                                    strDosages = strDosages & prow(3) & "<br />"
                                                 Next
                                             End If
 
-                                            If str1.Trim = "" Then
+                                            If strFrequencies.Trim = "" Then
 
-                                                str1 = row("MultiDosage").ToString
+                                                strFrequencies = row("MultiDosage").ToString
 
                                             End If
-                                            strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & str1 & "</td>")
+                                            strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & strFrequencies & "</td>")
                                         Else
 
                                             strScreenHTML.AppendLine("<td style='" & PrintFieldslst.ItemStyle & PrintTables.ItemDefaultCellStyle & "'>" & row("Frequency").ToString() & "</td>")
@@ -350,7 +350,7 @@ Partial Public Class EMR_PrintPreview
                         strScreenHTML.AppendLine("<tr>")
                         strScreenHTML.AppendLine("<td class='TableData EMRPrescSlno'>" & count & IIf(row("ExternalMedicine") = "Y", "<span style='color:red;text-align:right;font-weight:bold;'> E </span>", "") & "</td>")
                         If Request("BrandOnlyinPrint") = "Y" Then
-                            If uplwcon Then
+                            If blnUppercase Then
                                 strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label>" & strBG & "</td>")
                             Else
                                 strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label>" & strBG & "</td>")
@@ -361,13 +361,13 @@ Partial Public Class EMR_PrintPreview
                         Else
                             If HSetting.CheckMedGen Then
 
-                                If uplwcon Then
+                                If blnUppercase Then
                                     strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & ")</label>" & strBG & "</td>")
                                 Else
                                     strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & ")</label>" & strBG & "</td>")
                                 End If
                             Else
-                                If uplwcon Then
+                                If blnUppercase Then
                                     strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.Uppercase) & ")</label>" & strBG & "</td>")
                                 Else
                                     strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.ProperCase) & ")</label>" & strBG & "</td>")
@@ -393,11 +393,11 @@ Partial Public Class EMR_PrintPreview
 
                                 PdosageRow = dtTable.Select("ItemCode='" & row("ItemCode") & "'  AND VSNORDER='" & row("itemslno") & "'", "")
                             End If
-                            Dim str1 As String = ""
-                            Dim str2 As String = ""
+                            Dim strFrequencies As String = ""
+                            Dim strDosages As String = ""
 
-                            Dim value3 As Boolean = True
-                            Dim colorValue As Boolean = False
+                            Dim blnShowDosages As Boolean = True
+                            Dim blnDosageFound As Boolean = False
                             If Not PdosageRow Is Nothing Then
                                 Dim k As Integer = 0
                                 For Each prow As Data.DataRow In PdosageRow
@@ -413,45 +413,45 @@ Partial Public Class EMR_PrintPreview
                                     End If
 
                                     If k = 0 Then
-                                        str1 = prow(7) & " " & prow(4) & "  " & strDurationType
+                                        strFrequencies = prow(7) & " " & prow(4) & "  " & strDurationType
 
                                         If Not IsDBNull(prow(12)) Then
-                                            str1 = str1 & " (" & prow(12) & ")" & "<br />"
+                                            strFrequencies = strFrequencies & " (" & prow(12) & ")" & "<br />"
                                         Else
-                                            str1 = str1 & "<br />"
+                                            strFrequencies = strFrequencies & "<br />"
                                         End If
 
                                     Else
-                                        str1 = str1 & prow(7) & "  " & prow(4) & "  " & strDurationType
+                                        strFrequencies = strFrequencies & prow(7) & "  " & prow(4) & "  " & strDurationType
 
                                         If Not IsDBNull(prow(12)) Then
-                                            str1 = str1 & " (" & prow(12) & ")" & "<br />"
+                                            strFrequencies = strFrequencies & " (" & prow(12) & ")" & "<br />"
                                         Else
-                                            str1 = str1 & "<br />"
+                                            strFrequencies = strFrequencies & "<br />"
                                         End If
                                     End If
 
                                     k = k + 1
                                     If Val(prow(3)) > 0 Then
-                                        colorValue = True
-                                        value3 = True
+                                        blnDosageFound = True
+                                        blnShowDosages = True
                                     Else
-                                        If colorValue = True Then
-                                            value3 = True
+                                        If blnDosageFound = True Then
+                                            blnShowDosages = True
                                         Else
-                                            value3 = False
+                                            blnShowDosages = False
                                         End If
                                     End If
 
-                                    str2 = str2 & prow(3) & "<br />"
+                                    strDosages = strDosages & prow(3) & "<br />"
                                 Next
                             End If
 
                             If Request("HideUOMPrint") = "Y" Then
                             Else
-                                If value3 = True Then
+                                If blnShowDosages = True Then
 
-                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'>" & str2 & "</td>")
+                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescDosage'>" & strDosages & "</td>")
 
                                     If Not IsDBNull(row("UOM")) Then
                                         strScreenHTML.AppendLine("<td class='TableData EMRPrescUOM'>" & StrConv(row("UOM"), VbStrConv.ProperCase) & "</td>")
@@ -470,13 +470,13 @@ Partial Public Class EMR_PrintPreview
                                 End If
                             End If
 
-                            If str1.Trim = "" Then
+                            If strFrequencies.Trim = "" Then
 
-                                str1 = row("MultiDosage").ToString
+                                strFrequencies = row("MultiDosage").ToString
 
                             End If
 
-                            strScreenHTML.AppendLine("<td class='TableData EMRPrescFreq'>" & str1 & "</td>")
+                            strScreenHTML.AppendLine("<td class='TableData EMRPrescFreq'>" & strFrequencies & "</td>")
                         Else
                             If Request("HideUOMPrint") = "Y" Then
 
@@ -702,27 +702,27 @@ Partial Public Class EMR_PrintPreview
                     strCommonMethod.AddToLogFile("Precription PDF : " & strpdfError, Nothing, "", "")
 
                 End If
-                Dim litvarbinfo = New System.IO.MemoryStream(Pdfbytes)
-                Dim ChkBudj As String = ""
+                Dim pdfStream = New System.IO.MemoryStream(Pdfbytes)
+                Dim strMailStatus As String = ""
 
                 If Request("PatMailID") <> "" Then
-                    If strCommonMethod.SendAttachedMail(Request("PatMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, litvarbinfo, strFileName) Then
-                        ChkBudj = "PRESCEMAILSENT"
+                    If strCommonMethod.SendAttachedMail(Request("PatMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, pdfStream, strFileName) Then
+                        strMailStatus = "PRESCEMAILSENT"
                     Else
-                        ChkBudj = "PRESCEMAILERROR"
+                        strMailStatus = "PRESCEMAILERROR"
                     End If
                 End If
 
                 If Request("PharmacyMailID") <> "" Then
-                    Dim litvarbinfo1 = New System.IO.MemoryStream(Pdfbytes)
+                    Dim pharmacyPdfStream = New System.IO.MemoryStream(Pdfbytes)
 
-                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, litvarbinfo1, strFileName) AndAlso ChkBudj <> "PRESCEMAILERROR" Then
-                        ChkBudj = "PRESCEMAILSENT"
+                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, pharmacyPdfStream, strFileName) AndAlso strMailStatus <> "PRESCEMAILERROR" Then
+                        strMailStatus = "PRESCEMAILSENT"
                     Else
-                        ChkBudj = "PRESCEMAILERROR"
+                        strMailStatus = "PRESCEMAILERROR"
                     End If
                 End If
-                Response.Write(ChkBudj)
+                Response.Write(strMailStatus)
                 Return
             Else
 
