@@ -117,10 +117,10 @@ Partial Public Class EMR_PrintPreview
 
             criteria.Add("DoCode", "=", OpConsult.DoctorCode, "")
             Doctor = BLLDoctor.Retrieve(criteria).ElementAtOrDefault(0)
-            strScreenText = strScreenText.Replace("[DoctorName]", Doctor.DocName.ToString)
-            strScreenText = strScreenText.Replace("[DocQualification]", Doctor.DocQualification.ToString)
-            strScreenText = strScreenText.Replace("[Speciality]", Doctor.Speciality.ToString)
-            strScreenText = strScreenText.Replace("[Department]", Doctor.DepartmentName.ToString)
+            strScreenText = strScreenText.Replace("[DoctorName]", Doctor.DocName)
+            strScreenText = strScreenText.Replace("[DocQualification]", Doctor.DocQualification)
+            strScreenText = strScreenText.Replace("[Speciality]", Doctor.Speciality)
+            strScreenText = strScreenText.Replace("[Department]", Doctor.DepartmentName)
             If DoctorSettings.DrConsultType <> "" Then
                 strScreenText = strScreenText.Replace("[ConsultType]", DoctorSettings.DrConsultType)
             Else
@@ -133,7 +133,7 @@ Partial Public Class EMR_PrintPreview
             End If
 
             If Request("REG") = "Y" Then
-                strScreenText = strScreenText.Replace("[REGISTRATION]", "Reg No: " & Doctor.DocRegNo.ToString)
+                strScreenText = strScreenText.Replace("[REGISTRATION]", "Reg No: " & Doctor.DocRegNo)
             Else
                 strScreenText = strScreenText.Replace("[REGISTRATION]", "")
             End If
@@ -150,7 +150,7 @@ Partial Public Class EMR_PrintPreview
                 strScreenHTML.AppendLine("   <td><b>Other Advices</b></td>")
                 strScreenHTML.AppendLine("   </tr>")
                 strScreenHTML.AppendLine("    <tr>")
-                strScreenHTML.AppendLine("   <td style='white-space:Normal;word-break: break-word;'>" & HttpUtility.HtmlEncode(OpConsult.OtherPrescriptionAdvices.ToString).Replace(Chr(13) & Chr(10), "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</td>")
+                strScreenHTML.AppendLine("   <td style='white-space:Normal;word-break: break-word;'>" & HttpUtility.HtmlEncode(OpConsult.OtherPrescriptionAdvices).Replace(Chr(13) & Chr(10), "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") & "</td>")
                 strScreenHTML.AppendLine("   </tr>")
                 strScreenHTML.AppendLine("</table>")
             End If
@@ -579,7 +579,7 @@ Partial Public Class EMR_PrintPreview
                             strScreenHTML.AppendLine("   <td class='EMRPrescDiagnosis' colspan='2' style='color: #000; background-color: #DDDDDD; height: 25px; margin-bottom: 5px;font-weight: bold;' >Other Diagnosis </td>")
                             strScreenHTML.AppendLine("</tr>")
                             strScreenHTML.AppendLine("<tr>")
-                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;' colspan='2' >" & HttpUtility.HtmlEncode(OpConsult.OtherDiagnosis.ToString).Replace(Chr(10), "<br/>") & "</td>")
+                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;' colspan='2' >" & HttpUtility.HtmlEncode(OpConsult.OtherDiagnosis).Replace(Chr(10), "<br/>") & "</td>")
                             strScreenHTML.AppendLine("</tr>")
                         Else
                             strScreenHTML.AppendLine("<tr>")
@@ -587,7 +587,7 @@ Partial Public Class EMR_PrintPreview
                             strScreenHTML.AppendLine("</tr>")
                             strScreenHTML.AppendLine("<tr>")
                             strScreenHTML.AppendLine("   <td style='width:130px;'>Other Diagnosis </td>")
-                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;'  >" & HttpUtility.HtmlEncode(OpConsult.OtherDiagnosis.ToString).Replace(Chr(10), "<br/>") & "</td>")
+                            strScreenHTML.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;'  >" & HttpUtility.HtmlEncode(OpConsult.OtherDiagnosis).Replace(Chr(10), "<br/>") & "</td>")
                             strScreenHTML.AppendLine("</tr>")
                         End If
 
@@ -706,7 +706,7 @@ Partial Public Class EMR_PrintPreview
                 Dim strMailStatus As String = ""
 
                 If Request("PatMailID") <> "" Then
-                    If strCommonMethod.SendAttachedMail(Request("PatMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, pdfStream, strFileName) Then
+                    If strCommonMethod.SendAttachedMail(Request("PatMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText, "", "", True, pdfStream, strFileName) Then
                         strMailStatus = "PRESCEMAILSENT"
                     Else
                         strMailStatus = "PRESCEMAILERROR"
@@ -716,7 +716,7 @@ Partial Public Class EMR_PrintPreview
                 If Request("PharmacyMailID") <> "" Then
                     Dim pharmacyPdfStream = New System.IO.MemoryStream(Pdfbytes)
 
-                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText.ToString, "", "", True, pharmacyPdfStream, strFileName) AndAlso strMailStatus <> "PRESCEMAILERROR" Then
+                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText, "", "", True, pharmacyPdfStream, strFileName) AndAlso strMailStatus <> "PRESCEMAILERROR" Then
                         strMailStatus = "PRESCEMAILSENT"
                     Else
                         strMailStatus = "PRESCEMAILERROR"
