@@ -46,8 +46,8 @@ Partial Class EMR_PrintPreview
         Try
 
             spTitle.InnerText = "Antenatal Summary"
-            Dim sapth As String = Server.MapPath("~") & "\html\"
-            Dim infoAnti As System.IO.FileInfo = New System.IO.FileInfo(sapth + "Antenatal.html")
+            Dim sPath As String = Server.MapPath("~") & "\html\"
+            Dim infoAnti As System.IO.FileInfo = New System.IO.FileInfo(sPath + "Antenatal.html")
             Dim sr = infoAnti.OpenText()
             sBody = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()
@@ -55,7 +55,7 @@ Partial Class EMR_PrintPreview
             objGenFun.HospitalInformation(sBody, "")
             PatientDetails(sBody)
             sBody = sBody.Replace("[Heading]", "Antenatal Summary")
-            Dim iPregnancyNo As Integer
+            Dim iOpnKey As Integer
             Dim InfertilityPath As String = ""
             Dim MedicalPath As String = ""
             Dim GynaePath As String = ""
@@ -76,22 +76,22 @@ Partial Class EMR_PrintPreview
                 htmlStr.AppendLine("<table class='W100 LGShadow LGBorder' style='width:100%;repeat-header:yes'>")
                 For Each row As DataRow In dtSummaryData.Rows
 
-                    iPregnancyNo = CInt(row("OPN_KEY"))
-                    dt = AntenatalBlls.LoadPrevPregnancyDetails(iPregnancyNo, Request("PT_NO"), "SUMMARY", Nothing, Nothing)
+                    iOpnKey = CInt(row("OPN_KEY"))
+                    dt = AntenatalBlls.LoadPrevPregnancyDetails(iOpnKey, Request("PT_NO"), "SUMMARY", Nothing, Nothing)
                     htmlStr.AppendLine("<tr>")
                     htmlStr.AppendLine("<td ><div class='SubText'>" & objGenFun.GetDateString(row("ANT_DATE"), "dd/MM/yyyy") & "</div></td>")
                     htmlStr.AppendLine("</tr>")
 
-                    Dim objoutput = New OpConsultDto()
+                    Dim objConsult = New OpConsultDto()
                     Dim bllConsultation As OpConsultBLL = New OpConsultBLL()
-                    objoutput = bllConsultation.GetOpConsultation(row("IP_NO"), row("pt_no"), row("Do_Code"), "N")
-                    If objoutput.OpnKey > 0 Then
-                        If objoutput.OtherDiagnosis.Trim() <> "" Then
+                    objConsult = bllConsultation.GetOpConsultation(row("IP_NO"), row("pt_no"), row("Do_Code"), "N")
+                    If objConsult.OpnKey > 0 Then
+                        If objConsult.OtherDiagnosis.Trim() <> "" Then
                             htmlStr.AppendLine("<tr>")
                             htmlStr.AppendLine("<td>")
                             htmlStr.AppendLine("<div class='TSDashBoard ThirtyPerW LGBorder  W98' style='box-sizing: border-box;'>")
                             htmlStr.AppendLine("<h4>Diagnosis</h4>")
-                            htmlStr.AppendLine("<div class='' style='margin-bottom: 0px;white-space:pre-wrap;word-break:break-word;padding:8px;'>" & Server.HtmlEncode(objoutput.OtherDiagnosis) & "")
+                            htmlStr.AppendLine("<div class='' style='margin-bottom: 0px;white-space:pre-wrap;word-break:break-word;padding:8px;'>" & Server.HtmlEncode(objConsult.OtherDiagnosis) & "")
                             htmlStr.AppendLine("</div>")
                             htmlStr.AppendLine("</div>")
                             htmlStr.AppendLine("</td>")
@@ -215,7 +215,7 @@ Partial Class EMR_PrintPreview
                         htmlStr.AppendLine("</tr>")
                     End If
                     dt.Clear()
-                    dt = AntenatalBlls.LoadAntenatalNotes(iPregnancyNo, "", Request("DoCode"), Nothing, Nothing, "")
+                    dt = AntenatalBlls.LoadAntenatalNotes(iOpnKey, "", Request("DoCode"), Nothing, Nothing, "")
 
                     If dt IsNot Nothing AndAlso dt.Rows.Count > 0 Then
                         Dim ANTROW As DataRow = dt.Rows(0)
