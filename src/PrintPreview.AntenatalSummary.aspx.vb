@@ -59,7 +59,6 @@ Partial Class EMR_PrintPreview
             Dim InfertilityPath As String = ""
             Dim MedicalPath As String = ""
             Dim GynaePath As String = ""
-            htmlStr.Append("")
 
 
             If Request("CallFrom") = "RANGEWISE" AndAlso Request("Fromdate") <> "" And Request("ToDate") <> "" Then

@@ -25,7 +25,6 @@ Partial Public Class EMR_PrintPreview
         Dim intItms As Integer = 0
         Dim strPdfStatus As String = "N"
         Dim strBG As String = ""
-        strScreenHTML.Append("")
 
         Dim PrintTables As PrintTable
 
@@ -605,7 +604,6 @@ Partial Public Class EMR_PrintPreview
             Dim ALog As New Cylaza.Sysatro.CAS.Domain.AllergiesBLL
             Dim dtScreen1 As New Data.DataTable
             strScreenHTML.Clear()
-            strScreenHTML.Append("")
             dtScreen = ALog.RetrieveAsDt(Request("PT_NO"), 50, "D")
             dtScreen1 = ALog.RetrieveAsDt(Request("PT_NO"), 50, "X")
             If dtScreen.Rows.Count > 0 Then
