@@ -28,17 +28,17 @@ Partial Class EMR_PrintPreview
         Dim newDate As Date
         Dim glucoseTolerance As DataTable = New DataTable()
         Dim dtDifferentialCount As DataTable = New DataTable()
-        Dim _prevGpName As String = ""
+        Dim _prevReptype As String = ""
         Dim _reptype As String = ""
         Dim i, j As Integer
-        Dim _pdcode_mainsub As String = ""
+        Dim _prevPdcode As String = ""
         Dim dtFreeForm As New DataTable
         Dim dtFormatedForm As New DataTable
         Dim _rownumber As Integer = 1
         Dim currentrownum As Integer = 0
         Dim DivData As String = ""
         Dim dtLabresultdetl As New DataTable()
-        Dim strConcent As String = ""
+        Dim strCollTime As String = ""
         Dim addendumresultentry As New DataTable
         Dim dtInterPertation As DataTable
         Dim ShowLegendRow As Boolean = False
@@ -211,7 +211,7 @@ Partial Class EMR_PrintPreview
 
                                 If Request("Type") = "Other" Then
 
-                                    If (_prevGpName = "I" Or _prevGpName = "N" Or _prevGpName = "X") And _reptype <> _prevGpName Then
+                                    If (_prevReptype = "I" Or _prevReptype = "N" Or _prevReptype = "X") And _reptype <> _prevReptype Then
                                         Final = Final & NIXString(currentrownum)
                                         If dtLabresult.Select("TSC_RESULTHIDE='Y' and do_code<>'" & Replace(Request("docode"), "'", "''") & "' and PDC_REPTYPE='N' and PGC_DESC='" & _ds(i)("PGC_DESC").ToString.Replace("'", "''") & "'", "", DataViewRowState.CurrentRows).Length > 0 And Request("Module") = "WE" Then
 
@@ -258,7 +258,7 @@ Partial Class EMR_PrintPreview
 
                             If blnViewData Then
                                 If Not (Request("Type") = "Other") OrElse Not (_ds(i)("PDC_REPTYPE") = "I" Or _ds(i)("PDC_REPTYPE") = "N" Or _ds(i)("PDC_REPTYPE") = "X") Then
-                                    If _pdcode_mainsub <> _pdcode Then
+                                    If _prevPdcode <> _pdcode Then
                                         If (_ds(i)("PD_CODE") <> _ds(i)("tsc_pdcodesub")) Then
                                             Final = Final & NIXString(currentrownum)
                                             Final = Final & "<div  id='DivItem' class='Items'>" & _ds(i)("TESTGROUPDESC").ToString & "</div>"
@@ -274,7 +274,7 @@ Partial Class EMR_PrintPreview
                                     If Request("Type") <> "Other" Then
 
 
-                                        If _pdcode_mainsub <> _pdcode Or currentrownum = 0 Then
+                                        If _prevPdcode <> _pdcode Or currentrownum = 0 Then
                                             If doctorsettings.EnableTextSelection Then
                                                 Final = Final & "<div id='LabTable' class='InnTable selectdashBoard'>"
                                             Else
@@ -313,9 +313,9 @@ Partial Class EMR_PrintPreview
                                                 newDate = CDate(_ds(i)("BMD_COLL"))
 
 
-                                                strConcent = newDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
+                                                strCollTime = newDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
 
-                                                Final = Final & "<tr " & _stylesheet & " ><td class='TableData' nowrap=''>" & strConcent & "</td><td class='TableData'>" & _ds(i)("PDC_PRINT").ToString & "</td>"
+                                                Final = Final & "<tr " & _stylesheet & " ><td class='TableData' nowrap=''>" & strCollTime & "</td><td class='TableData'>" & _ds(i)("PDC_PRINT").ToString & "</td>"
 
                                             ElseIf (Request("ViewType") = "D") Then
 
@@ -469,8 +469,8 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     stringbuilderobj.Clear()
                                     stringbuilderobj.Append("")
-                                    Dim ddHospitalSettings_1 As HospitalSettingsDto = New HospitalSettingsDto
-                                    ddHospitalSettings_1 = objSettingsBLL.GetHospitalSettings()
+                                    Dim hospitalSettings As HospitalSettingsDto = New HospitalSettingsDto
+                                    hospitalSettings = objSettingsBLL.GetHospitalSettings()
                                     Dim FillterList As DataRow()
                                     FillterList = objHospitalBLL.GetHistopathology(CStr(_ds(i)("BMC_SLNO")), CStr(_ds(i)("BMC_CNT"))).Select("TSC_MAIN_PDCODESUB='" & _ds(i)("PD_CODE") & "'")
                                     If FillterList.Count > 0 Then
@@ -520,7 +520,7 @@ Partial Class EMR_PrintPreview
 
                                         stringbuilderobj.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & "" & _specimenHtmlVal & "</td></tr>")
                                         stringbuilderobj.Append("</tbody></table>")
-                                        stringbuilderobj.Append("<div class='ReportHeader'>" & IIf(ddHospitalSettings_1.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
+                                        stringbuilderobj.Append("<div class='ReportHeader'>" & IIf(hospitalSettings.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
                                         stringbuilderobj.Append("<div><article>" & dtHistopathology.Rows(k)("LAB_NO").ToString & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Type of Specimen:</div><br />")
 
@@ -784,9 +784,9 @@ Partial Class EMR_PrintPreview
                                     If (glucoseTolerance.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         newDate = CDate(glucoseTolerance.Rows(0)("BMD_COLL"))
-                                        strConcent = newDate.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
+                                        strCollTime = newDate.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
                                         stringbuilderobj.Append("<div class='ReportHeader'>Sample Date:</div>" & _gfun.GetDateString(CDate(glucoseTolerance.Rows(0)("BMD_COLL")), "dd/MM/yyyy") & "<br />")
-                                        stringbuilderobj.Append("<div class='ReportHeader'>Time:</div>" & strConcent & "<br />")
+                                        stringbuilderobj.Append("<div class='ReportHeader'>Time:</div>" & strCollTime & "<br />")
 
                                         stringbuilderobj.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>" & "GTT Report" & "</b></h4>")
 
@@ -1256,8 +1256,8 @@ Partial Class EMR_PrintPreview
                             ElseIf Request("ViewType") = "D" Then
                                 header = _gfun.GetDateString(CDate(_ds(i)("BMD_COLL")), "dd/MM/yyyy")
                             End If
-                            _pdcode_mainsub = _pdcode
-                            _prevGpName = _ds(i)("PDC_REPTYPE").ToString()
+                            _prevPdcode = _pdcode
+                            _prevReptype = _ds(i)("PDC_REPTYPE").ToString()
 
                     End Select
                 Next
