@@ -73,13 +73,11 @@ Partial Class EMR_PrintPreview
             dtLabresult = objHospitalBLL.GetLabResults(Request("PT_NO"), _fromdate, _todate, "", "", "", "", Request("DoCode"), "N", 0, "", 0, "")
 
             If (Request("pdcode") <> "") Then
-                Dim ds_Temp As DataTable
                 Dim strpdcode As String
                 Dim strSlno As String
                 strpdcode = Request("pdcode").Replace("'", "''").Replace(",", "','")
                 strSlno = Request("Bmcslno").Replace("'", "''").Replace(",", "','")
-                ds_Temp = New DataView(dtLabresult, "pd_code in ('" & strpdcode & "') and bmc_slno in ('" & strSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
-                dtLabresult = ds_Temp
+                dtLabresult = New DataView(dtLabresult, "pd_code in ('" & strpdcode & "') and bmc_slno in ('" & strSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
             End If
 
             If Request("ViewType") = "G" Then
