@@ -466,7 +466,6 @@ Partial Class EMR_PrintPreview
                                 Case "H", "J", "K"
                                     Final = Final & NIXString(currentrownum)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     Dim hospitalSettings As HospitalSettingsDto = New HospitalSettingsDto
                                     hospitalSettings = objSettingsBLL.GetHospitalSettings()
                                     Dim FillterList As DataRow()
@@ -718,7 +717,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & "<td></td>"
                                     Final = Final & "</tr></table><br>"
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
 
                                     If (dtMicroBiology.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
@@ -778,7 +776,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     glucoseTolerance = objHospitalBLL.GetGlucoseToleranceTest(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (glucoseTolerance.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         newDate = CDate(glucoseTolerance.Rows(0)("BMD_COLL"))
@@ -814,7 +811,6 @@ Partial Class EMR_PrintPreview
                                     dtDifferentialCount = objHospitalBLL.GetDifferentialCountResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
 
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If dtDifferentialCount.Rows.Count > 0 Then
 
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
@@ -852,7 +848,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     dtMicroBiology = objHospitalBLL.GetMicrobiology(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtMicroBiology.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         stringbuilderobj.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicroBiology.Rows(0)("MIC_DESC") & "<br />")
@@ -878,7 +873,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     dtMicroBiology = objHospitalBLL.GetMicrobiology(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtMicroBiology.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         stringbuilderobj.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicroBiology.Rows(0)("MIC_DESC") & "<br />")
@@ -921,7 +915,6 @@ Partial Class EMR_PrintPreview
                                     Dim FreeForm As String = String.Empty
                                     dtFreeForm = objHospitalBLL.GetFreeFormResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtFreeForm.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         FreeForm = If(IsDBNull(dtFreeForm.Rows(0)("FREEFORMRESULT")), "", dtFreeForm.Rows(0)("FREEFORMRESULT"))
@@ -943,7 +936,6 @@ Partial Class EMR_PrintPreview
                                     dtFormatedForm = objHospitalBLL.GetFormatedFormResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString, _ds(i)("pd_code").ToString, _ds(i)("tsc_pdcodesub").ToString)
 
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtFormatedForm.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         Dim k As Integer = 0
@@ -1045,7 +1037,6 @@ Partial Class EMR_PrintPreview
                                     Dim finalTab As String = String.Empty
                                     dtLabresultdetl = objHospitalBLL.GetStoolTestResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtLabresultdetl.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         finalTab += " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
@@ -1083,7 +1074,6 @@ Partial Class EMR_PrintPreview
                                     Dim finalTab As String = String.Empty
                                     dtlist = objHospitalBLL.GetSemenAnalysis(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
 
                                     If (dtlist.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
@@ -1101,7 +1091,6 @@ Partial Class EMR_PrintPreview
                                         finalTab += "   <td width='25%' class='TableHead' align='right'>First Hr.</td>"
                                         finalTab += "   <td width='25%' class='TableHead'align='right'>Second Hr.</td>"
                                         finalTab += "   </tr>"
-                                        finalTab += ""
                                         finalTab += "   <tr>"
                                         finalTab += "   <td width='20%' class='TableData'  >Actively Motile</td>"
                                         finalTab = finalTab & "   <td width='25%' class='TableData' align='right' >" & dtlist.Rows(0)("ACT_MOTLE_FIRST") & "</td>"
@@ -1124,7 +1113,6 @@ Partial Class EMR_PrintPreview
                                         finalTab += "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
                                         finalTab += "   <td width='50%' class='TableHead' colspan='2' align='right'>Referencial Range</td>"
                                         finalTab += "   </tr>"
-                                        finalTab += ""
                                         finalTab += "   <tr><td width='20%' class='TableData'  >Normal Forms</td>"
                                         finalTab += "   <td width='25%' class='TableData' align='right' ></td>"
                                         finalTab = finalTab & "   <td width='25%' class='TableData' align='right' >" & dtlist.Rows(0)("NORMAL_FORMS") & "</td></tr>"
@@ -1168,7 +1156,6 @@ Partial Class EMR_PrintPreview
                                         finalTab = ""
 
                                         finalTab += " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                        finalTab += ""
                                         finalTab += "   <tr>"
                                         finalTab += "   <td width='20%' class='TableData'  >Pus Cells</td>"
                                         finalTab = finalTab & "   <td width='25%' class='TableData' align='right' >" & dtlist.Rows(0)("PUS_CELLS") & "</td>"
@@ -1218,7 +1205,6 @@ Partial Class EMR_PrintPreview
                                     Dim urinefinalTab As String = String.Empty
                                     urinemicroresult = objHospitalBLL.GetUrineMicroResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
 
 
                                     If (urinemicroresult.Rows.Count > 0) Then
