@@ -106,7 +106,6 @@ Partial Public Class EMR_PrintPreview
                 sStringBuilder.AppendLine("<td style='color: rgb(2, 25, 7); font-size: larger;'> Current status</td>")
                 sStringBuilder.AppendLine("<td style='color: rgb(2, 25, 7); font-size: larger;'> Comments</td>")
 
-                RGB(69, 117, 81)
 
                 sStringBuilder.AppendLine("</tr>")
 
