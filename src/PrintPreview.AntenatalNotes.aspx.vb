@@ -58,7 +58,7 @@ Partial Public Class EMR_PrintPreview
         Dim fileInfo As FileInfo
         Dim strAppPath As String
         Dim iCount As Integer
-        Dim UTTStartOPNKEY As Integer
+        Dim iStartOpnKey As Integer
         Dim strGender As String = ""
         Dim strScripts As String = ""
         Dim strDelAssess As String
@@ -150,10 +150,10 @@ Partial Public Class EMR_PrintPreview
 
             dtValues = objCls.LoadAntenatalNotes(Request.Item("OPN_KEY"), "", "", Date.MinValue, Date.MinValue)
             If (dtValues IsNot Nothing AndAlso dtValues.Rows.Count > 0) Then
-                UTTStartOPNKEY = CInt(IIf(IsDBNull(dtValues.Rows(0)("ANN_STARTOPNKEY")) = False, dtValues.Rows(0)("ANN_STARTOPNKEY"), 0))
+                iStartOpnKey = CInt(IIf(IsDBNull(dtValues.Rows(0)("ANN_STARTOPNKEY")) = False, dtValues.Rows(0)("ANN_STARTOPNKEY"), 0))
             End If
 
-            dtData = objCls.LoadPrevCourseDetails(UTTStartOPNKEY, Request.Item("PT_NO").ToString)
+            dtData = objCls.LoadPrevCourseDetails(iStartOpnKey, Request.Item("PT_NO").ToString)
             If dtData IsNot Nothing AndAlso dtData.Rows.Count > 0 Then
 
                 sStringBuilder.AppendLine("<tr>")
