@@ -439,7 +439,7 @@ Partial Public Class EMR_PrintPreview
                 End If
 
 
-                Dim bIsPhysicalExam As Boolean = False
+                Dim bShowSection As Boolean = False
 
                 sStringBuilder.AppendLine("<tr>")
                 sStringBuilder.AppendLine("<td colspan='4' style='color: rgb(36, 36, 240); font-size: larger;font-weight: bold;'>Physical Exam</td>")
@@ -595,81 +595,81 @@ Partial Public Class EMR_PrintPreview
                     End If
                 End If
 
-                bIsPhysicalExam = False
+                bShowSection = False
 
                 ' Ultra sound
 
                 If (IsDBNull(drForValues("US_DATE")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_GESTAGE")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_AMNOFLUID")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_PRESENTATION")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("ANC_MATURITY")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_PLASANTA")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_BPD")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_FL")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_AC")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_EFW")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_CRL")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_PL")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_GS")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_YS")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_NT")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_HC")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_AFI")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_FH")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("ANC_DOPPLER")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("ANC_RATIO")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("ANC_ECTOPIC")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_COMMENTS")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("US_GENDER")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
 
-                If (bIsPhysicalExam = True) Then
+                If (bShowSection = True) Then
                     sStringBuilder.AppendLine("<tr>")
                     sStringBuilder.AppendLine("<td colspan='4' style='color: rgb(36, 36, 240); font-size: larger;font-weight: bold;'>Ultra Sound</td>")
                     sStringBuilder.AppendLine("</tr>")
@@ -825,22 +825,22 @@ Partial Public Class EMR_PrintPreview
 
                 End If
 
-                bIsPhysicalExam = False
+                bShowSection = False
 
                 If (IsDBNull(drForValues("DA_ASSESS")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("AND_PELVICASESDATE")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("DA_ANTENOTES")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
                 If (IsDBNull(drForValues("DA_GENETIC")) = False) Then
-                    bIsPhysicalExam = True
+                    bShowSection = True
                 End If
 
-                If (bIsPhysicalExam = True) Then
+                If (bShowSection = True) Then
 
                     sStringBuilder.AppendLine("<tr>")
                     sStringBuilder.AppendLine("<td colspan='4' style='color: rgb(36, 36, 240); font-size: larger;font-weight: bold;'>36 Weeks Delivery Assessment</td>")
@@ -891,138 +891,138 @@ Partial Public Class EMR_PrintPreview
                     End If
                 End If
 
-                bIsPhysicalExam = False
+                bShowSection = False
 
                 If (IsDBNull(drForValues("DT_SMOKE")) = False) Then
                     If (drForValues("DT_SMOKE") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_ALCOHOL")) = False) Then
                     If (drForValues("DT_ALCOHOL") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_DRUG")) = False) Then
                     If (drForValues("DT_DRUG") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_WORKPLAN")) = False) Then
                     If (drForValues("DT_WORKPLAN") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_EXERCISE")) = False) Then
                     If (drForValues("DT_EXERCISE") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_COITUS")) = False) Then
                     If (drForValues("DT_COITUS") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_REST")) = False) Then
                     If (drForValues("DT_REST") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_TRAVEL")) = False) Then
                     If (drForValues("DT_TRAVEL") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
 
                 If (IsDBNull(drForValues("DT_PREMATURE")) = False) Then
                     If (drForValues("DT_PREMATURE") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_PREGNANCY")) = False) Then
                     If (drForValues("DT_PREGNANCY") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_PRENATAL")) = False) Then
                     If (drForValues("DT_PRENATAL") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_DENTAL")) = False) Then
                     If (drForValues("DT_DENTAL") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("ANC_RSKJVD")) = False) Then
                     If (drForValues("ANC_RSKJVD") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
 
                 If (IsDBNull(drForValues("DT_BREASTFEED")) = False) Then
                     If (drForValues("DT_BREASTFEED") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_NUTRITION")) = False) Then
                     If (drForValues("DT_NUTRITION") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_DIET")) = False) Then
                     If (drForValues("DT_DIET") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_BREASTCARE")) = False) Then
                     If (drForValues("DT_BREASTCARE") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_FMCOUNTS")) = False) Then
                     If (drForValues("DT_FMCOUNTS") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_PAINRELIEF")) = False) Then
                     If (drForValues("DT_PAINRELIEF") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_DELIVERYTYPE")) = False) Then
                     If (drForValues("DT_DELIVERYTYPE") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
 
                 If (IsDBNull(drForValues("DT_LABOURSUPP")) = False) Then
                     If (drForValues("DT_LABOURSUPP") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_EARLYDISCHARGE")) = False) Then
                     If (drForValues("DT_EARLYDISCHARGE") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_CIRCUM")) = False) Then
                     If (drForValues("DT_CIRCUM") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("DT_ROOM")) = False) Then
                     If (drForValues("DT_ROOM") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
                 If (IsDBNull(drForValues("ANC_DTOTHER")) = False) Then
                     If (drForValues("ANC_DTOTHER") = "Y") Then
-                        bIsPhysicalExam = True
+                        bShowSection = True
                     End If
                 End If
 
-                If (bIsPhysicalExam = True) Then
+                If (bShowSection = True) Then
                     sStringBuilder.AppendLine("<tr>")
                     sStringBuilder.AppendLine("<td colspan='4' style='color: rgb(36, 36, 240); font-size: larger;font-weight: bold;'>Discussion Topics</td>")
                     sStringBuilder.AppendLine("</tr>")
