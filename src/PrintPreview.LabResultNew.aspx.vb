@@ -28,17 +28,17 @@ Partial Class EMR_PrintPreview
         Dim newDate As Date
         Dim glucoseTolerance As DataTable = New DataTable()
         Dim dtDifferentialCount As DataTable = New DataTable()
-        Dim _prevGpName As String = ""
+        Dim _prevReptype As String = ""
         Dim _reptype As String = ""
         Dim i, j As Integer
-        Dim _pdcode_mainsub As String = ""
+        Dim _prevPdcode As String = ""
         Dim dtFreeForm As New DataTable
         Dim dtFormatedForm As New DataTable
         Dim _rownumber As Integer = 1
         Dim currentrownum As Integer = 0
         Dim DivData As String = ""
         Dim dtLabresultdetl As New DataTable()
-        Dim strConcent As String = ""
+        Dim strCollTime As String = ""
         Dim addendumresultentry As New DataTable
         Dim dtInterPertation As DataTable
         Dim ShowLegendRow As Boolean = False
@@ -73,13 +73,11 @@ Partial Class EMR_PrintPreview
             dtLabresult = objHospitalBLL.GetLabResults(Request("PT_NO"), _fromdate, _todate, "", "", "", "", Request("DoCode"), "N", 0, "", 0, "")
 
             If (Request("pdcode") <> "") Then
-                Dim ds_Temp As DataTable
                 Dim strpdcode As String
                 Dim strSlno As String
                 strpdcode = Request("pdcode").Replace("'", "''").Replace(",", "','")
                 strSlno = Request("Bmcslno").Replace("'", "''").Replace(",", "','")
-                ds_Temp = New DataView(dtLabresult, "pd_code in ('" & strpdcode & "') and bmc_slno in ('" & strSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
-                dtLabresult = ds_Temp
+                dtLabresult = New DataView(dtLabresult, "pd_code in ('" & strpdcode & "') and bmc_slno in ('" & strSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
             End If
 
             If Request("ViewType") = "G" Then
@@ -211,7 +209,7 @@ Partial Class EMR_PrintPreview
 
                                 If Request("Type") = "Other" Then
 
-                                    If (_prevGpName = "I" Or _prevGpName = "N" Or _prevGpName = "X") And _reptype <> _prevGpName Then
+                                    If (_prevReptype = "I" Or _prevReptype = "N" Or _prevReptype = "X") And _reptype <> _prevReptype Then
                                         Final = Final & NIXString(currentrownum)
                                         If dtLabresult.Select("TSC_RESULTHIDE='Y' and do_code<>'" & Replace(Request("docode"), "'", "''") & "' and PDC_REPTYPE='N' and PGC_DESC='" & _ds(i)("PGC_DESC").ToString.Replace("'", "''") & "'", "", DataViewRowState.CurrentRows).Length > 0 And Request("Module") = "WE" Then
 
@@ -258,7 +256,7 @@ Partial Class EMR_PrintPreview
 
                             If blnViewData Then
                                 If Not (Request("Type") = "Other") OrElse Not (_ds(i)("PDC_REPTYPE") = "I" Or _ds(i)("PDC_REPTYPE") = "N" Or _ds(i)("PDC_REPTYPE") = "X") Then
-                                    If _pdcode_mainsub <> _pdcode Then
+                                    If _prevPdcode <> _pdcode Then
                                         If (_ds(i)("PD_CODE") <> _ds(i)("tsc_pdcodesub")) Then
                                             Final = Final & NIXString(currentrownum)
                                             Final = Final & "<div  id='DivItem' class='Items'>" & _ds(i)("TESTGROUPDESC").ToString & "</div>"
@@ -274,7 +272,7 @@ Partial Class EMR_PrintPreview
                                     If Request("Type") <> "Other" Then
 
 
-                                        If _pdcode_mainsub <> _pdcode Or currentrownum = 0 Then
+                                        If _prevPdcode <> _pdcode Or currentrownum = 0 Then
                                             If doctorsettings.EnableTextSelection Then
                                                 Final = Final & "<div id='LabTable' class='InnTable selectdashBoard'>"
                                             Else
@@ -313,9 +311,9 @@ Partial Class EMR_PrintPreview
                                                 newDate = CDate(_ds(i)("BMD_COLL"))
 
 
-                                                strConcent = newDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
+                                                strCollTime = newDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
 
-                                                Final = Final & "<tr " & _stylesheet & " ><td class='TableData' nowrap=''>" & strConcent & "</td><td class='TableData'>" & _ds(i)("PDC_PRINT").ToString & "</td>"
+                                                Final = Final & "<tr " & _stylesheet & " ><td class='TableData' nowrap=''>" & strCollTime & "</td><td class='TableData'>" & _ds(i)("PDC_PRINT").ToString & "</td>"
 
                                             ElseIf (Request("ViewType") = "D") Then
 
@@ -468,9 +466,8 @@ Partial Class EMR_PrintPreview
                                 Case "H", "J", "K"
                                     Final = Final & NIXString(currentrownum)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
-                                    Dim ddHospitalSettings_1 As HospitalSettingsDto = New HospitalSettingsDto
-                                    ddHospitalSettings_1 = objSettingsBLL.GetHospitalSettings()
+                                    Dim hospitalSettings As HospitalSettingsDto = New HospitalSettingsDto
+                                    hospitalSettings = objSettingsBLL.GetHospitalSettings()
                                     Dim FillterList As DataRow()
                                     FillterList = objHospitalBLL.GetHistopathology(CStr(_ds(i)("BMC_SLNO")), CStr(_ds(i)("BMC_CNT"))).Select("TSC_MAIN_PDCODESUB='" & _ds(i)("PD_CODE") & "'")
                                     If FillterList.Count > 0 Then
@@ -520,7 +517,7 @@ Partial Class EMR_PrintPreview
 
                                         stringbuilderobj.Append("<tr><td class='TableData' colspan='3'><b>Specimen#:</b>" & "" & _specimenHtmlVal & "</td></tr>")
                                         stringbuilderobj.Append("</tbody></table>")
-                                        stringbuilderobj.Append("<div class='ReportHeader'>" & IIf(ddHospitalSettings_1.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
+                                        stringbuilderobj.Append("<div class='ReportHeader'>" & IIf(hospitalSettings.DisplayBiopsyInfo = "N", "Lab Number", "Biopsy Number") & "</div><br />")
                                         stringbuilderobj.Append("<div><article>" & dtHistopathology.Rows(k)("LAB_NO").ToString & "</article></div>")
                                         stringbuilderobj.Append("<div class='ReportHeader'>Type of Specimen:</div><br />")
 
@@ -720,7 +717,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & "<td></td>"
                                     Final = Final & "</tr></table><br>"
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
 
                                     If (dtMicroBiology.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
@@ -780,13 +776,12 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     glucoseTolerance = objHospitalBLL.GetGlucoseToleranceTest(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (glucoseTolerance.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         newDate = CDate(glucoseTolerance.Rows(0)("BMD_COLL"))
-                                        strConcent = newDate.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
+                                        strCollTime = newDate.ToString("hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
                                         stringbuilderobj.Append("<div class='ReportHeader'>Sample Date:</div>" & _gfun.GetDateString(CDate(glucoseTolerance.Rows(0)("BMD_COLL")), "dd/MM/yyyy") & "<br />")
-                                        stringbuilderobj.Append("<div class='ReportHeader'>Time:</div>" & strConcent & "<br />")
+                                        stringbuilderobj.Append("<div class='ReportHeader'>Time:</div>" & strCollTime & "<br />")
 
                                         stringbuilderobj.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>" & "GTT Report" & "</b></h4>")
 
@@ -816,7 +811,6 @@ Partial Class EMR_PrintPreview
                                     dtDifferentialCount = objHospitalBLL.GetDifferentialCountResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
 
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If dtDifferentialCount.Rows.Count > 0 Then
 
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
@@ -854,7 +848,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     dtMicroBiology = objHospitalBLL.GetMicrobiology(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtMicroBiology.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         stringbuilderobj.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicroBiology.Rows(0)("MIC_DESC") & "<br />")
@@ -880,7 +873,6 @@ Partial Class EMR_PrintPreview
                                     Final = Final & NIXString(currentrownum)
                                     dtMicroBiology = objHospitalBLL.GetMicrobiology(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtMicroBiology.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         stringbuilderobj.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicroBiology.Rows(0)("MIC_DESC") & "<br />")
@@ -923,7 +915,6 @@ Partial Class EMR_PrintPreview
                                     Dim FreeForm As String = String.Empty
                                     dtFreeForm = objHospitalBLL.GetFreeFormResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtFreeForm.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         FreeForm = If(IsDBNull(dtFreeForm.Rows(0)("FREEFORMRESULT")), "", dtFreeForm.Rows(0)("FREEFORMRESULT"))
@@ -945,7 +936,6 @@ Partial Class EMR_PrintPreview
                                     dtFormatedForm = objHospitalBLL.GetFormatedFormResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString, _ds(i)("pd_code").ToString, _ds(i)("tsc_pdcodesub").ToString)
 
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtFormatedForm.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         Dim k As Integer = 0
@@ -1047,7 +1037,6 @@ Partial Class EMR_PrintPreview
                                     Dim finalTab As String = String.Empty
                                     dtLabresultdetl = objHospitalBLL.GetStoolTestResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
                                     If (dtLabresultdetl.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
                                         finalTab += " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
@@ -1085,7 +1074,6 @@ Partial Class EMR_PrintPreview
                                     Dim finalTab As String = String.Empty
                                     dtlist = objHospitalBLL.GetSemenAnalysis(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
 
                                     If (dtlist.Rows.Count > 0) Then
                                         stringbuilderobj.Append(Categorize(header, _pgname, _ds(i)("PGC_DESC"), _ds(i)("BMD_DATE"), _ds(i)("PDC_PRINT")))
@@ -1103,7 +1091,6 @@ Partial Class EMR_PrintPreview
                                         finalTab += "   <td width='25%' class='TableHead' align='right'>First Hr.</td>"
                                         finalTab += "   <td width='25%' class='TableHead'align='right'>Second Hr.</td>"
                                         finalTab += "   </tr>"
-                                        finalTab += ""
                                         finalTab += "   <tr>"
                                         finalTab += "   <td width='20%' class='TableData'  >Actively Motile</td>"
                                         finalTab = finalTab & "   <td width='25%' class='TableData' align='right' >" & dtlist.Rows(0)("ACT_MOTLE_FIRST") & "</td>"
@@ -1126,7 +1113,6 @@ Partial Class EMR_PrintPreview
                                         finalTab += "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
                                         finalTab += "   <td width='50%' class='TableHead' colspan='2' align='right'>Referencial Range</td>"
                                         finalTab += "   </tr>"
-                                        finalTab += ""
                                         finalTab += "   <tr><td width='20%' class='TableData'  >Normal Forms</td>"
                                         finalTab += "   <td width='25%' class='TableData' align='right' ></td>"
                                         finalTab = finalTab & "   <td width='25%' class='TableData' align='right' >" & dtlist.Rows(0)("NORMAL_FORMS") & "</td></tr>"
@@ -1170,7 +1156,6 @@ Partial Class EMR_PrintPreview
                                         finalTab = ""
 
                                         finalTab += " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                        finalTab += ""
                                         finalTab += "   <tr>"
                                         finalTab += "   <td width='20%' class='TableData'  >Pus Cells</td>"
                                         finalTab = finalTab & "   <td width='25%' class='TableData' align='right' >" & dtlist.Rows(0)("PUS_CELLS") & "</td>"
@@ -1220,7 +1205,6 @@ Partial Class EMR_PrintPreview
                                     Dim urinefinalTab As String = String.Empty
                                     urinemicroresult = objHospitalBLL.GetUrineMicroResult(CStr(_ds(i)("BMC_SLNO")), _ds(i)("BMC_CNT").ToString)
                                     stringbuilderobj.Clear()
-                                    stringbuilderobj.Append("")
 
 
                                     If (urinemicroresult.Rows.Count > 0) Then
@@ -1256,8 +1240,8 @@ Partial Class EMR_PrintPreview
                             ElseIf Request("ViewType") = "D" Then
                                 header = _gfun.GetDateString(CDate(_ds(i)("BMD_COLL")), "dd/MM/yyyy")
                             End If
-                            _pdcode_mainsub = _pdcode
-                            _prevGpName = _ds(i)("PDC_REPTYPE").ToString()
+                            _prevPdcode = _pdcode
+                            _prevReptype = _ds(i)("PDC_REPTYPE").ToString()
 
                     End Select
                 Next
