@@ -29,9 +29,9 @@ Partial Class EMR_PrintPreview
         Dim dtInvestValue As DataTable
 
         Dim sb As StringBuilder
-        Dim sbHospitalSetting As HospitalSettingsDto
+        Dim hospitalSetting As HospitalSettingsDto
         Dim cnt As Integer
-        Dim sTemp As String
+        Dim sPDFFORMAT As String
 
         Dim sAbnormal As String = ""
         Dim sBloodgroup As String = ""
@@ -45,10 +45,10 @@ Partial Class EMR_PrintPreview
 
         sb.Append("")
         cnt = 0
-        sTemp = "N"
+        sPDFFORMAT = "N"
         dtInvestValue = New DataTable
         dtValue = New DataTable
-        sbHospitalSetting = New HospitalSettingsDto
+        hospitalSetting = New HospitalSettingsDto
 
         Try
             ' The template is read from the html folder under the application root on every
@@ -65,7 +65,7 @@ Partial Class EMR_PrintPreview
             ' The PDF branch runs only when the template contains PDFFORMAT after its first
             ' character. A marker at position 0 returns 0 and is not counted.
             If sGrid.IndexOf("PDFFORMAT") > 0 Then
-                sTemp = "Y"
+                sPDFFORMAT = "Y"
             End If
 
             Dim DoctorCriteria As Criteria
@@ -84,7 +84,7 @@ Partial Class EMR_PrintPreview
             objSettingsBLL = New SettingsBLL()
             docrSetting = New DoctorSettingsDto
 
-            sbHospitalSetting = objSettingsBLL.GetHospitalSettings
+            hospitalSetting = objSettingsBLL.GetHospitalSettings
             docrSetting = objSettingsBLL.GetDoctorSettings(Request("DoCode"))
 
             DoctorCriteria.Add("DoCode", "=", Request("DoCode"), "")
@@ -347,14 +347,14 @@ Partial Class EMR_PrintPreview
 
                 dtValue = OptoneBLL.GetAnaesthesiaRecordDetails("AN", CLng(Val(Request("AnCode"))))
                 If dtValue.Rows.Count > 0 Then
-                    Dim sDoctor As String = ""
+                    Dim sAnaesthesia As String = ""
                     For Each dr As Data.DataRow In dtValue.Rows
-                        If sDoctor <> "" Then
-                            sDoctor = sDoctor & ","
+                        If sAnaesthesia <> "" Then
+                            sAnaesthesia = sAnaesthesia & ","
                         End If
-                        sDoctor = sDoctor & Server.HtmlEncode(dr("AS_DESC") & "")
+                        sAnaesthesia = sAnaesthesia & Server.HtmlEncode(dr("AS_DESC") & "")
                     Next
-                    sGrid = sGrid.Replace("[ANAESTHESIA]", sDoctor)
+                    sGrid = sGrid.Replace("[ANAESTHESIA]", sAnaesthesia)
                 Else
                     sGrid = sGrid.Replace("[ANAESTHESIA]", "")
                 End If
@@ -389,14 +389,14 @@ Partial Class EMR_PrintPreview
 
                 dtValue = OptoneBLL.GetAnaesthesiaRecordDetails("PR", CLng(Val(Request("AnCode"))))
                 If dtValue.Rows.Count > 0 Then
-                    Dim sDoctor As String = ""
+                    Dim sProcedure As String = ""
                     For Each dr As Data.DataRow In dtValue.Rows
-                        If sDoctor <> "" Then
-                            sDoctor = sDoctor & ","
+                        If sProcedure <> "" Then
+                            sProcedure = sProcedure & ","
                         End If
-                        sDoctor = sDoctor & Server.HtmlEncode(dr("SRC_DESC") & "")
+                        sProcedure = sProcedure & Server.HtmlEncode(dr("SRC_DESC") & "")
                     Next
-                    sGrid = sGrid.Replace("[PROCEDURE]", sDoctor)
+                    sGrid = sGrid.Replace("[PROCEDURE]", sProcedure)
                 Else
                     sGrid = sGrid.Replace("[PROCEDURE]", "")
                 End If
@@ -574,11 +574,11 @@ Partial Class EMR_PrintPreview
                             strSBP = "<dataset seriesName='SBP'>"
                             strDBP = "<dataset seriesName='DBP'>"
                             sXML = sXML & "<categories>"
-                            For Each drV1 As Data.DataRow In dtValue.Select("SBP<>0 or DBP<>0", "ENT_DATE")
-                                sXML = sXML & "<category Label='" & g.GetDateString(CDate(drV1("ENT_DATE")), "dd/MM/yy hh:mm tt") & "'/>"
+                            For Each drBP As Data.DataRow In dtValue.Select("SBP<>0 or DBP<>0", "ENT_DATE")
+                                sXML = sXML & "<category Label='" & g.GetDateString(CDate(drBP("ENT_DATE")), "dd/MM/yy hh:mm tt") & "'/>"
 
-                                strSBP = strSBP & "<set value='" & drV1("SBP") & "' /> "
-                                strDBP = strDBP & "<set value='" & drV1("DBP") & "' /> "
+                                strSBP = strSBP & "<set value='" & drBP("SBP") & "' /> "
+                                strDBP = strDBP & "<set value='" & drBP("DBP") & "' /> "
                             Next
 
                             sXML = sXML & "</categories>"
@@ -623,10 +623,10 @@ Partial Class EMR_PrintPreview
                     sbVitals.AppendLine("<tr>")
                     ' Inpatient temperature takes its unit from the hospital setting, not from the
                     ' vitals rows as the outpatient branch does.
-                    sbVitals.AppendLine("<td class='TableData' style='vertical-align: top;'>Temperature (<sup>o</sup>" & sbHospitalSetting.DefaultUnitOfTemp & ")</td>")
+                    sbVitals.AppendLine("<td class='TableData' style='vertical-align: top;'>Temperature (<sup>o</sup>" & hospitalSetting.DefaultUnitOfTemp & ")</td>")
 
                     For Each dr As Data.DataRow In dtValue.Select("", "VTD_DATE")
-                        If sbHospitalSetting.DefaultUnitOfTemp = "F" Then
+                        If hospitalSetting.DefaultUnitOfTemp = "F" Then
                             ' In Fahrenheit mode the separate FarenHeat column is shown, and the
                             ' cell is blanked when either that value or the Celsius value is zero.
                             sbVitals.AppendLine("<td align='left' style='width:5%;' >" & IIf(Val(dr("FarenHeat") & "") = 0 Or Val(dr("Temperature") & "") = 0, "", dr("FarenHeat")) & "</td>")
@@ -721,11 +721,11 @@ Partial Class EMR_PrintPreview
                         strSBP = "<dataset seriesName='SBP'>"
                         strDBP = "<dataset seriesName='DBP'>"
                         sXML = sXML & "<categories>"
-                        For Each drV1 As Data.DataRow In dtValue.Select("SBP<>0 or DBP<>0", "VTD_DATE")
-                            sXML = sXML & "<category Label='" & g.GetDateString(CDate(drV1("VTD_DATE")), "dd/MM/yy hh:mm tt") & "'/>"
+                        For Each drBP As Data.DataRow In dtValue.Select("SBP<>0 or DBP<>0", "VTD_DATE")
+                            sXML = sXML & "<category Label='" & g.GetDateString(CDate(drBP("VTD_DATE")), "dd/MM/yy hh:mm tt") & "'/>"
 
-                            strSBP = strSBP & "<set value='" & drV1("SBP") & "' /> "
-                            strDBP = strDBP & "<set value='" & drV1("DBP") & "' /> "
+                            strSBP = strSBP & "<set value='" & drBP("SBP") & "' /> "
+                            strDBP = strDBP & "<set value='" & drBP("DBP") & "' /> "
                         Next
 
                         sXML = sXML & "</categories>"
@@ -748,7 +748,7 @@ Partial Class EMR_PrintPreview
             ' on-screen copy does not depend on PDF success.
             PrintAreaDiv.InnerHtml = sGrid
 
-            If sTemp = "Y" Then
+            If sPDFFORMAT = "Y" Then
                 Dim sPDFFile As String
                 Dim PdfGenerator As Cylaza.Sysatro.PdfGenerator.PDFGenerator = New Cylaza.Sysatro.PdfGenerator.PDFGenerator
                 PdfGenerator.SourceHtmlString = sGrid
