@@ -32,9 +32,9 @@ Partial Class EMR_PrintPreview
         Dim dtformatedResult As New DataTable
         Dim TestGroup As String = ""
         Dim ProcedureCode As String = ""
-        Dim anti As String = ""
-        Dim lngchecked As String = ""
-        Dim lngspecialchar As Boolean = False
+        Dim strRowAttr As String = ""
+        Dim strProvisional As String = ""
+        Dim blnProvisional As Boolean = False
         Dim RowFiltered As DataRow()
         Dim ctrcnt As Integer
         Dim strCollDate As String
@@ -50,7 +50,7 @@ Partial Class EMR_PrintPreview
         Dim FmFormated As String
 
 
-        Dim STRTPFORMAT As String
+        Dim strResultFile As String
 
 
         If Request("Fdate") <> "" And Request("Tdate") <> "" Then
@@ -88,13 +88,13 @@ Partial Class EMR_PrintPreview
         If dTable.Rows.Count > 0 AndAlso Not RowFiltered Is Nothing Then
             For ctrcnt = 0 To RowFiltered.Length - 1
                 If RowFiltered(ctrcnt)("TSC_CHECKED") = "P" Then
-                    lngchecked = "<span class='Provisional' title='Provisional Result'>P</span>"
-                    anti = "class='ProvisionalColor' title='Provisional Result' "
+                    strProvisional = "<span class='Provisional' title='Provisional Result'>P</span>"
+                    strRowAttr = "class='ProvisionalColor' title='Provisional Result' "
 
-                    lngspecialchar = True
+                    blnProvisional = True
                 Else
-                    lngchecked = ""
-                    anti = ""
+                    strProvisional = ""
+                    strRowAttr = ""
                 End If
                 ProcedureCode = RowFiltered(ctrcnt)("PG_CODE")
 
@@ -119,31 +119,31 @@ Partial Class EMR_PrintPreview
                                 End If
                                 dtResult = CDate(RowFiltered(ctrcnt)("BMD_DATE"))
                                 strCollDate = dtResult.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
-                                SerResult = SerResult & "<tr " & anti & "><td class='TableData' nowrap=''>" & strCollDate & "</td>"
+                                SerResult = SerResult & "<tr " & strRowAttr & "><td class='TableData' nowrap=''>" & strCollDate & "</td>"
 
                                 SerResult = SerResult & "<td class='TableData'>" & RowFiltered(ctrcnt)("PDC_PRINT") & "</td>"
                                 If Not IsDBNull(RowFiltered(ctrcnt)("TSC_RESULT")) And Not RowFiltered(ctrcnt)("TSC_RESULT").ToString.Trim = "" Then
-                                    SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "" & RowFiltered(ctrcnt)("TSC_RESULT") & "</td>"
+                                    SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "" & RowFiltered(ctrcnt)("TSC_RESULT") & "</td>"
                                 Else
                                     If Not IsDBNull(RowFiltered(ctrcnt)("TSN_RESULT")) And Not RowFiltered(ctrcnt)("TSN_RESULT").ToString.Trim = "" Then
                                         If (RowFiltered(ctrcnt)("TSN_RESULT") < RowFiltered(ctrcnt)("panic_from") Or RowFiltered(ctrcnt)("TSN_RESULT") > RowFiltered(ctrcnt)("panic_to")) And (RowFiltered(ctrcnt)("panic_from") <> 0 And RowFiltered(ctrcnt)("panic_to") <> 0) Then
                                             If RowFiltered(ctrcnt)("panic_from") <> 0 And RowFiltered(ctrcnt)("panic_to") <> 0 Then
                                                 If (RowFiltered(ctrcnt)("TSN_RESULT") < RowFiltered(ctrcnt)("panic_from") Or RowFiltered(ctrcnt)("TSN_RESULT") > RowFiltered(ctrcnt)("panic_to")) Then
-                                                    SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: red;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/Panic.png' style='vertical-align:sub;height:20px;' title='Panic'></span></td>"
+                                                    SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: red;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/Panic.png' style='vertical-align:sub;height:20px;' title='Panic'></span></td>"
                                                 Else
-                                                    SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                                    SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                                 End If
                                             Else
-                                                SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                                SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                             End If
                                         ElseIf RowFiltered(ctrcnt)("TSN_FROM_NORM") <> 0 And RowFiltered(ctrcnt)("TSN_TO_NORM") <> 0 Then
                                             If RowFiltered(ctrcnt)("TSN_RESULT") < RowFiltered(ctrcnt)("TSN_FROM_NORM") Or RowFiltered(ctrcnt)("TSN_RESULT") > RowFiltered(ctrcnt)("TSN_TO_NORM") Then
-                                                SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: orange;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/pending.png' style='vertical-align:sub;height:20px;' title='Abnormal'></span></td>"
+                                                SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: orange;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/pending.png' style='vertical-align:sub;height:20px;' title='Abnormal'></span></td>"
                                             Else
-                                                SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                                SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                             End If
                                         Else
-                                            SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                            SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                         End If
                                     Else
                                         SerResult = SerResult & "<td  class='TableData FB'></td>"
@@ -424,9 +424,9 @@ Partial Class EMR_PrintPreview
                                     For i = 0 To dtformatedResult.Rows.Count - 1
                                         If dtformatedResult.Rows(i)("tsc_resultinfile") = "Y" Then
                                             If Not IsDBNull(dtformatedResult.Rows(i)("tsc_resultfilename")) Then
-                                                STRTPFORMAT = dtformatedResult.Rows(i)("tsc_resultfilePATH") & "\" & dtformatedResult.Rows(i)("tsc_resultfilename")
-                                                If File.Exists(STRTPFORMAT) Then
-                                                    FmFormated = System.IO.File.ReadAllText(STRTPFORMAT)
+                                                strResultFile = dtformatedResult.Rows(i)("tsc_resultfilePATH") & "\" & dtformatedResult.Rows(i)("tsc_resultfilename")
+                                                If File.Exists(strResultFile) Then
+                                                    FmFormated = System.IO.File.ReadAllText(strResultFile)
                                                 Else
                                                     FmFormated = ""
                                                 End If
