@@ -66,21 +66,17 @@ Partial Class EMR_PrintPreview
                 dTable = New DataView(dTable, "pd_code in ('" & cpcode & "') and bmc_slno in ('" & bbmcSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
             End If
             If Request("ViewType") = "G" Then
-                Dim DatRowGroup As DataRow() = dTable.Select("", "PGN_ORDER, PGC_DESC, TGN_NO, PDN_ORDER", DataViewRowState.CurrentRows)
-                RowFiltered = DatRowGroup
+                RowFiltered = dTable.Select("", "PGN_ORDER, PGC_DESC, TGN_NO, PDN_ORDER", DataViewRowState.CurrentRows)
             ElseIf Request("ViewType") = "P" Then
-                Dim DatRowProcedSub As DataRow() = dTable.Select("", "PGN_ORDER, PGC_DESC,TGN_NO,PDN_ORDER,PD_CODE", DataViewRowState.CurrentRows)
-                RowFiltered = DatRowProcedSub
+                RowFiltered = dTable.Select("", "PGN_ORDER, PGC_DESC,TGN_NO,PDN_ORDER,PD_CODE", DataViewRowState.CurrentRows)
             ElseIf Request("ViewType") = "D" Then
 
 
                 If Request("Order") = "1" Then
-                    Dim DatRowProcedSub As DataRow() = dTable.Select("", "PGN_ORDER ASC,PGC_DESC ASC,PDN_ORDER ASC,PD_CODE ASC, TGN_NO ASC ", DataViewRowState.CurrentRows)
-                    RowFiltered = DatRowProcedSub
+                    RowFiltered = dTable.Select("", "PGN_ORDER ASC,PGC_DESC ASC,PDN_ORDER ASC,PD_CODE ASC, TGN_NO ASC ", DataViewRowState.CurrentRows)
 
                 Else
-                    Dim DatCollec As DataRow() = dTable.Select("", "BMD_COLL Desc,PGN_ORDER,TGN_NO,PDN_ORDER ", DataViewRowState.CurrentRows)
-                    RowFiltered = DatCollec
+                    RowFiltered = dTable.Select("", "BMD_COLL Desc,PGN_ORDER,TGN_NO,PDN_ORDER ", DataViewRowState.CurrentRows)
                 End If
             End If
         End If
@@ -514,7 +510,6 @@ Partial Class EMR_PrintPreview
                                     strSemen += "   <td width='25%' class='TableHead' align='right'>First Hr.</td>"
                                     strSemen += "   <td width='25%' class='TableHead'align='right'>Secon Hr.</td>"
                                     strSemen += "   </tr>"
-                                    strSemen = strSemen
                                     strSemen += "   <tr>"
                                     strSemen += "   <td width='20%' class='TableData'  >Actively Motile</td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' >" & dtformatedResult.Rows(0)("ACT_MOTLE_FIRST") & "</td>"
@@ -537,7 +532,6 @@ Partial Class EMR_PrintPreview
                                     strSemen += "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
                                     strSemen += "   <td width='50%' class='TableHead' colspan='2' align='right'>Referencial Range</td>"
                                     strSemen += "   </tr>"
-                                    strSemen = strSemen
                                     strSemen += "   <tr><td width='20%' class='TableData'  >Normal Forms</td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' ></td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' >" & dtformatedResult.Rows(0)("NORMAL_FORMS") & "</td></tr>"
@@ -580,7 +574,6 @@ Partial Class EMR_PrintPreview
                                     strHisto.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>General Microscopic Examination</b></h4>")
                                     strSemen = ""
                                     strSemen += " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                    strSemen = strSemen
                                     strSemen += "   <tr>"
                                     strSemen += "   <td width='20%' class='TableData'  >Pus Cells</td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' >" & dtformatedResult.Rows(0)("PUS_CELLS") & "</td>"
