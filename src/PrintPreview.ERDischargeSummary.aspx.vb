@@ -165,53 +165,53 @@ Partial Class EMR_PrintPreview
                     strHtml = strHtml.Replace("[trotherInstructionsdata]", "display:none;")
                 End If
 
-                Dim referban As String
+                Dim strAnswer As String
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_FOLLOWUPAPPREQ")) AndAlso valDischargeSummary.Rows(0)("ODC_FOLLOWUPAPPREQ").ToString() = "Y" Then
-                    referban = "Yes"
+                    strAnswer = "Yes"
                 ElseIf Not IsDBNull(valDischargeSummary.Rows(0)("ODC_FOLLOWUPAPPREQ")) AndAlso valDischargeSummary.Rows(0)("ODC_FOLLOWUPAPPREQ").ToString() = "N" Then
-                    referban = "No"
+                    strAnswer = "No"
                 Else
-                    referban = "NA"
+                    strAnswer = "NA"
                 End If
-                strHtml = strHtml.Replace("[followup]", referban)
-                referban = String.Empty
+                strHtml = strHtml.Replace("[followup]", strAnswer)
+                strAnswer = String.Empty
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_MEDICATIONINSTRUCTION")) AndAlso valDischargeSummary.Rows(0)("ODC_MEDICATIONINSTRUCTION").ToString() = "Y" Then
-                    referban = "Yes"
+                    strAnswer = "Yes"
                 ElseIf Not IsDBNull(valDischargeSummary.Rows(0)("ODC_MEDICATIONINSTRUCTION")) AndAlso valDischargeSummary.Rows(0)("ODC_MEDICATIONINSTRUCTION").ToString() = "N" Then
-                    referban = "No"
+                    strAnswer = "No"
                 Else
-                    referban = "NA"
+                    strAnswer = "NA"
                 End If
-                strHtml = strHtml.Replace("[InsOnMed]", referban)
-                referban = String.Empty
+                strHtml = strHtml.Replace("[InsOnMed]", strAnswer)
+                strAnswer = String.Empty
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_DIETINSTRUCTION")) AndAlso valDischargeSummary.Rows(0)("ODC_DIETINSTRUCTION").ToString() = "Y" Then
-                    referban = "Yes"
+                    strAnswer = "Yes"
                 ElseIf Not IsDBNull(valDischargeSummary.Rows(0)("ODC_DIETINSTRUCTION")) AndAlso valDischargeSummary.Rows(0)("ODC_DIETINSTRUCTION").ToString() = "N" Then
-                    referban = "No"
+                    strAnswer = "No"
                 Else
-                    referban = "NA"
+                    strAnswer = "NA"
                 End If
-                strHtml = strHtml.Replace("[InsOnDiet]", referban)
+                strHtml = strHtml.Replace("[InsOnDiet]", strAnswer)
 
-                referban = String.Empty
+                strAnswer = String.Empty
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_HOMECAREINSTRUCTION")) AndAlso valDischargeSummary.Rows(0)("ODC_HOMECAREINSTRUCTION").ToString() = "Y" Then
-                    referban = "Yes"
+                    strAnswer = "Yes"
                 ElseIf Not IsDBNull(valDischargeSummary.Rows(0)("ODC_HOMECAREINSTRUCTION")) AndAlso valDischargeSummary.Rows(0)("ODC_HOMECAREINSTRUCTION").ToString() = "N" Then
-                    referban = "No"
+                    strAnswer = "No"
                 Else
-                    referban = "NA"
+                    strAnswer = "NA"
                 End If
-                strHtml = strHtml.Replace("[HomeCareIns]", referban)
+                strHtml = strHtml.Replace("[HomeCareIns]", strAnswer)
 
-                referban = String.Empty
+                strAnswer = String.Empty
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_TRANSPORTATIONMODE")) AndAlso valDischargeSummary.Rows(0)("ODC_TRANSPORTATIONMODE").ToString() = "1" Then
-                    referban = "Own Transport"
+                    strAnswer = "Own Transport"
                 ElseIf Not IsDBNull(valDischargeSummary.Rows(0)("ODC_TRANSPORTATIONMODE")) AndAlso valDischargeSummary.Rows(0)("ODC_TRANSPORTATIONMODE").ToString() = "4" Then
-                    referban = "Ambulance"
+                    strAnswer = "Ambulance"
                 Else
-                    referban = "Others"
+                    strAnswer = "Others"
                 End If
-                strHtml = strHtml.Replace("[ModeOfTrans]", referban)
+                strHtml = strHtml.Replace("[ModeOfTrans]", strAnswer)
                 If Not IsDBNull(valDischargeSummary.Rows(0)("ODC_Transportationothdesc")) Then
                     strHtml = strHtml.Replace("[others]", "&nbsp; : &nbsp;" & Server.HtmlEncode(valDischargeSummary.Rows(0)("ODC_Transportationothdesc").ToString()))
                 Else
