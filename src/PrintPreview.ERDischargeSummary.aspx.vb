@@ -243,7 +243,7 @@ Partial Class EMR_PrintPreview
                         StrTable &= dr("ICD_CODE") & "</b>" & " - " & dr("ICD_DESC") & strContent1 & " </article>"
 
                     Next
-                    strHtml = strHtml.Replace("[Diagnosis]", StrTable.ToString())
+                    strHtml = strHtml.Replace("[Diagnosis]", StrTable)
                     strHtml = strHtml.Replace("[DiagnosisName]", "")
                     strHtml = strHtml.Replace("[trdiagnosis]", "display:none;")
                 Else
@@ -483,12 +483,11 @@ Partial Class EMR_PrintPreview
                 End If 'OpnKey > 0
                 If StrTable1 <> String.Empty Then
 
-                    strHtml = strHtml.Replace("[procedureandTreatment]", StrTable1.ToString())
+                    strHtml = strHtml.Replace("[procedureandTreatment]", StrTable1)
                 Else
                     strHtml = strHtml.Replace("[procedureandTreatment]", "")
                 End If
-                Dim printdate As String = DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
-                strHtml = strHtml.Replace("[Printdate]", printdate)
+                strHtml = strHtml.Replace("[Printdate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
 
                 Dim strb As New StringBuilder()
                 Dim objSignature As New CANewRegistrationBLL
