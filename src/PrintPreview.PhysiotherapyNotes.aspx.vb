@@ -34,7 +34,7 @@ Partial Class EMR_PrintPreview
         Dim tmpDataDetails As String
         Dim tmpSession As String = ""
         Dim tmpCapDate As String = ""
-        Dim tmpData As String = ""
+        Dim strRefDoctor As String = ""
         Dim tmp As String = ""
         Dim strDetails As New StringBuilder
         strDetails.Append("")
@@ -74,13 +74,13 @@ Partial Class EMR_PrintPreview
                     If Not IsDBNull(dtdocname.Rows(0)("doc_name")) Then
 
                         html = html.Replace("[CAPREFDOCTOR]", "Reference Doctor")
-                        tmpData = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
+                        strRefDoctor = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
                         ' The qualification is added only when present, after a comma. For
                         ' doc_name "A" and DOC_QUAL "B" the value is ": Dr.A,B".
                         If Not IsDBNull(dtdocname.Rows(0)("DOC_QUAL")) Then
-                            tmpData = tmpData & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
+                            strRefDoctor = strRefDoctor & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
                         End If
-                        html = html.Replace("[REFDOCTOR]", tmpData)
+                        html = html.Replace("[REFDOCTOR]", strRefDoctor)
 
                     Else
                         html = html.Replace("[CAPREFDOCTOR]", String.Empty)
@@ -344,7 +344,7 @@ Partial Class EMR_PrintPreview
         Dim tmpDataDetails As String
         Dim tmpSession As String = ""
         Dim tmpCapDate As String = ""
-        Dim tmpData As String = ""
+        Dim strRefDoctor As String = ""
         Dim tmp As String = ""
         Dim strDetails As New StringBuilder
         strDetails.Append("")
@@ -352,7 +352,7 @@ Partial Class EMR_PrintPreview
         Dim dtConsult, dtdocname As DataTable
         Dim physioFromdate As Date
         Dim physioTodate As Date
-        Dim phyresultdate As Date
+        Dim physioReqdate As Date
         Dim physioStartdate As Date
         Dim noteDate As Date
         Dim loadResultdate As Date
@@ -385,11 +385,11 @@ Partial Class EMR_PrintPreview
                     If Not IsDBNull(dtdocname.Rows(0)("doc_name")) Then
 
                         html = html.Replace("[CAPREFDOCTOR]", "Reference Doctor")
-                        tmpData = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
+                        strRefDoctor = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
                         If Not IsDBNull(dtdocname.Rows(0)("DOC_QUAL")) Then
-                            tmpData = tmpData & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
+                            strRefDoctor = strRefDoctor & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
                         End If
-                        html = html.Replace("[REFDOCTOR]", tmpData)
+                        html = html.Replace("[REFDOCTOR]", strRefDoctor)
 
                     Else
                         html = html.Replace("[CAPREFDOCTOR]", String.Empty)
@@ -425,7 +425,7 @@ Partial Class EMR_PrintPreview
                     ' the stored value is not carried into the date parsed back.
                     objGen.ConvertToDate(PhysictherapySdate, physioStartdate, "dd/MM/yyyy")
                     strnoteDate = CDate(dtPresults.Rows(0)("reqdate")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-                    objGen.ConvertToDate(strnoteDate, phyresultdate, "dd/MM/yyyy")
+                    objGen.ConvertToDate(strnoteDate, physioReqdate, "dd/MM/yyyy")
 
                     html = html.Replace("[capStartDate]", "Start Date")
                     html = html.Replace("[StartDate]", ":  " & objGen.GetDateString(physioStartdate, "dd/MM/yyyy"))
@@ -442,7 +442,7 @@ Partial Class EMR_PrintPreview
                     End If
 
                     html = html.Replace("[CAPREQDATE]", "Requested Date:")
-                    html = html.Replace("[REQDATE]", " : " & objGen.GetDateString(phyresultdate, "dd/MM/yyyy"))
+                    html = html.Replace("[REQDATE]", " : " & objGen.GetDateString(physioReqdate, "dd/MM/yyyy"))
 
                     html = html.Replace("[CAPREQDOCTOR]", "Requested Doctor:")
                     refDoc = dtPresults.Rows(0)("DOC_NAME") & IIf(IsDBNull(dtPresults.Rows(0)("DOC_QUAL")), "", dtPresults.Rows(0)("DOC_QUAL"))
