@@ -37,7 +37,6 @@ Partial Class EMR_PrintPreview
         Dim strRefDoctor As String = ""
         Dim tmp As String = ""
         Dim strDetails As New StringBuilder
-        strDetails.Append("")
         sno = 1
 
         Dim dtConsult, dtdocname As DataTable
@@ -161,7 +160,7 @@ Partial Class EMR_PrintPreview
 
                                 For i As Integer = 0 To tempMachine.Count - 1
 
-                                    sb.AppendLine(tempMachine(i).ToString())
+                                    sb.AppendLine(tempMachine(i))
                                     sb.AppendLine("<br />")
                                 Next
 
@@ -199,7 +198,7 @@ Partial Class EMR_PrintPreview
 
                                 For i As Integer = 0 To tempdoc.Count - 1
 
-                                    sb.AppendLine(tempdoc(i).ToString())
+                                    sb.AppendLine(tempdoc(i))
                                     sb.AppendLine("<br />")
                                 Next
 
@@ -239,7 +238,7 @@ Partial Class EMR_PrintPreview
             If Request("SessionDesc") <> Nothing Then
                 strDetails.AppendLine("Session :")
                 html = html.Replace("[CapSession]", strDetails.ToString())
-                html = html.Replace("[Session]", HttpUtility.HtmlEncode(Request("SessionDesc").ToString()))
+                html = html.Replace("[Session]", HttpUtility.HtmlEncode(Request("SessionDesc")))
             Else
                 html = html.Replace("[CapSession]", String.Empty)
                 html = html.Replace("[Session]", String.Empty)
@@ -347,7 +346,6 @@ Partial Class EMR_PrintPreview
         Dim strRefDoctor As String = ""
         Dim tmp As String = ""
         Dim strDetails As New StringBuilder
-        strDetails.Append("")
         sno = 1
         Dim dtConsult, dtdocname As DataTable
         Dim physioFromdate As Date
@@ -510,7 +508,7 @@ Partial Class EMR_PrintPreview
 
                                             For i As Integer = 0 To tempMachine.Count - 1
 
-                                                sb.AppendLine(tempMachine(i).ToString())
+                                                sb.AppendLine(tempMachine(i))
                                                 sb.AppendLine("<br />")
                                             Next
 
@@ -547,7 +545,7 @@ Partial Class EMR_PrintPreview
 
                                             For i As Integer = 0 To tempdoc.Count - 1
 
-                                                sb.AppendLine(tempdoc(i).ToString())
+                                                sb.AppendLine(tempdoc(i))
                                                 sb.AppendLine("<br />")
                                             Next
 
