@@ -43,7 +43,6 @@ Partial Class EMR_PrintPreview
 
         g = New GenFunction
 
-        sb.Append("")
         cnt = 0
         sPDFFORMAT = "N"
         dtInvestValue = New DataTable

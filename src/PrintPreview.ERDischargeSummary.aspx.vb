@@ -50,7 +50,6 @@ Partial Class EMR_PrintPreview
         objDrId = New Datatable
         objDocBll = New DoctorBLL
         objcaredk1 = New CareDeskBLL
-        sbName.Append("")
         Try
             strFileName = Server.MapPath("~") + "\html\"
             Dim file As FileInfo = New FileInfo(strFileName + "ERDischargeSummary.html")
