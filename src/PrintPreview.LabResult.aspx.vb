@@ -32,9 +32,9 @@ Partial Class EMR_PrintPreview
         Dim dtformatedResult As New DataTable
         Dim TestGroup As String = ""
         Dim ProcedureCode As String = ""
-        Dim anti As String = ""
-        Dim lngchecked As String = ""
-        Dim lngspecialchar As Boolean = False
+        Dim strRowAttr As String = ""
+        Dim strProvisional As String = ""
+        Dim blnProvisional As Boolean = False
         Dim RowFiltered As DataRow()
         Dim ctrcnt As Integer
         Dim strCollDate As String
@@ -50,7 +50,7 @@ Partial Class EMR_PrintPreview
         Dim FmFormated As String
 
 
-        Dim STRTPFORMAT As String
+        Dim strResultFile As String
 
 
         If Request("Fdate") <> "" And Request("Tdate") <> "" Then
@@ -66,21 +66,17 @@ Partial Class EMR_PrintPreview
                 dTable = New DataView(dTable, "pd_code in ('" & cpcode & "') and bmc_slno in ('" & bbmcSlno & "')", "", DataViewRowState.CurrentRows).ToTable()
             End If
             If Request("ViewType") = "G" Then
-                Dim DatRowGroup As DataRow() = dTable.Select("", "PGN_ORDER, PGC_DESC, TGN_NO, PDN_ORDER", DataViewRowState.CurrentRows)
-                RowFiltered = DatRowGroup
+                RowFiltered = dTable.Select("", "PGN_ORDER, PGC_DESC, TGN_NO, PDN_ORDER", DataViewRowState.CurrentRows)
             ElseIf Request("ViewType") = "P" Then
-                Dim DatRowProcedSub As DataRow() = dTable.Select("", "PGN_ORDER, PGC_DESC,TGN_NO,PDN_ORDER,PD_CODE", DataViewRowState.CurrentRows)
-                RowFiltered = DatRowProcedSub
+                RowFiltered = dTable.Select("", "PGN_ORDER, PGC_DESC,TGN_NO,PDN_ORDER,PD_CODE", DataViewRowState.CurrentRows)
             ElseIf Request("ViewType") = "D" Then
 
 
                 If Request("Order") = "1" Then
-                    Dim DatRowProcedSub As DataRow() = dTable.Select("", "PGN_ORDER ASC,PGC_DESC ASC,PDN_ORDER ASC,PD_CODE ASC, TGN_NO ASC ", DataViewRowState.CurrentRows)
-                    RowFiltered = DatRowProcedSub
+                    RowFiltered = dTable.Select("", "PGN_ORDER ASC,PGC_DESC ASC,PDN_ORDER ASC,PD_CODE ASC, TGN_NO ASC ", DataViewRowState.CurrentRows)
 
                 Else
-                    Dim DatCollec As DataRow() = dTable.Select("", "BMD_COLL Desc,PGN_ORDER,TGN_NO,PDN_ORDER ", DataViewRowState.CurrentRows)
-                    RowFiltered = DatCollec
+                    RowFiltered = dTable.Select("", "BMD_COLL Desc,PGN_ORDER,TGN_NO,PDN_ORDER ", DataViewRowState.CurrentRows)
                 End If
             End If
         End If
@@ -88,13 +84,13 @@ Partial Class EMR_PrintPreview
         If dTable.Rows.Count > 0 AndAlso Not RowFiltered Is Nothing Then
             For ctrcnt = 0 To RowFiltered.Length - 1
                 If RowFiltered(ctrcnt)("TSC_CHECKED") = "P" Then
-                    lngchecked = "<span class='Provisional' title='Provisional Result'>P</span>"
-                    anti = "class='ProvisionalColor' title='Provisional Result' "
+                    strProvisional = "<span class='Provisional' title='Provisional Result'>P</span>"
+                    strRowAttr = "class='ProvisionalColor' title='Provisional Result' "
 
-                    lngspecialchar = True
+                    blnProvisional = True
                 Else
-                    lngchecked = ""
-                    anti = ""
+                    strProvisional = ""
+                    strRowAttr = ""
                 End If
                 ProcedureCode = RowFiltered(ctrcnt)("PG_CODE")
 
@@ -119,31 +115,31 @@ Partial Class EMR_PrintPreview
                                 End If
                                 dtResult = CDate(RowFiltered(ctrcnt)("BMD_DATE"))
                                 strCollDate = dtResult.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
-                                SerResult = SerResult & "<tr " & anti & "><td class='TableData' nowrap=''>" & strCollDate & "</td>"
+                                SerResult = SerResult & "<tr " & strRowAttr & "><td class='TableData' nowrap=''>" & strCollDate & "</td>"
 
                                 SerResult = SerResult & "<td class='TableData'>" & RowFiltered(ctrcnt)("PDC_PRINT") & "</td>"
                                 If Not IsDBNull(RowFiltered(ctrcnt)("TSC_RESULT")) And Not RowFiltered(ctrcnt)("TSC_RESULT").ToString.Trim = "" Then
-                                    SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "" & RowFiltered(ctrcnt)("TSC_RESULT") & "</td>"
+                                    SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "" & RowFiltered(ctrcnt)("TSC_RESULT") & "</td>"
                                 Else
                                     If Not IsDBNull(RowFiltered(ctrcnt)("TSN_RESULT")) And Not RowFiltered(ctrcnt)("TSN_RESULT").ToString.Trim = "" Then
                                         If (RowFiltered(ctrcnt)("TSN_RESULT") < RowFiltered(ctrcnt)("panic_from") Or RowFiltered(ctrcnt)("TSN_RESULT") > RowFiltered(ctrcnt)("panic_to")) And (RowFiltered(ctrcnt)("panic_from") <> 0 And RowFiltered(ctrcnt)("panic_to") <> 0) Then
                                             If RowFiltered(ctrcnt)("panic_from") <> 0 And RowFiltered(ctrcnt)("panic_to") <> 0 Then
                                                 If (RowFiltered(ctrcnt)("TSN_RESULT") < RowFiltered(ctrcnt)("panic_from") Or RowFiltered(ctrcnt)("TSN_RESULT") > RowFiltered(ctrcnt)("panic_to")) Then
-                                                    SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: red;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/Panic.png' style='vertical-align:sub;height:20px;' title='Panic'></span></td>"
+                                                    SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: red;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/Panic.png' style='vertical-align:sub;height:20px;' title='Panic'></span></td>"
                                                 Else
-                                                    SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                                    SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                                 End If
                                             Else
-                                                SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                                SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                             End If
                                         ElseIf RowFiltered(ctrcnt)("TSN_FROM_NORM") <> 0 And RowFiltered(ctrcnt)("TSN_TO_NORM") <> 0 Then
                                             If RowFiltered(ctrcnt)("TSN_RESULT") < RowFiltered(ctrcnt)("TSN_FROM_NORM") Or RowFiltered(ctrcnt)("TSN_RESULT") > RowFiltered(ctrcnt)("TSN_TO_NORM") Then
-                                                SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: orange;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/pending.png' style='vertical-align:sub;height:20px;' title='Abnormal'></span></td>"
+                                                SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: orange;font-weight:bold;font-size:14px;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "<img src='../Img/pending.png' style='vertical-align:sub;height:20px;' title='Abnormal'></span></td>"
                                             Else
-                                                SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                                SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                             End If
                                         Else
-                                            SerResult = SerResult & "<td  class='TableData FB'>" & lngchecked & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
+                                            SerResult = SerResult & "<td  class='TableData FB'>" & strProvisional & "<span  style='color: black;'>" & Val(RowFiltered(ctrcnt)("TSN_RESULT")) & "  " & IIf(IsDBNull(RowFiltered(ctrcnt)("tsc_resultsymbol")), "", RowFiltered(ctrcnt)("tsc_resultsymbol")) & "</span></td>"
                                         End If
                                     Else
                                         SerResult = SerResult & "<td  class='TableData FB'></td>"
@@ -424,9 +420,9 @@ Partial Class EMR_PrintPreview
                                     For i = 0 To dtformatedResult.Rows.Count - 1
                                         If dtformatedResult.Rows(i)("tsc_resultinfile") = "Y" Then
                                             If Not IsDBNull(dtformatedResult.Rows(i)("tsc_resultfilename")) Then
-                                                STRTPFORMAT = dtformatedResult.Rows(i)("tsc_resultfilePATH") & "\" & dtformatedResult.Rows(i)("tsc_resultfilename")
-                                                If File.Exists(STRTPFORMAT) Then
-                                                    FmFormated = System.IO.File.ReadAllText(STRTPFORMAT)
+                                                strResultFile = dtformatedResult.Rows(i)("tsc_resultfilePATH") & "\" & dtformatedResult.Rows(i)("tsc_resultfilename")
+                                                If File.Exists(strResultFile) Then
+                                                    FmFormated = System.IO.File.ReadAllText(strResultFile)
                                                 Else
                                                     FmFormated = ""
                                                 End If
@@ -514,7 +510,6 @@ Partial Class EMR_PrintPreview
                                     strSemen += "   <td width='25%' class='TableHead' align='right'>First Hr.</td>"
                                     strSemen += "   <td width='25%' class='TableHead'align='right'>Secon Hr.</td>"
                                     strSemen += "   </tr>"
-                                    strSemen = strSemen
                                     strSemen += "   <tr>"
                                     strSemen += "   <td width='20%' class='TableData'  >Actively Motile</td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' >" & dtformatedResult.Rows(0)("ACT_MOTLE_FIRST") & "</td>"
@@ -537,7 +532,6 @@ Partial Class EMR_PrintPreview
                                     strSemen += "   <td width='20%' class='TableHead' >Sperm Morphology</td>"
                                     strSemen += "   <td width='50%' class='TableHead' colspan='2' align='right'>Referencial Range</td>"
                                     strSemen += "   </tr>"
-                                    strSemen = strSemen
                                     strSemen += "   <tr><td width='20%' class='TableData'  >Normal Forms</td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' ></td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' >" & dtformatedResult.Rows(0)("NORMAL_FORMS") & "</td></tr>"
@@ -580,7 +574,6 @@ Partial Class EMR_PrintPreview
                                     strHisto.Append("<h4 class='TableHead' style='text-align:center;padding-top:5px;padding-bottom:5px;' ><b>General Microscopic Examination</b></h4>")
                                     strSemen = ""
                                     strSemen += " <table class='TableData  TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
-                                    strSemen = strSemen
                                     strSemen += "   <tr>"
                                     strSemen += "   <td width='20%' class='TableData'  >Pus Cells</td>"
                                     strSemen += "   <td width='25%' class='TableData' align='right' >" & dtformatedResult.Rows(0)("PUS_CELLS") & "</td>"

@@ -34,10 +34,9 @@ Partial Class EMR_PrintPreview
         Dim tmpDataDetails As String
         Dim tmpSession As String = ""
         Dim tmpCapDate As String = ""
-        Dim tmpData As String = ""
+        Dim strRefDoctor As String = ""
         Dim tmp As String = ""
         Dim strDetails As New StringBuilder
-        strDetails.Append("")
         sno = 1
 
         Dim dtConsult, dtdocname As DataTable
@@ -74,13 +73,13 @@ Partial Class EMR_PrintPreview
                     If Not IsDBNull(dtdocname.Rows(0)("doc_name")) Then
 
                         html = html.Replace("[CAPREFDOCTOR]", "Reference Doctor")
-                        tmpData = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
+                        strRefDoctor = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
                         ' The qualification is added only when present, after a comma. For
                         ' doc_name "A" and DOC_QUAL "B" the value is ": Dr.A,B".
                         If Not IsDBNull(dtdocname.Rows(0)("DOC_QUAL")) Then
-                            tmpData = tmpData & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
+                            strRefDoctor = strRefDoctor & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
                         End If
-                        html = html.Replace("[REFDOCTOR]", tmpData)
+                        html = html.Replace("[REFDOCTOR]", strRefDoctor)
 
                     Else
                         html = html.Replace("[CAPREFDOCTOR]", String.Empty)
@@ -161,7 +160,7 @@ Partial Class EMR_PrintPreview
 
                                 For i As Integer = 0 To tempMachine.Count - 1
 
-                                    sb.AppendLine(tempMachine(i).ToString())
+                                    sb.AppendLine(tempMachine(i))
                                     sb.AppendLine("<br />")
                                 Next
 
@@ -199,7 +198,7 @@ Partial Class EMR_PrintPreview
 
                                 For i As Integer = 0 To tempdoc.Count - 1
 
-                                    sb.AppendLine(tempdoc(i).ToString())
+                                    sb.AppendLine(tempdoc(i))
                                     sb.AppendLine("<br />")
                                 Next
 
@@ -239,7 +238,7 @@ Partial Class EMR_PrintPreview
             If Request("SessionDesc") <> Nothing Then
                 strDetails.AppendLine("Session :")
                 html = html.Replace("[CapSession]", strDetails.ToString())
-                html = html.Replace("[Session]", HttpUtility.HtmlEncode(Request("SessionDesc").ToString()))
+                html = html.Replace("[Session]", HttpUtility.HtmlEncode(Request("SessionDesc")))
             Else
                 html = html.Replace("[CapSession]", String.Empty)
                 html = html.Replace("[Session]", String.Empty)
@@ -344,15 +343,14 @@ Partial Class EMR_PrintPreview
         Dim tmpDataDetails As String
         Dim tmpSession As String = ""
         Dim tmpCapDate As String = ""
-        Dim tmpData As String = ""
+        Dim strRefDoctor As String = ""
         Dim tmp As String = ""
         Dim strDetails As New StringBuilder
-        strDetails.Append("")
         sno = 1
         Dim dtConsult, dtdocname As DataTable
         Dim physioFromdate As Date
         Dim physioTodate As Date
-        Dim phyresultdate As Date
+        Dim physioReqdate As Date
         Dim physioStartdate As Date
         Dim noteDate As Date
         Dim loadResultdate As Date
@@ -385,11 +383,11 @@ Partial Class EMR_PrintPreview
                     If Not IsDBNull(dtdocname.Rows(0)("doc_name")) Then
 
                         html = html.Replace("[CAPREFDOCTOR]", "Reference Doctor")
-                        tmpData = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
+                        strRefDoctor = ": Dr." & HttpUtility.HtmlEncode(dtdocname.Rows(0)("doc_name").ToString())
                         If Not IsDBNull(dtdocname.Rows(0)("DOC_QUAL")) Then
-                            tmpData = tmpData & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
+                            strRefDoctor = strRefDoctor & "," & HttpUtility.HtmlEncode(dtdocname.Rows(0)("DOC_QUAL").ToString())
                         End If
-                        html = html.Replace("[REFDOCTOR]", tmpData)
+                        html = html.Replace("[REFDOCTOR]", strRefDoctor)
 
                     Else
                         html = html.Replace("[CAPREFDOCTOR]", String.Empty)
@@ -425,7 +423,7 @@ Partial Class EMR_PrintPreview
                     ' the stored value is not carried into the date parsed back.
                     objGen.ConvertToDate(PhysictherapySdate, physioStartdate, "dd/MM/yyyy")
                     strnoteDate = CDate(dtPresults.Rows(0)("reqdate")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
-                    objGen.ConvertToDate(strnoteDate, phyresultdate, "dd/MM/yyyy")
+                    objGen.ConvertToDate(strnoteDate, physioReqdate, "dd/MM/yyyy")
 
                     html = html.Replace("[capStartDate]", "Start Date")
                     html = html.Replace("[StartDate]", ":  " & objGen.GetDateString(physioStartdate, "dd/MM/yyyy"))
@@ -442,7 +440,7 @@ Partial Class EMR_PrintPreview
                     End If
 
                     html = html.Replace("[CAPREQDATE]", "Requested Date:")
-                    html = html.Replace("[REQDATE]", " : " & objGen.GetDateString(phyresultdate, "dd/MM/yyyy"))
+                    html = html.Replace("[REQDATE]", " : " & objGen.GetDateString(physioReqdate, "dd/MM/yyyy"))
 
                     html = html.Replace("[CAPREQDOCTOR]", "Requested Doctor:")
                     refDoc = dtPresults.Rows(0)("DOC_NAME") & IIf(IsDBNull(dtPresults.Rows(0)("DOC_QUAL")), "", dtPresults.Rows(0)("DOC_QUAL"))
@@ -510,7 +508,7 @@ Partial Class EMR_PrintPreview
 
                                             For i As Integer = 0 To tempMachine.Count - 1
 
-                                                sb.AppendLine(tempMachine(i).ToString())
+                                                sb.AppendLine(tempMachine(i))
                                                 sb.AppendLine("<br />")
                                             Next
 
@@ -547,7 +545,7 @@ Partial Class EMR_PrintPreview
 
                                             For i As Integer = 0 To tempdoc.Count - 1
 
-                                                sb.AppendLine(tempdoc(i).ToString())
+                                                sb.AppendLine(tempdoc(i))
                                                 sb.AppendLine("<br />")
                                             Next
 
