@@ -33,7 +33,7 @@ Partial Public Class EMR_PrintPreview
         Dim sb As New StringBuilder
         Dim DtPtadmn As New DataTable
         Dim strString As String = ""
-        Dim sw As System.IO.StreamReader
+        Dim sr As System.IO.StreamReader
         Dim HTMl As String = ""
         Dim Drnotes As String = ""
         Dim clsDoctor As New DoctorBLL
@@ -48,12 +48,12 @@ Partial Public Class EMR_PrintPreview
             ' If it is missing, OpenText throws and the Catch logs it.
             Dim RootDirectory As String = Server.MapPath("~") & "\" & "html\"
             Dim fi As New System.IO.FileInfo(RootDirectory & "LaserHairRemoval.html")
-            sw = fi.OpenText
+            sr = fi.OpenText
             ' Entities in the template are decoded once, before any values are inserted. Record
             ' values are encoded separately as they are added, so they are not decoded by this
             ' call.
-            strString = Server.HtmlDecode(sw.ReadToEnd)
-            sw.Close()
+            strString = Server.HtmlDecode(sr.ReadToEnd)
+            sr.Close()
 
             genf.HospitalInformation(strString, "")
             PatientDetails(strString)
@@ -174,11 +174,11 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 Dim lab As String = String.Empty
-                Dim dtTempCprBinSAGD As DataTable
+                Dim dtMedicines As DataTable
                 ' Uses the same key values as the laser details query, so the medication list
                 ' belongs to the same visit.
-                dtTempCprBinSAGD = clsDoctor.GetMedicineTaken(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), "")
-                If dtTempCprBinSAGD.Rows.Count > 0 Then
+                dtMedicines = clsDoctor.GetMedicineTaken(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), "")
+                If dtMedicines.Rows.Count > 0 Then
                     ' The header row is added as soon as any row comes back. So lab is non-empty,
                     ' and the Medication heading prints even when OPN_KEY is null or no row has
                     ' MED_TAKEN='Y'.
@@ -187,17 +187,17 @@ Partial Public Class EMR_PrintPreview
 
                     ' Only the first row's OPN_KEY is checked. If that one is null, every row is
                     ' skipped, including rows that have a key.
-                    If (dtTempCprBinSAGD.Columns.Contains("OPN_KEY") AndAlso dtTempCprBinSAGD.Rows(0)("OPN_KEY") Is DBNull.Value) Then
+                    If (dtMedicines.Columns.Contains("OPN_KEY") AndAlso dtMedicines.Rows(0)("OPN_KEY") Is DBNull.Value) Then
                     Else
                         ' CopyToDataTable throws InvalidOperationException on an empty row array,
                         ' so the Count guard must stay in front of it.
-                        If dtTempCprBinSAGD.Select("MED_TAKEN='Y'").Count > 0 Then
-                            dtTempCprBinSAGD = dtTempCprBinSAGD.Select("MED_TAKEN='Y'").CopyToDataTable
-                            For i As Integer = 0 To dtTempCprBinSAGD.Rows.Count - 1
+                        If dtMedicines.Select("MED_TAKEN='Y'").Count > 0 Then
+                            dtMedicines = dtMedicines.Select("MED_TAKEN='Y'").CopyToDataTable
+                            For i As Integer = 0 To dtMedicines.Rows.Count - 1
                                 ' Numbering restarts at 1 over the filtered rows, not the stored
                                 ' order. For example, rows flagged Y, N, Y print as 1 and 2.
                                 lab += "<tr><td>" + CType(i + 1, String) + "</td>"
-                                lab += "<td>" + Server.HtmlEncode(dtTempCprBinSAGD.Rows(i)("MED_DESC").ToString) + "</td></tr>"
+                                lab += "<td>" + Server.HtmlEncode(dtMedicines.Rows(i)("MED_DESC").ToString) + "</td></tr>"
                             Next
                         End If
                     End If
@@ -221,14 +221,14 @@ Partial Public Class EMR_PrintPreview
                 sb1.AppendLine("</table>")
                 sb1.AppendLine("</div>")
 
-                Dim dtTempCpr As DataTable
+                Dim dtTreatment As DataTable
                 ' Treatment sessions for the same visit. The table is rendered after the General
                 ' Information block.
-                dtTempCpr = clsDoctor.GetTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), "")
-                If dtTempCpr.Rows.Count > 0 Then
+                dtTreatment = clsDoctor.GetTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), "")
+                If dtTreatment.Rows.Count > 0 Then
                     ' As with the medication list, only the first row's OPN_KEY decides whether
                     ' the whole Treatment table is shown.
-                    If ((dtTempCpr.Columns.Contains("OPN_KEY") AndAlso dtTempCpr.Rows(0)("OPN_KEY") Is DBNull.Value)) Then
+                    If ((dtTreatment.Columns.Contains("OPN_KEY") AndAlso dtTreatment.Rows(0)("OPN_KEY") Is DBNull.Value)) Then
                     Else
 
                         lab = String.Empty
@@ -239,18 +239,18 @@ Partial Public Class EMR_PrintPreview
                         lab += "<td class='TableHead' style='width:20%;'>Treatment Area</td>"
                         lab += "<td class='TableHead' style='width:20%;'>Side Effects</td>"
                         lab += "<td class='TableHead' style='width:30%;'>Remarks</td></tr>"
-                        For i As Integer = 0 To dtTempCpr.Rows.Count - 1
+                        For i As Integer = 0 To dtTreatment.Rows.Count - 1
                             ' Here Slno is printed from the data as stored, unlike the medication
                             ' list, which numbers rows itself.
-                            lab += "<tr><td style='width:3%;    vertical-align: top;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Slno").ToString) + "</td>"
+                            lab += "<tr><td style='width:3%;    vertical-align: top;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Slno").ToString) + "</td>"
                             ' No date format is applied here; TrDate prints in whatever string
                             ' form the default conversion gives.
-                            lab = lab + "<td style='width:7%;    vertical-align: top;'>" & Server.HtmlEncode("" & dtTempCpr.Rows(i)("TrDate")) & "</td>"
-                            lab += "<td style='width:10%;    vertical-align: top;    vertical-align: top;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Fluence").ToString) + "</td>"
-                            lab += "<td style='width:10%;    vertical-align: top;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("PulseWidth").ToString) + "</td>"
-                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Treatmentarea").ToString) + "</td>"
-                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("SideEffect").ToString) + "</td>"
-                            lab += "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis !important;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Remark").ToString) + "<div/></td></tr>"
+                            lab = lab + "<td style='width:7%;    vertical-align: top;'>" & Server.HtmlEncode("" & dtTreatment.Rows(i)("TrDate")) & "</td>"
+                            lab += "<td style='width:10%;    vertical-align: top;    vertical-align: top;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Fluence").ToString) + "</td>"
+                            lab += "<td style='width:10%;    vertical-align: top;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("PulseWidth").ToString) + "</td>"
+                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Treatmentarea").ToString) + "</td>"
+                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("SideEffect").ToString) + "</td>"
+                            lab += "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis !important;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Remark").ToString) + "<div/></td></tr>"
                         Next
 
                         sb1.AppendLine("<div class='FLM10 TSDashBoard LGBorder ' style='width: 100%;padding:6px;box-sizing:border-box;'>")
@@ -365,19 +365,19 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 Dim lab As String = String.Empty
-                Dim dtTempCprBinSAGD As DataTable
-                dtTempCprBinSAGD = clsDoctor.GetMedicineTaken(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), Request("opnkey"))
-                If dtTempCprBinSAGD.Rows.Count > 0 Then
+                Dim dtMedicines As DataTable
+                dtMedicines = clsDoctor.GetMedicineTaken(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), Request("opnkey"))
+                If dtMedicines.Rows.Count > 0 Then
                     lab += "<tr><td class='TableHead' style='width:10%;'  >Slno</td>"
                     lab += "<td class='TableHead' style='width:90%;'>Medicine</td></tr>"
 
-                    If (dtTempCprBinSAGD.Columns.Contains("OPN_KEY") AndAlso dtTempCprBinSAGD.Rows(0)("OPN_KEY") Is DBNull.Value) Then
+                    If (dtMedicines.Columns.Contains("OPN_KEY") AndAlso dtMedicines.Rows(0)("OPN_KEY") Is DBNull.Value) Then
                     Else
-                        If dtTempCprBinSAGD.Select("MED_TAKEN='Y'").Count > 0 Then
-                            dtTempCprBinSAGD = dtTempCprBinSAGD.Select("MED_TAKEN='Y'").CopyToDataTable
-                            For i As Integer = 0 To dtTempCprBinSAGD.Rows.Count - 1
+                        If dtMedicines.Select("MED_TAKEN='Y'").Count > 0 Then
+                            dtMedicines = dtMedicines.Select("MED_TAKEN='Y'").CopyToDataTable
+                            For i As Integer = 0 To dtMedicines.Rows.Count - 1
                                 lab += "<tr><td>" + CType(i + 1, String) + "</td>"
-                                lab += "<td>" + Server.HtmlEncode(dtTempCprBinSAGD.Rows(i)("MED_DESC").ToString) + "</td></tr>"
+                                lab += "<td>" + Server.HtmlEncode(dtMedicines.Rows(i)("MED_DESC").ToString) + "</td></tr>"
                             Next
                         End If
                     End If
@@ -397,10 +397,10 @@ Partial Public Class EMR_PrintPreview
                 sb1.AppendLine("</table>")
                 sb1.AppendLine("</div>")
 
-                Dim dtTempCpr As DataTable
-                dtTempCpr = clsDoctor.GetTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), Request("opnkey"))
-                If dtTempCpr.Rows.Count > 0 Then
-                    If ((dtTempCpr.Columns.Contains("OPN_KEY") AndAlso dtTempCpr.Rows(0)("OPN_KEY") Is DBNull.Value)) Then
+                Dim dtTreatment As DataTable
+                dtTreatment = clsDoctor.GetTreatmentDetails(Request("DoCode"), Request("PT_NO"), Request("visitno"), Session("HoCode"), Request("opnkey"))
+                If dtTreatment.Rows.Count > 0 Then
+                    If ((dtTreatment.Columns.Contains("OPN_KEY") AndAlso dtTreatment.Rows(0)("OPN_KEY") Is DBNull.Value)) Then
                     Else
 
                         lab = String.Empty
@@ -411,14 +411,14 @@ Partial Public Class EMR_PrintPreview
                         lab += "<td class='TableHead' style='width:20%;'>Treatment Area</td>"
                         lab += "<td class='TableHead' style='width:20%;'>Side Effects</td>"
                         lab += "<td class='TableHead' style='width:30%;'>Remarks</td></tr>"
-                        For i As Integer = 0 To dtTempCpr.Rows.Count - 1
-                            lab += "<tr><td style='width:3%;    vertical-align: top;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Slno").ToString) + "</td>"
-                            lab = lab + "<td style='width:7%;    vertical-align: top;'>" & Server.HtmlEncode("" & dtTempCpr.Rows(i)("TrDate")) & "</td>"
-                            lab += "<td style='width:10%;    vertical-align: top;    vertical-align: top;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Fluence").ToString) + "</td>"
-                            lab += "<td style='width:10%;    vertical-align: top;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("PulseWidth").ToString) + "</td>"
-                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Treatmentarea").ToString) + "</td>"
-                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("SideEffect").ToString) + "</td>"
-                            lab += "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis !important;'>" + Server.HtmlEncode(dtTempCpr.Rows(i)("Remark").ToString) + "<div/></td></tr>"
+                        For i As Integer = 0 To dtTreatment.Rows.Count - 1
+                            lab += "<tr><td style='width:3%;    vertical-align: top;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Slno").ToString) + "</td>"
+                            lab = lab + "<td style='width:7%;    vertical-align: top;'>" & Server.HtmlEncode("" & dtTreatment.Rows(i)("TrDate")) & "</td>"
+                            lab += "<td style='width:10%;    vertical-align: top;    vertical-align: top;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Fluence").ToString) + "</td>"
+                            lab += "<td style='width:10%;    vertical-align: top;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("PulseWidth").ToString) + "</td>"
+                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Treatmentarea").ToString) + "</td>"
+                            lab += "<td style='width:20%;    vertical-align: top;white-space: normal;word-break: break-word;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("SideEffect").ToString) + "</td>"
+                            lab += "<td style='width:30%;    vertical-align: top;white-space: normal;word-break: break-word;'><div style=' width: 90%;max-width: 90%;overflow: hidden;text-overflow: ellipsis !important;'>" + Server.HtmlEncode(dtTreatment.Rows(i)("Remark").ToString) + "<div/></td></tr>"
                         Next
 
                         sb1.AppendLine("<div class='FLM10 TSDashBoard LGBorder ' style='width: 100%;padding:6px;box-sizing:border-box;'>")
