@@ -66,7 +66,7 @@ Partial Class EMR_PrintPreview
             Dim ipConsbll As New IPConsultBLL
             Dim dtAdmis As DataTable
 
-            Dim dtDoc As New DoctorDto()
+            Dim objDoc As New DoctorDto()
             Dim docbll As New DoctorBLL
             Dim criteria As New Criteria
 
@@ -82,14 +82,14 @@ Partial Class EMR_PrintPreview
             Else
                 opCons = OpBll.GetOpConsultation(Request("OpnKey"))
                 criteria.Add("DoCode", "=", opCons.DoctorCode, "")
-                dtDoc = docbll.Retrieve(criteria)(0)
+                objDoc = docbll.Retrieve(criteria)(0)
 
-                htmlcode = htmlcode.Replace("[DoctorName]", Server.HtmlEncode(dtDoc.DocName.ToString()))
-                htmlcode = htmlcode.Replace("[DocQualification]", Server.HtmlEncode(dtDoc.DocQualification.ToString()))
-                htmlcode = htmlcode.Replace("[Speciality]", Server.HtmlEncode(dtDoc.Speciality.ToString()))
+                htmlcode = htmlcode.Replace("[DoctorName]", Server.HtmlEncode(objDoc.DocName))
+                htmlcode = htmlcode.Replace("[DocQualification]", Server.HtmlEncode(objDoc.DocQualification))
+                htmlcode = htmlcode.Replace("[Speciality]", Server.HtmlEncode(objDoc.Speciality))
                 htmlcode = htmlcode.Replace("[capVisitDate]", "Visit Date")
                 htmlcode = htmlcode.Replace("[DoVisit]", opCons.VisitDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture))
-                htmlcode = htmlcode.Replace("[REGISTRATION]", Server.HtmlEncode(dtDoc.DocRegNo.ToString()))
+                htmlcode = htmlcode.Replace("[REGISTRATION]", Server.HtmlEncode(objDoc.DocRegNo))
 
                 'Start for hide hospital head in EMR print
                 Dim objsettingBll As New SettingsBLL
@@ -207,7 +207,7 @@ Partial Class EMR_PrintPreview
             If opCons.OtherInvgst.Trim() <> "" Then
                 fstbDet.AppendLine("<table class='TableData' style='width:100%;'>")
                 fstbDet.AppendLine("<tr>")
-                fstbDet.AppendLine("<td class='TableData' style='white-space: pre-wrap;vertical-align: top;'>" + Server.HtmlEncode(opCons.OtherInvgst.ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + " </td>")
+                fstbDet.AppendLine("<td class='TableData' style='white-space: pre-wrap;vertical-align: top;'>" + Server.HtmlEncode(opCons.OtherInvgst).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + " </td>")
                 fstbDet.AppendLine("</tr>")
                 fstbDet.AppendLine("</table>")
             End If
@@ -219,7 +219,7 @@ Partial Class EMR_PrintPreview
             If Request("IncludeDiag") Then
                 Dim objDiagBll As New DiagnosisBLL
                 Dim isSingleDxHead As Boolean = False
-                Dim isPrincipal As Boolean = False
+                Dim isSecondaryShown As Boolean = False
 
                 If Request("OpnKey") <> 0 Then
                     objResults = objDiagBll.LoadDiagnosis(Request("PT_NO"), Request("OpnKey"), "", "")
@@ -230,8 +230,8 @@ Partial Class EMR_PrintPreview
                     End If
                     For Each drDetail As DataRow In objResults.Select("", "ICD_LEVEL")
                         fstbDet.AppendLine("    <tr>")
-                        If drDetail("ICD_LEVEL") = 2 And isPrincipal = False Then
-                            isPrincipal = True
+                        If drDetail("ICD_LEVEL") = 2 And isSecondaryShown = False Then
+                            isSecondaryShown = True
                             fstbDet.AppendLine("   <td style='width:130px;' >Secondary Diagnosis </td>")
                         ElseIf drDetail("ICD_LEVEL") = 1 Then
                             fstbDet.AppendLine("   <td style='width:130px;'>Principal Diagnosis </td>")
@@ -252,7 +252,7 @@ Partial Class EMR_PrintPreview
                         End If
                         fstbDet.AppendLine("<tr>")
                         fstbDet.AppendLine("   <td style='width:130px;' >Other Diagnosis </td>")
-                        fstbDet.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;line-height:17px;'>" + Server.HtmlEncode(opCons.OtherDiagnosis.ToString()).Replace(vbLf, "<br/>") + "</td>")
+                        fstbDet.AppendLine("<td style='white-space: pre-wrap;word-break: break-word;line-height:17px;'>" + Server.HtmlEncode(opCons.OtherDiagnosis).Replace(vbLf, "<br/>") + "</td>")
                         fstbDet.AppendLine("</tr>")
                     End If
                     If objResults.Rows.Count > 0 Or opCons.OtherDiagnosis <> Nothing Then
@@ -273,7 +273,7 @@ Partial Class EMR_PrintPreview
             'OP Presciption
             If Request("IncludePresc") Then
                 Dim totQty As String = ""
-                Dim strFromDate As String = ""
+                Dim strPeriod As String = ""
                 Dim strField As String = "N"
                 Dim strDiscMedicine As String = ""
                 Dim objPresBll As New PrescriptionBLL
@@ -454,14 +454,14 @@ Partial Class EMR_PrintPreview
 
                         If Not IsDBNull(dr("Period")) Then
                             If Val(dr("Period")) > 0 Then
-                                strfromDate = dr("Period")
+                                strPeriod = dr("Period")
                             Else
-                                strfromDate = ""
+                                strPeriod = ""
                             End If
                         Else
-                            strfromDate = ""
+                            strPeriod = ""
                         End If
-                        fstbDet.AppendLine("<td class='TableData EMRPrescPeriod'" + ">" + Server.HtmlEncode(strfromDate) + " " & Server.HtmlEncode(IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc")).ToString()) & "</td>")
+                        fstbDet.AppendLine("<td class='TableData EMRPrescPeriod'" + ">" + Server.HtmlEncode(strPeriod) + " " & Server.HtmlEncode(IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc")).ToString()) & "</td>")
 
                         If Not IsDBNull(dr("Remarks")) Then
                             fstbDet.AppendLine("<td class='TableData EMRPrescRemarks' style='white-space:normal;word-break: break-word;'>" + Server.HtmlEncode(StrConv(dr("Remarks"), VbStrConv.ProperCase)) + "</td>")
@@ -498,7 +498,7 @@ Partial Class EMR_PrintPreview
                     fstbDet.AppendLine(" </table>")
                     fstbDet.AppendLine(" <table class='TableData' style='width:100%;'>")
                     fstbDet.AppendLine("    <tr>")
-                    fstbDet.AppendLine("   <td style='text-align:justify; white-space:normal;'>" + Server.HtmlEncode(opCons.OtherPrescriptionAdvices.ToString()).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + "</td>")
+                    fstbDet.AppendLine("   <td style='text-align:justify; white-space:normal;'>" + Server.HtmlEncode(opCons.OtherPrescriptionAdvices).Replace(vbCrLf, "<br />").Replace(vbCr, "<br />").Replace(vbLf, "<br />") + "</td>")
                     fstbDet.AppendLine("   </tr>")
                     fstbDet.AppendLine("</table>")
 
@@ -545,26 +545,26 @@ Partial Class EMR_PrintPreview
                 Dim pdfGen As New PDFGenerator
                 pdfGen.SourceHtmlString = htmlcode
                 Dim pdfname = "Investigation_" & Request("pt_no") & ".pdf"
-                Dim ReportBytes11 As Byte() = pdfGen.GeneratePdfDocumentAsByte(False)
+                Dim pdfBytes As Byte() = pdfGen.GeneratePdfDocumentAsByte(False)
                 Dim strERROR = pdfGen.ErrorString
                 If Trim(strERROR).Length > 0 Then
                     objGenFun.AddToLogFile("Investigation PDF : " + strERROR, Nothing, "", "")
                 End If
 
-                Dim FileInfo = New MemoryStream(ReportBytes11)
+                Dim pdfStream = New MemoryStream(pdfBytes)
 
                 strMailReturn = ""
                 If Request("PatMailID") <> "" Then
-                    If objGenFun.SendAttachedMail(Request("PatMailID"), "Investigation_Patient ID  : " + Request("pt_no") + "_" + strDoVisit, htmlcode.ToString(), "", "", True, FileInfo, pdfname) Then
+                    If objGenFun.SendAttachedMail(Request("PatMailID"), "Investigation_Patient ID  : " + Request("pt_no") + "_" + strDoVisit, htmlcode, "", "", True, pdfStream, pdfname) Then
                         strMailReturn = "INVGSTEMAILSENT"
                     Else
                         strMailReturn = "INVGSTEMAILERROR"
                     End If
                 End If
                 If Request("LabMailID") <> "" Then
-                    Dim FileInfo1 = New MemoryStream(ReportBytes11)
+                    Dim labPdfStream = New MemoryStream(pdfBytes)
 
-                    If objGenFun.SendAttachedMail(Request("LabMailID"), "Investigation_Patient ID  : " + Request("pt_no") + "_" + strDoVisit, htmlcode.ToString(), "", "", True, FileInfo1, pdfname) AndAlso strMailReturn <> "INVGSTEMAILERROR" Then
+                    If objGenFun.SendAttachedMail(Request("LabMailID"), "Investigation_Patient ID  : " + Request("pt_no") + "_" + strDoVisit, htmlcode, "", "", True, labPdfStream, pdfname) AndAlso strMailReturn <> "INVGSTEMAILERROR" Then
                         strMailReturn = "INVGSTEMAILSENT"
                     Else
                         strMailReturn = "INVGSTEMAILERROR"
