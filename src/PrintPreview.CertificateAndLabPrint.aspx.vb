@@ -14,18 +14,18 @@ Partial Public Class EMR_PrintPreview
 
         Dim dbFunctions As New ClassDbFunctions()
         Dim objEmrItemBLL As New EMRItemBLL()
-        Dim lstOpConsult As New DataTable()
+        Dim dtComplaints As New DataTable()
         Dim sb As New StringBuilder()
         Dim objOpcDto As New OpConsultDto()
         Dim objOpcBLL As New OpConsultBLL()
         objOpcDto = objOpcBLL.GetOpConsultation(Val(sOpnKey))
 
 
-        lstOpConsult = objEmrItemBLL.LoadCompExam(Val(sOpnKey), "1", "", "", "", "", 0)
+        dtComplaints = objEmrItemBLL.LoadCompExam(Val(sOpnKey), "1", "", "", "", "", 0)
 
         sb.AppendLine(" <table class='TableData' style='width:100%;'>")
 
-        If lstOpConsult.Rows.Count > 0 Then
+        If dtComplaints.Rows.Count > 0 Then
             sb.AppendLine("   <tr>")
             sb.AppendLine("   <td colspan='2' class='PrintSubTitle'>Complaints</td>")
             sb.AppendLine("   </tr>")
@@ -37,20 +37,20 @@ Partial Public Class EMR_PrintPreview
 
         End If
 
-        For Each row As DataRow In lstOpConsult.Rows
+        For Each row As DataRow In dtComplaints.Rows
             sb.AppendLine("<tr><td>" & HttpUtility.HtmlEncode(row("DESCRIPTION").ToString()) & " " & IIf(Val(row("Period")) > 0, "(" & row("Period") & " " & GetPeriodType(row("PERIODTYPE")) & ")", "") & "</td>")
             sb.AppendLine("<td>" & HttpUtility.HtmlEncode(row("REMARKS").ToString()) & "</td></tr>")
         Next
 
-        lstOpConsult = objEmrItemBLL.LoadCompExam(Val(sOpnKey), "2", "", "", "", "", 0)
+        dtComplaints = objEmrItemBLL.LoadCompExam(Val(sOpnKey), "2", "", "", "", "", 0)
 
-        If lstOpConsult.Rows.Count > 0 Then
+        If dtComplaints.Rows.Count > 0 Then
             sb.AppendLine("<tr><td  class='PrintSubTitle'>History of Complaints</td><td>&nbsp;</td></tr>")
         End If
 
-        If lstOpConsult.Rows.Count > 0 Then
+        If dtComplaints.Rows.Count > 0 Then
 
-            For Each row As DataRow In lstOpConsult.Rows
+            For Each row As DataRow In dtComplaints.Rows
                 sb.AppendLine("<tr><td  align='left'>" & HttpUtility.HtmlEncode(row("DESCRIPTION").ToString()) & "</td>")
                 sb.AppendLine("<td align='left' >" & HttpUtility.HtmlEncode(row("REMARKS").ToString()) & "</td></tr>")
             Next
@@ -182,8 +182,8 @@ Partial Public Class EMR_PrintPreview
             If dtCert.Rows.Count > 0 Then
                 sHTML = sHTML.Replace("[Details]", dtCert.Rows(0).Item("Certificate").ToString().Trim())
                 sHTML = sHTML.Replace("[CHEAD]", dtCert.Rows(0).Item("TemplateName").ToString().Trim())
-                If oDodto.DocRegNo.ToString() <> "" Then
-                    sHTML = sHTML.Replace("[REGISTRATION]", "Reg No: " & oDodto.DocRegNo.ToString())
+                If oDodto.DocRegNo <> "" Then
+                    sHTML = sHTML.Replace("[REGISTRATION]", "Reg No: " & oDodto.DocRegNo)
                 Else
                     sHTML = sHTML.Replace("[REGISTRATION]", "")
                 End If
@@ -245,7 +245,7 @@ Partial Public Class EMR_PrintPreview
                     Dim ms As New MemoryStream(byteArr)
                     Dim sSendMailMsg As String = ""
                     If Request("PatMailID") <> "" Then
-                        If gen.SendAttachedMail(Request("PatMailID"), "Certificate_Patient ID  : " & Request("pt_no"), sHTML.ToString(), "", "", True, ms, sPdfFileName) Then
+                        If gen.SendAttachedMail(Request("PatMailID"), "Certificate_Patient ID  : " & Request("pt_no"), sHTML, "", "", True, ms, sPdfFileName) Then
                             sSendMailMsg = "CERTEMAILSENT"
                         Else
                             sSendMailMsg = "CERTEMAILERROR"
@@ -256,7 +256,7 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 sHTML = sHTML.Replace("[PoweredBy]", "")
-                PrintAreaDiv.InnerHtml = sHTML.ToString().Trim()
+                PrintAreaDiv.InnerHtml = sHTML.Trim()
 
                 If sPDFFORMAT = "Y" Then
                     ''------ PDF File Generation-------------------
@@ -326,7 +326,7 @@ Partial Public Class EMR_PrintPreview
         Dim sHospitalDetails As String = ""
 
         Dim OpcBll As New OpConsultBLL()
-        Dim opcDatatable As New DataTable
+        Dim dtDoctor As New DataTable
         Dim DoBll As New DoctorBLL
         Dim Email As String = ""
         Dim HomeNo As String = ""
@@ -352,7 +352,7 @@ Partial Public Class EMR_PrintPreview
 
 
             dtblPatient = PatientBLL.GetPatientById(Request("PT_NO"), "", "", "", "")
-            opcDatatable = DoBll.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
+            dtDoctor = DoBll.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
 
             If dtblPatient.Rows.Count > 0 Then
 
@@ -405,13 +405,13 @@ Partial Public Class EMR_PrintPreview
                 StrHtmlString = StrHtmlString.Replace("[Email]", dtblPatient.Rows(0)("PTC_EMAIL").ToString())
                 StrHtmlString = StrHtmlString.Replace("[Mobile]", dtblPatient.Rows(0)("PTC_MOBILE").ToString())
 
-                If Not opcDatatable Is Nothing Then
-                    If opcDatatable.Rows.Count > 0 Then
+                If Not dtDoctor Is Nothing Then
+                    If dtDoctor.Rows.Count > 0 Then
 
-                        StrHtmlString = StrHtmlString.Replace("[DoctorName]", opcDatatable.Rows(0)("DocName").ToString())
-                        StrHtmlString = StrHtmlString.Replace("[DocQualification]", opcDatatable.Rows(0)("DocQualification").ToString())
-                        StrHtmlString = StrHtmlString.Replace("[Speciality]", opcDatatable.Rows(0)("DocSpeciality").ToString())
-                        StrHtmlString = StrHtmlString.Replace("[RegNo]", opcDatatable(0)("DocRegNo").ToString())
+                        StrHtmlString = StrHtmlString.Replace("[DoctorName]", dtDoctor.Rows(0)("DocName").ToString())
+                        StrHtmlString = StrHtmlString.Replace("[DocQualification]", dtDoctor.Rows(0)("DocQualification").ToString())
+                        StrHtmlString = StrHtmlString.Replace("[Speciality]", dtDoctor.Rows(0)("DocSpeciality").ToString())
+                        StrHtmlString = StrHtmlString.Replace("[RegNo]", dtDoctor(0)("DocRegNo").ToString())
                     End If
                 End If
                 StrHtmlString = StrHtmlString.Replace("[SourceOfInromation]", dtblPatient.Rows(0)("SOURCEOFINFORMATION").ToString())
