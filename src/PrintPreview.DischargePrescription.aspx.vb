@@ -364,22 +364,22 @@ Partial Public Class EMR_PrintPreview
             '----------------Load Discharge Diagnosis ------------------------------
             Dim diag As New DiagnosisBLL
 
-            Dim down As Boolean = False
+            Dim isSecondaryShown As Boolean = False
             Dim Ispage2 As Boolean = False
-            Dim dtComplaints As New DataTable
-            Dim dtDischargeBLL As New IPDischargeBLL
-            dtComplaints = dtDischargeBLL.LoadDischargeDiagnosis(Request("Pt_No"), ds_slno, "")
-            If dtComplaints.Rows.Count > 0 Then
+            Dim dtDiagnosis As New DataTable
+            Dim objDischargeBLL As New IPDischargeBLL
+            dtDiagnosis = objDischargeBLL.LoadDischargeDiagnosis(Request("Pt_No"), ds_slno, "")
+            If dtDiagnosis.Rows.Count > 0 Then
                 sbDisch.AppendLine(" <table class='TableData' style='width:100%;'>")
                 sbDisch.AppendLine("<tr ><td  class='PrintSubTitle'>Diagnosis</td><td>&nbsp;</td></tr>")
             End If
             ' Sorting on PRIMARY ascending puts principal rows (1) before secondary rows (2).
             ' Every principal row is labelled. Only the first secondary row gets the Secondary
-            ' label, guarded by down. Any other value gets an empty label cell.
-            For Each dr1 As DataRow In dtComplaints.Select("", "PRIMARY")
+            ' label, guarded by isSecondaryShown. Any other value gets an empty label cell.
+            For Each dr1 As DataRow In dtDiagnosis.Select("", "PRIMARY")
                 sbDisch.AppendLine("    <tr>")
-                If dr1("PRIMARY") = 2 And down = False Then
-                    down = True
+                If dr1("PRIMARY") = 2 And isSecondaryShown = False Then
+                    isSecondaryShown = True
                     sbDisch.AppendLine("   <td style='width:15%;' >Secondary Diagnosis </td>")
                 ElseIf dr1("PRIMARY") = 1 Then
                     sbDisch.AppendLine("   <td>Principal Diagnosis </td>")
@@ -398,7 +398,7 @@ Partial Public Class EMR_PrintPreview
 
             ' With no diagnosis rows no table is written, and [Diagnosis] is replaced with an
             ' empty string.
-            If dtComplaints.Rows.Count > 0 Then
+            If dtDiagnosis.Rows.Count > 0 Then
                 sbDisch.AppendLine("</table>")
             End If
 
