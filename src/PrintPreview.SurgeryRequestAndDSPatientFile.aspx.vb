@@ -114,7 +114,7 @@ Partial Class EMR_PrintPreview
             newFile = newFile.Replace("[InsuranceProvider]", "")
             Dim stbDiagnosis As New StringBuilder
 
-            Dim isPdxExist As Boolean = False
+            Dim isSecondaryShown As Boolean = False
             Dim isSdxExist As Boolean = False
 
             If Not IsNothing(Request("SrSlno")) AndAlso Request("SrSlno").Length > 0 Then
@@ -130,8 +130,8 @@ Partial Class EMR_PrintPreview
             For Each oRow As DataRow In recPatient.Select("", "SDN_PRIMARY")
 
                 stbDiagnosis.AppendLine("    <tr>")
-                If oRow("SDN_PRIMARY") = 2 And isPdxExist = False Then
-                    isPdxExist = True
+                If oRow("SDN_PRIMARY") = 2 And isSecondaryShown = False Then
+                    isSecondaryShown = True
                     stbDiagnosis.AppendLine("   <td style='width:15%;' >Secondary Diagnosis </td>")
                 ElseIf oRow("SDN_PRIMARY") = 1 Then
                     stbDiagnosis.AppendLine("   <td>Principal Diagnosis </td>")
@@ -405,9 +405,9 @@ Partial Class EMR_PrintPreview
 
             OCriteria.Add("DoCode", "=", Request("DoCode"), "")
             oDoct = oDocBll.Retrieve(OCriteria).ElementAtOrDefault(0)
-            newFile = newFile.Replace("[DoctorName]", oDoct.DocName.ToString)
-            newFile = newFile.Replace("[DocQualification]", oDoct.DocQualification.ToString)
-            newFile = newFile.Replace("[Speciality]", oDoct.Speciality.ToString)
+            newFile = newFile.Replace("[DoctorName]", oDoct.DocName)
+            newFile = newFile.Replace("[DocQualification]", oDoct.DocQualification)
+            newFile = newFile.Replace("[Speciality]", oDoct.Speciality)
 
             Dim aryImg() As String = Request("imgCode").Split("-"c)
             Dim strPatientFileFolder As String = ConfigurationManager.AppSettings("PatientFileFolder")
