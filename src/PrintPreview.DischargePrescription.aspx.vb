@@ -92,9 +92,9 @@ Partial Public Class EMR_PrintPreview
             criteria.Add("DoCode", "=", Request("DoCode"), "")
             hidOpnKey.Value = ipConsultDTO.OpnKey
             doctordto = doctorbll.Retrieve(criteria)(0)
-            strDischargePresc = strDischargePresc.Replace("[DoctorName]", HtmlText(doctordto.DocName.ToString()))
-            strDischargePresc = strDischargePresc.Replace("[DocQualification]", HtmlText(doctordto.DocQualification.ToString()))
-            strDischargePresc = strDischargePresc.Replace("[Speciality]", HtmlText(doctordto.Speciality.ToString()))
+            strDischargePresc = strDischargePresc.Replace("[DoctorName]", HtmlText(doctordto.DocName))
+            strDischargePresc = strDischargePresc.Replace("[DocQualification]", HtmlText(doctordto.DocQualification))
+            strDischargePresc = strDischargePresc.Replace("[Speciality]", HtmlText(doctordto.Speciality))
             If result IsNot Nothing AndAlso result.Rows.Count > 0 Then
                 date1 = CType(result.Rows(0)("IPD_DATE"), DateTime)
                 ' hh with tt is 12-hour time with AM/PM. 14:05 admission prints as 02:05:00 PM. No
