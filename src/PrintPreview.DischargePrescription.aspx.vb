@@ -99,8 +99,7 @@ Partial Public Class EMR_PrintPreview
                 date1 = CType(result.Rows(0)("IPD_DATE"), DateTime)
                 ' hh with tt is 12-hour time with AM/PM. 14:05 admission prints as 02:05:00 PM. No
                 ' culture is given, so the AM/PM text follows the current culture.
-                Dim AdmitDate = date1.ToString("dd/MM/yyyy hh:mm:ss tt")
-                strDischargePresc = strDischargePresc.Replace("[AdmitDate]", AdmitDate)
+                strDischargePresc = strDischargePresc.Replace("[AdmitDate]", date1.ToString("dd/MM/yyyy hh:mm:ss tt"))
 
                 If Not (hidFdte.Value = "") And Not (hidTdte.Value = "") Then
                     txtFrom.Value = TimeFrom.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
@@ -166,8 +165,7 @@ Partial Public Class EMR_PrintPreview
                     ' The timestamp is formatted and parsed back, and only the dd/MM/yyyy part is
                     ' kept. Two prescriptions on the same day at different times give the same
                     ' grouping key.
-                    Dim tempresult = date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture)
-                    fun.ConvertToDate(tempresult, rt, "dd/MM/yyyy hh:mm:ss tt")
+                    fun.ConvertToDate(date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture), rt, "dd/MM/yyyy hh:mm:ss tt")
                     Dim dateVisit As String = rt.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
                     Dim exists As Boolean
                     exists = dt.Columns("IPDate").ToString().Contains(dateVisit)
@@ -210,8 +208,7 @@ Partial Public Class EMR_PrintPreview
                     For Each dr3 As DataRow In dtPresc.Rows
 
                         date1 = CType(dr3("PrescDate"), DateTime)
-                        Dim tempresult = date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture)
-                        fun.ConvertToDate(tempresult, secondDate, "dd/MM/yyyy hh:mm:ss tt")
+                        fun.ConvertToDate(date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture), secondDate, "dd/MM/yyyy hh:mm:ss tt")
 
                         ' Comparing invariant dd/MM/yyyy strings ignores the time of day. A row
                         ' joins this group when its calendar day matches.
