@@ -149,8 +149,7 @@ Partial Class EMR_PrintPreview
                     If IsValidImage(imgbytes) Then
                         Dim mss As New MemoryStream(imgbytes)
                         Dim image1 As New System.Web.UI.HtmlControls.HtmlImage
-                        Dim base64String As String = "data:image/png;base64," + Convert.ToBase64String(mss.ToArray(), 0, mss.ToArray().Length)
-                        sbHmltDiv.AppendLine("<img src='" & base64String & "'/>")
+                        sbHmltDiv.AppendLine("<img src='" & "data:image/png;base64," & Convert.ToBase64String(mss.ToArray(), 0, mss.ToArray().Length) & "'/>")
                     End If
                 End If
             End If
