@@ -92,15 +92,14 @@ Partial Public Class EMR_PrintPreview
             criteria.Add("DoCode", "=", Request("DoCode"), "")
             hidOpnKey.Value = ipConsultDTO.OpnKey
             doctordto = doctorbll.Retrieve(criteria)(0)
-            strDischargePresc = strDischargePresc.Replace("[DoctorName]", HtmlText(doctordto.DocName.ToString()))
-            strDischargePresc = strDischargePresc.Replace("[DocQualification]", HtmlText(doctordto.DocQualification.ToString()))
-            strDischargePresc = strDischargePresc.Replace("[Speciality]", HtmlText(doctordto.Speciality.ToString()))
+            strDischargePresc = strDischargePresc.Replace("[DoctorName]", HtmlText(doctordto.DocName))
+            strDischargePresc = strDischargePresc.Replace("[DocQualification]", HtmlText(doctordto.DocQualification))
+            strDischargePresc = strDischargePresc.Replace("[Speciality]", HtmlText(doctordto.Speciality))
             If result IsNot Nothing AndAlso result.Rows.Count > 0 Then
                 date1 = CType(result.Rows(0)("IPD_DATE"), DateTime)
                 ' hh with tt is 12-hour time with AM/PM. 14:05 admission prints as 02:05:00 PM. No
                 ' culture is given, so the AM/PM text follows the current culture.
-                Dim AdmitDate = date1.ToString("dd/MM/yyyy hh:mm:ss tt")
-                strDischargePresc = strDischargePresc.Replace("[AdmitDate]", AdmitDate)
+                strDischargePresc = strDischargePresc.Replace("[AdmitDate]", date1.ToString("dd/MM/yyyy hh:mm:ss tt"))
 
                 If Not (hidFdte.Value = "") And Not (hidTdte.Value = "") Then
                     txtFrom.Value = TimeFrom.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
@@ -166,8 +165,7 @@ Partial Public Class EMR_PrintPreview
                     ' The timestamp is formatted and parsed back, and only the dd/MM/yyyy part is
                     ' kept. Two prescriptions on the same day at different times give the same
                     ' grouping key.
-                    Dim tempresult = date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture)
-                    fun.ConvertToDate(tempresult, rt, "dd/MM/yyyy hh:mm:ss tt")
+                    fun.ConvertToDate(date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture), rt, "dd/MM/yyyy hh:mm:ss tt")
                     Dim dateVisit As String = rt.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
                     Dim exists As Boolean
                     exists = dt.Columns("IPDate").ToString().Contains(dateVisit)
@@ -210,8 +208,7 @@ Partial Public Class EMR_PrintPreview
                     For Each dr3 As DataRow In dtPresc.Rows
 
                         date1 = CType(dr3("PrescDate"), DateTime)
-                        Dim tempresult = date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture)
-                        fun.ConvertToDate(tempresult, secondDate, "dd/MM/yyyy hh:mm:ss tt")
+                        fun.ConvertToDate(date1.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture), secondDate, "dd/MM/yyyy hh:mm:ss tt")
 
                         ' Comparing invariant dd/MM/yyyy strings ignores the time of day. A row
                         ' joins this group when its calendar day matches.
@@ -364,22 +361,22 @@ Partial Public Class EMR_PrintPreview
             '----------------Load Discharge Diagnosis ------------------------------
             Dim diag As New DiagnosisBLL
 
-            Dim down As Boolean = False
+            Dim isSecondaryShown As Boolean = False
             Dim Ispage2 As Boolean = False
-            Dim dtComplaints As New DataTable
-            Dim dtDischargeBLL As New IPDischargeBLL
-            dtComplaints = dtDischargeBLL.LoadDischargeDiagnosis(Request("Pt_No"), ds_slno, "")
-            If dtComplaints.Rows.Count > 0 Then
+            Dim dtDiagnosis As New DataTable
+            Dim objDischargeBLL As New IPDischargeBLL
+            dtDiagnosis = objDischargeBLL.LoadDischargeDiagnosis(Request("Pt_No"), ds_slno, "")
+            If dtDiagnosis.Rows.Count > 0 Then
                 sbDisch.AppendLine(" <table class='TableData' style='width:100%;'>")
                 sbDisch.AppendLine("<tr ><td  class='PrintSubTitle'>Diagnosis</td><td>&nbsp;</td></tr>")
             End If
             ' Sorting on PRIMARY ascending puts principal rows (1) before secondary rows (2).
             ' Every principal row is labelled. Only the first secondary row gets the Secondary
-            ' label, guarded by down. Any other value gets an empty label cell.
-            For Each dr1 As DataRow In dtComplaints.Select("", "PRIMARY")
+            ' label, guarded by isSecondaryShown. Any other value gets an empty label cell.
+            For Each dr1 As DataRow In dtDiagnosis.Select("", "PRIMARY")
                 sbDisch.AppendLine("    <tr>")
-                If dr1("PRIMARY") = 2 And down = False Then
-                    down = True
+                If dr1("PRIMARY") = 2 And isSecondaryShown = False Then
+                    isSecondaryShown = True
                     sbDisch.AppendLine("   <td style='width:15%;' >Secondary Diagnosis </td>")
                 ElseIf dr1("PRIMARY") = 1 Then
                     sbDisch.AppendLine("   <td>Principal Diagnosis </td>")
@@ -398,7 +395,7 @@ Partial Public Class EMR_PrintPreview
 
             ' With no diagnosis rows no table is written, and [Diagnosis] is replaced with an
             ' empty string.
-            If dtComplaints.Rows.Count > 0 Then
+            If dtDiagnosis.Rows.Count > 0 Then
                 sbDisch.AppendLine("</table>")
             End If
 
