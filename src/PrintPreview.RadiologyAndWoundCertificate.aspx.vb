@@ -14,7 +14,7 @@ Partial Class EMR_PrintPreview
         Dim objHsp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         Dim dt As New DataTable
         Dim strText As String = ""
-        Dim strDOB As String
+        Dim strRegDate As String
         Dim DrDoc As DataTable = New DataTable
         Dim objDoc As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
         Dim genFunc As New GenFunction
@@ -56,22 +56,22 @@ Partial Class EMR_PrintPreview
                 strText = strText.Replace("[Nationality]", dt.Rows(0).Item("PTC_NATIONALITY").ToString())
                 strText = strText.Replace("[PrintDate]", DateTime.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
                 If IsDBNull(dt.Rows(0).Item("PTD_DATE")) Then
-                    strDOB = ""
+                    strRegDate = ""
                 Else
-                    strDOB = CDate(dt.Rows(0).Item("PTD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
+                    strRegDate = CDate(dt.Rows(0).Item("PTD_DATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                 End If
-                strText = strText.Replace("[RegDate]", strDOB)
+                strText = strText.Replace("[RegDate]", strRegDate)
                 strText = strText.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
             End If
             Dim strWrite As StringWriter = New StringWriter()
             Dim htmlWrite As HtmlTextWriter = New HtmlTextWriter(strWrite)
             Dim objOpCon As New Cylaza.Sysatro.CAS.Domain.OpConsultBLL
-            Dim dtOpCon As New Cylaza.Sysatro.CAS.Core.OpConsultDto
+            Dim objOpConDto As New Cylaza.Sysatro.CAS.Core.OpConsultDto
             Dim PTdiag As String = ""
             Dim strLab As String = ""
             strText = strText.Replace("[Details]", "")
             strText = strText.Replace("[Treatment]", "")
-            dtOpCon = objOpCon.GetOpConsultation(Request("VisitNo"), Request("pt_no"), Request("DoCode"), "N")
+            objOpConDto = objOpCon.GetOpConsultation(Request("VisitNo"), Request("pt_no"), Request("DoCode"), "N")
             If Request("Page") = "RADIOLOGY" Then
                 strLab = LoadRadiology()
                 strText = strText.Replace("[Patient Treatment Summary]", "Radiology Results")
@@ -96,7 +96,7 @@ Partial Class EMR_PrintPreview
         Dim objHsp As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
         Dim DrDoc As DataTable = New DataTable
         Dim strText As String = ""
-        Dim _paidby As String = ""
+        Dim _institution As String = ""
 
         Dim objAccCumWound As New Cylaza.Sysatro.CAS.Core.AccidentRegWoundCertificateDto
         Dim objDtl As New Cylaza.Sysatro.CAS.Domain.AccidentRegWoundCertificateBLL
@@ -209,9 +209,9 @@ Partial Class EMR_PrintPreview
                     strText = strText.Replace("[CONDIS]", Server.HtmlEncode(.DisCondition))
                     strText = strText.Replace("[OPNINJ]", Server.HtmlEncode(.InjuryOpinion))
 
-                    _paidby = objDtl.GetSpField("MHC_DESC", "MULTIHOSPITAL", "MH_CODE='" & Replace(Convert.ToString(Session("hoCode")), "'", "''") & "'", "N")
+                    _institution = objDtl.GetSpField("MHC_DESC", "MULTIHOSPITAL", "MH_CODE='" & Replace(Convert.ToString(Session("hoCode")), "'", "''") & "'", "N")
 
-                    strText = strText.Replace("[INSTITUTION]", Server.HtmlEncode(_paidby))
+                    strText = strText.Replace("[INSTITUTION]", Server.HtmlEncode(_institution))
                     strText = strText.Replace("[STATION]", Server.HtmlEncode(.station))
 
                     If IsDBNull(dtHsp.Rows(0).Item("PtImgPath")) = False And .PatientPhoto.Length > 0 Then
