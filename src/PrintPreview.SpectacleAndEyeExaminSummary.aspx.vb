@@ -62,9 +62,9 @@ Partial Public Class EMR_PrintPreview
                                                                  _vscslno, _docode, 0)
             Else
                 '' IPD
-                Dim newdata1 As Long = Val(Request("EyeCode"))
+                Dim eyeCode As Long = Val(Request("EyeCode"))
                 adoRs = objTest.GetSpectaclePrescriptionforprint(_ptno,
-                                                                  _vscslno, _docode, newdata1)
+                                                                  _vscslno, _docode, eyeCode)
 
             End If
             If adoRs.Rows.Count > 0 Then
