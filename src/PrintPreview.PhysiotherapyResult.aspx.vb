@@ -35,15 +35,15 @@ Partial Class EMR_PrintPreview
         Dim tabno As String = ""
         Dim clsHospitalBll As New HospitalBLL
         Dim clsVitalsBll As New VitalsBLL
-        Dim sbPhysiotherapyvalue As String = String.Empty
+        Dim strTreatment As String = String.Empty
         Dim nullCount As Integer
 
 
-        Dim noNull As Integer = 0
+        Dim allNull As Integer = 0
         Try
             Dim dtPhysiotherapyResult As New DataTable
             Dim ResultClosing As New StringBuilder
-            Dim intPreviousVisits As Integer = 0
+            Dim intRowHasData As Integer = 0
 
             dtPhysiotherapyResult = clsPatientBll.GetPatientById(Request("PT_NO"), "", "", "", "")
 
@@ -130,13 +130,13 @@ Partial Class EMR_PrintPreview
                     ' zero, one or two 50% cells.
                     sbPhysiotherapy.AppendLine("<td style='width:50%;vertical-align: top;white-space:normal;'><div style='width:100%;float: left;'><h3 style='color:#000102 !important;padding-top:4px;padding-bottom:4px;background-color:rgba(224,224,224,0.85);'>Diagnosis</h3><div style='color:black;padding-right:8px;word-break: break-word;;white-space:normal;padding-top:5px;'>" & diag & "</div></div></td>")
                 End If
-                sbPhysiotherapyvalue = String.Empty
+                strTreatment = String.Empty
 
                 ' Only the first row of the physiotherapy record supplies the treatment text, and
                 ' an empty treatment omits the cell.
-                sbPhysiotherapyvalue = Server.HtmlEncode(dtPhysiotherapy(0)("TREATMENT").ToString)
-                If sbPhysiotherapyvalue <> "" Then
-                    sbPhysiotherapy.AppendLine("<td style='width:50%;vertical-align: top;white-space:normal;'><div style='width:100%;float: left;'><h3 style='color:#000102 !important;padding-top:4px;padding-bottom:4px;background-color:rgba(224,224,224,0.85);'>Treatment</h3><div style='color:black;;padding-right:8px;word-break: break-word;;white-space:normal;padding-top:5px;'>" & sbPhysiotherapyvalue & "</div></div></td>")
+                strTreatment = Server.HtmlEncode(dtPhysiotherapy(0)("TREATMENT").ToString)
+                If strTreatment <> "" Then
+                    sbPhysiotherapy.AppendLine("<td style='width:50%;vertical-align: top;white-space:normal;'><div style='width:100%;float: left;'><h3 style='color:#000102 !important;padding-top:4px;padding-bottom:4px;background-color:rgba(224,224,224,0.85);'>Treatment</h3><div style='color:black;;padding-right:8px;word-break: break-word;;white-space:normal;padding-top:5px;'>" & strTreatment & "</div></div></td>")
 
                 End If
                 sbPhysiotherapy.AppendLine("</tr></table>")
@@ -146,14 +146,14 @@ Partial Class EMR_PrintPreview
             dtPhysiotherapyResult = clsPhysiotherapyBll.PhysioTherapyResult(Request("PhysioCode"))
 
             ' This counts rows whose four display fields are all null. When that count equals the
-            ' row count, noNull becomes 1. With 3 rows all empty, 3 = 3 and "No data available."
+            ' row count, allNull becomes 1. With 3 rows all empty, 3 = 3 and "No data available."
             ' is added; with 3 rows where one has advice, the count is 2 and no message appears.
             ' An empty table also gives 0 = 0, but both layouts build a table only when rows
             ' exist.
             nullCount = dtPhysiotherapyResult.Select("SESSIONDESC is null and PDC_DESC is null and SRESULT is null and ADVICE is null").Count()
 
             If dtPhysiotherapyResult.Rows.Count = nullCount Then
-                noNull = 1
+                allNull = 1
             End If
             ' PhyClose = "Y" selects the closed layout. Any other value, including a missing
             ' parameter, uses the open layout below.
@@ -175,12 +175,12 @@ Partial Class EMR_PrintPreview
                     ' twice. sbHeader holds the previous row's date and is updated on every row,
                     ' so only the first row of a run decides whether the header is printed.
                     For i = 0 To dtPhysiotherapyResult.Rows.Count - 1
-                        ' intPreviousVisits is 1 only for a row with at least one of the four
+                        ' intRowHasData is 1 only for a row with at least one of the four
                         ' fields, and it is reset to 0 after that row. Placeholder cells are
                         ' emitted only when it is 1, so an all-null row becomes an empty table row
                         ' instead of four blank cells.
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("PDC_DESC")) Or Not IsDBNull(dtPhysiotherapyResult(i).Item("SRESULT")) Or Not IsDBNull(dtPhysiotherapyResult(i).Item("ADVICE")) Or Not IsDBNull(dtPhysiotherapyResult(i).Item("SESSIONDESC")) Then
-                            intPreviousVisits = 1
+                            intRowHasData = 1
                         End If
                         ' Dates are compared as invariant "dd/MM/yyyy" strings, so the time part
                         ' is ignored. Two results from the same day at different times fall under
@@ -207,14 +207,14 @@ Partial Class EMR_PrintPreview
                                 sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'>Session: " & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("SESSIONDESC").ToString) & "</td>")
 
                             Else
-                                If intPreviousVisits = 1 Then
+                                If intRowHasData = 1 Then
                                     sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'></td>")
                                 End If
                             End If
                         ElseIf Not IsDBNull(dtPhysiotherapyResult(i).Item("sessioncode")) AndAlso dtPhysiotherapyResult(i).Item("sessioncode") <> 0 AndAlso _intPreviousVal <> dtPhysiotherapyResult(i).Item("sessioncode") AndAlso Not IsDBNull(dtPhysiotherapyResult(i).Item("SESSIONDESC")) Then
                             sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'>Session: " & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("SESSIONDESC").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'></td>")
                             End If
                         End If
@@ -223,21 +223,21 @@ Partial Class EMR_PrintPreview
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("PDC_DESC")) Then
                             sbPhysiotherapy.AppendLine("<td style='width:20%;'>" & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("PDC_DESC").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:20%;'></td>")
                             End If
                         End If
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("SRESULT")) Then
                             sbPhysiotherapy.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("SRESULT").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:30%;'></td>")
                             End If
                         End If
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("ADVICE")) Then
                             sbPhysiotherapy.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("ADVICE").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:30%;'></td>")
                             End If
                         End If
@@ -245,9 +245,9 @@ Partial Class EMR_PrintPreview
 
                         sbHeader = CDate(dtPhysiotherapyResult.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         _intPreviousVal = If(IsDBNull(dtPhysiotherapyResult.Rows(i)("sessioncode")), 0, CInt(dtPhysiotherapyResult.Rows(i)("sessioncode")))
-                        intPreviousVisits = 0
+                        intRowHasData = 0
                     Next
-                    If noNull = 1 Then
+                    If allNull = 1 Then
                         sbPhysiotherapy.AppendLine("<td colspan='4' style='text-align:center;'>No data available.</td>")
 
                     End If
@@ -272,7 +272,7 @@ Partial Class EMR_PrintPreview
 
                     For i = 0 To dtPhysiotherapyResult.Rows.Count - 1
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("PDC_DESC")) Or Not IsDBNull(dtPhysiotherapyResult(i).Item("SRESULT")) Or Not IsDBNull(dtPhysiotherapyResult(i).Item("ADVICE")) Or Not IsDBNull(dtPhysiotherapyResult(i).Item("SESSIONDESC")) Then
-                            intPreviousVisits = 1
+                            intRowHasData = 1
                         End If
                         ' The open layout always writes a header row. Rows without data, or with
                         ' the same date as the previous row, leave an empty <tr></tr> before the
@@ -299,14 +299,14 @@ Partial Class EMR_PrintPreview
                                 sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'>Session: " & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("SESSIONDESC").ToString) & "</td>")
 
                             Else
-                                If intPreviousVisits = 1 Then
+                                If intRowHasData = 1 Then
                                     sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'></td>")
                                 End If
                             End If
                         ElseIf Not IsDBNull(dtPhysiotherapyResult(i).Item("sessioncode")) AndAlso dtPhysiotherapyResult(i).Item("sessioncode") <> 0 AndAlso _intPreviousVal <> dtPhysiotherapyResult(i).Item("sessioncode") AndAlso Not IsDBNull(dtPhysiotherapyResult(i).Item("SESSIONDESC")) Then
                             sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'>Session: " & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("SESSIONDESC").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:20%; colspan='1'></td>")
                             End If
                         End If
@@ -314,21 +314,21 @@ Partial Class EMR_PrintPreview
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("PDC_DESC")) Then
                             sbPhysiotherapy.AppendLine("<td style='width:20%;'>" & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("PDC_DESC").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:20%;'></td>")
                             End If
                         End If
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("SRESULT")) Then
                             sbPhysiotherapy.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("SRESULT").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:30%;'></td>")
                             End If
                         End If
                         If Not IsDBNull(dtPhysiotherapyResult(i).Item("ADVICE")) Then
                             sbPhysiotherapy.AppendLine("<td style='white-space:pre-wrap;width:30%;'>" & Server.HtmlEncode(dtPhysiotherapyResult(i).Item("ADVICE").ToString) & "</td>")
                         Else
-                            If intPreviousVisits = 1 Then
+                            If intRowHasData = 1 Then
                                 sbPhysiotherapy.AppendLine("<td style='width:30%;'></td>")
                             End If
                         End If
@@ -336,9 +336,9 @@ Partial Class EMR_PrintPreview
                         sbHeader = CDate(dtPhysiotherapyResult.Rows(i)("PHY_RESULTDATE")).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
                         ' A null sessioncode counts as no session (0).
                         _intPreviousVal = If(IsDBNull(dtPhysiotherapyResult.Rows(i)("sessioncode")), 0, CInt(dtPhysiotherapyResult.Rows(i)("sessioncode")))
-                        intPreviousVisits = 0
+                        intRowHasData = 0
                     Next
-                    If noNull = 1 Then
+                    If allNull = 1 Then
                         sbPhysiotherapy.AppendLine("<td colspan='4' style='text-align:center;'>No data available.</td>")
 
                     End If
