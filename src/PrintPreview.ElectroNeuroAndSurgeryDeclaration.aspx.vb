@@ -33,9 +33,9 @@ Partial Class EMR_PrintPreview
         Dim intpage As Int32
         Dim objGenFun As GenFunction
         Dim strBookmark As String
-        Dim sUrl As String
+        Dim sPath As String
         Dim dr As System.Data.SqlClient.SqlDataReader
-        Dim notice As StreamReader
+        Dim reader As StreamReader
         Dim ReqDate As String = ""
         Dim ReqTime As String = ""
         Dim ReqDoctor As String = ""
@@ -49,12 +49,12 @@ Partial Class EMR_PrintPreview
         Try
             Dim dssss As DataSet
             Dim ddd As String
-            sUrl = Server.MapPath("~") + "\html\"
+            sPath = Server.MapPath("~") + "\html\"
 
-            Dim file As New System.IO.FileInfo(sUrl + "ElectroNeurophysiology.htm")
-            notice = file.OpenText()
-            ReadData = Server.HtmlDecode(notice.ReadToEnd())
-            notice.Close()
+            Dim file As New System.IO.FileInfo(sPath + "ElectroNeurophysiology.htm")
+            reader = file.OpenText()
+            ReadData = Server.HtmlDecode(reader.ReadToEnd())
+            reader.Close()
 
             genFun.HospitalInformation(ReadData, "")
             PatientDetails(ReadData)
@@ -62,7 +62,7 @@ Partial Class EMR_PrintPreview
                 bPDFFormat = "Y"
             End If
 
-            Dim DoccommitmentBLL As New DoctorBLL
+            Dim objDoctorBLL As New DoctorBLL
             Dim doctrDto As DoctorDto = Nothing
             Dim doctrSettingsDto As DoctorSettingsDto = Nothing
             Dim criteria As New Criteria
@@ -78,7 +78,7 @@ Partial Class EMR_PrintPreview
             doctrSettingsDto = oSettings.GetDoctorSettings(Request("DoCode"))
             criteria.Add("DoCode", "=", Request("DoCode"), "")
 
-            doctrDto = DoccommitmentBLL.Retrieve(criteria)(0)
+            doctrDto = objDoctorBLL.Retrieve(criteria)(0)
             ReadData = ReadData.Replace("[DoctorName]", doctrDto.DocName.ToString())
             ReadData = ReadData.Replace("[DocQualification]", doctrDto.DocQualification.ToString())
             ReadData = ReadData.Replace("[Speciality]", doctrDto.Speciality.ToString())
@@ -187,9 +187,9 @@ Partial Class EMR_PrintPreview
         Dim intpage As Int32
         Dim objGenFun As GenFunction
         Dim strBookmark As String
-        Dim sUrl As String
+        Dim sPath As String
         Dim dr As System.Data.SqlClient.SqlDataReader
-        Dim notice As StreamReader
+        Dim reader As StreamReader
         Dim ReqDate As String = ""
         Dim ReqTime As String = ""
         Dim ReqDoctor As String = ""
@@ -204,12 +204,12 @@ Partial Class EMR_PrintPreview
 
             Dim dssss As DataSet
             Dim ddd As String
-            sUrl = Server.MapPath("~") + "\html\"
+            sPath = Server.MapPath("~") + "\html\"
 
-            Dim file As New System.IO.FileInfo(sUrl + "SurgeryDeclarationForm.htm")
-            notice = file.OpenText()
-            ReadData = Server.HtmlDecode(notice.ReadToEnd())
-            notice.Close()
+            Dim file As New System.IO.FileInfo(sPath + "SurgeryDeclarationForm.htm")
+            reader = file.OpenText()
+            ReadData = Server.HtmlDecode(reader.ReadToEnd())
+            reader.Close()
 
             genFun.HospitalInformation(ReadData, "")
             PatientDetails(ReadData)
@@ -219,7 +219,7 @@ Partial Class EMR_PrintPreview
 
 
 
-            Dim DoccommitmentBLL As New DoctorBLL
+            Dim objDoctorBLL As New DoctorBLL
             Dim doctrDto As DoctorDto = Nothing
             Dim hospitalSettingsDto As HospitalSettingsDto = Nothing
             Dim criteria As New Criteria
@@ -240,7 +240,7 @@ Partial Class EMR_PrintPreview
             doctrSettingsDto = oSettings.GetDoctorSettings(Request("DoCode"))
             criteria.Add("DoCode", "=", Request("DoCode"), "")
 
-            doctrDto = DoccommitmentBLL.Retrieve(criteria)(0)
+            doctrDto = objDoctorBLL.Retrieve(criteria)(0)
             ReadData = ReadData.Replace("[DoctorName]", doctrDto.DocName.ToString())
             ReadData = ReadData.Replace("[DocQualification]", doctrDto.DocQualification.ToString())
             ReadData = ReadData.Replace("[Speciality]", doctrDto.Speciality.ToString())
