@@ -52,8 +52,8 @@ Partial Class EMR_PrintPreview
 
         Try
             strPath = Server.MapPath("~") + "\html\"
-            Dim llapath As New IO.FileInfo(strPath + "MicrobiologyRequest.htm")
-            strRead = llapath.OpenText()
+            Dim fiTemplate As New IO.FileInfo(strPath + "MicrobiologyRequest.htm")
+            strRead = fiTemplate.OpenText()
             retStr = Server.HtmlDecode(strRead.ReadToEnd)
             strRead.Close()
             objGenFun.HospitalInformation(retStr, "")
@@ -234,8 +234,8 @@ Partial Class EMR_PrintPreview
         Dim dtDetails As New DataTable
         Try
             strPath = Server.MapPath("~") + "\html\"
-            Dim llapath As New IO.FileInfo(strPath + "MRIRequestForm.htm")
-            strRead = llapath.OpenText()
+            Dim fiTemplate As New IO.FileInfo(strPath + "MRIRequestForm.htm")
+            strRead = fiTemplate.OpenText()
             retStr = Server.HtmlDecode(strRead.ReadToEnd)
             strRead.Close()
             objGenFun.HospitalInformation(retStr, "")
