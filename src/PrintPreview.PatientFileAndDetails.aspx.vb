@@ -17,23 +17,23 @@ Partial Public Class EMR_PrintPreview
     '************************
 #Region "Load patient Files"
     Private Sub LoadPatientFile()
-        Dim strROOTFTPFILEPATH As String
+        Dim strHtmlPath As String
         Dim strROOTFILENAME As String
 
         Dim objconsult As New OpConsultBLL
         Dim objOPDTO As New OpConsultDto
         Dim gen As New GenFunction
         objOPDTO = objconsult.GetOpConsultation(Request("VisitNo"), Request("PT_NO"), Request("DOCODE"), "N")
-        Dim objLabrad As New DataTable
+        Dim dtData As New DataTable
         Dim st As String = ""
         Dim FData As StreamReader
         Dim Details As New StringBuilder
         Try
             spTitle.InnerText = "Patient Files"
 
-            strROOTFTPFILEPATH = Server.MapPath("~") & "\html\"
+            strHtmlPath = Server.MapPath("~") & "\html\"
             '-----------------Reading html file-------------------------
-            strROOTFILENAME = strROOTFTPFILEPATH & "PatientFile.html"
+            strROOTFILENAME = strHtmlPath & "PatientFile.html"
             Dim FInfo As New FileInfo(strROOTFILENAME)
             FData = FInfo.OpenText
             st = Server.HtmlDecode(FData.ReadToEnd)
@@ -53,13 +53,13 @@ Partial Public Class EMR_PrintPreview
             Dim HospitalSettingsDto As New HospitalSettingsDto()
             Dim settingBLL As SettingsBLL = New SettingsBLL
             Dim DoctorInfo As DoctorDto = New DoctorDto
-            Dim drDoctor As DoctorBLL = New DoctorBLL
+            Dim objDoctorBLL As DoctorBLL = New DoctorBLL
             Dim criteria As New Cylaza.Sysatro.CAS.Core.Criteria
             Dim objEmr As New EMRItemBLL
 
             If Request("DoCode") <> "" Then
                 criteria.Add("DoCode", "=", Request("DoCode"), "")
-                DoctorInfo = If(drDoctor.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
+                DoctorInfo = If(objDoctorBLL.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
                 st = st.Replace("[DoctorName]", DoctorInfo.DocName.ToString())
                 st = st.Replace("[DocQualification]", DoctorInfo.DocQualification.ToString())
                 st = st.Replace("[Speciality]", DoctorInfo.Speciality.ToString())
@@ -85,8 +85,8 @@ Partial Public Class EMR_PrintPreview
 
             HospitalSettingsDto = settingBLL.GetHospitalSettings()
 
-            objLabrad = objPatFileBLL.Loadfile(Request("PT_NO").Trim, Request("physlno"))
-            If objLabrad.Rows.Count > 0 Then
+            dtData = objPatFileBLL.Loadfile(Request("PT_NO").Trim, Request("physlno"))
+            If dtData.Rows.Count > 0 Then
                 Details.AppendLine("        <div id='DivFileList' style='width:100%;'>")
                 Dim imgWidth As String = "100%"
 
@@ -94,7 +94,7 @@ Partial Public Class EMR_PrintPreview
                     imgWidth = "45%"
                 End If
 
-                For Each row As DataRow In objLabrad.Select()
+                For Each row As DataRow In dtData.Select()
                     For Each PFILEID As String In PrintArr
                         If row.Item("PFILEID") = Val(PFILEID) Then
                             Details.AppendLine(" <div id='imgFile' style='float:left;page-break-inside:avoid;margin-left:10px;width:" & imgWidth & ";text-align:center;border: none;' >")
@@ -117,10 +117,10 @@ Partial Public Class EMR_PrintPreview
             st = st.Replace("[Complaints]", LoadComplaints(objOPDTO.OpnKey))
             st = st.Replace("[Diagnosis]", LoadDiagnosis(objOPDTO.OpnKey))
 
-            objLabrad = objEmr.LoadCompExam(CLng(Val(objOPDTO.OpnKey)), "8", "", "", "", "", 0)
+            dtData = objEmr.LoadCompExam(CLng(Val(objOPDTO.OpnKey)), "8", "", "", "", "", 0)
             Dim TreatmentPlan As String = ""
             Dim DoctorRecom As String = ""
-            For Each drRow As DataRow In objLabrad.Rows
+            For Each drRow As DataRow In dtData.Rows
                 If Not IsDBNull(drRow("DESCRIPTION")) Then
                     If drRow("DESCRIPTION").ToString().ToUpper().Trim = "Treatment Plan".ToUpper().Trim Then
                         TreatmentPlan = "<div style='padding-left:10px;'><div class='PrintSubTitle'>Treatment Plan </div><br /><div style='color:#090808'>" & HttpUtility.HtmlEncode(drRow("REMARKS").ToString()) & "</div></div>"
@@ -150,7 +150,7 @@ Partial Public Class EMR_PrintPreview
         Dim objVisitDetails As New DataTable()
         Dim criteria As New Cylaza.Sysatro.CAS.Core.Criteria
         Dim DoctorInfo As New DoctorDto
-        Dim drDoctor As New DoctorBLL
+        Dim objDoctorBLL As New DoctorBLL
         Dim objApmb As New AppointmentBLL
         Dim DocCode As String = ""
         Dim DOB As String
@@ -174,8 +174,7 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 'Get the sex code
-                Dim SexName As String = GetGender(objPatientListDt.Rows(0).Item("PTC_SEX"))
-                _FileData = _FileData.Replace("[Sex]", SexName)
+                _FileData = _FileData.Replace("[Sex]", GetGender(objPatientListDt.Rows(0).Item("PTC_SEX")))
 
                 _FileData = _FileData.Replace("[Age]", objPatientListDt.Rows(0).Item("PtAge").ToString())
                 If IsDBNull(objPatientListDt.Rows(0).Item("PTD_DOB")) Then
@@ -313,7 +312,7 @@ Partial Public Class EMR_PrintPreview
 
         If Len(Request("DoCode")) > 0 Then
             criteria.Add("DoCode", "=", Request("DoCode"), "")
-            DoctorInfo = If(drDoctor.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
+            DoctorInfo = If(objDoctorBLL.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
             _FileData = _FileData.Replace("[DoctorName]", DoctorInfo.Salutation.Replace(".", "") & "." & DoctorInfo.DocName.ToString())
             _FileData = _FileData.Replace("[DocQualification]", DoctorInfo.DocQualification.ToString())
             _FileData = _FileData.Replace("[Speciality]", DoctorInfo.Speciality.ToString())
@@ -321,7 +320,7 @@ Partial Public Class EMR_PrintPreview
             _FileData = _FileData.Replace("[DoCode]", Server.HtmlEncode(Request("DoCode")))
         ElseIf Len(DocCode) > 0 Then
             criteria.Add("DoCode", "=", DocCode, "")
-            DoctorInfo = If(drDoctor.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
+            DoctorInfo = If(objDoctorBLL.Retrieve(criteria).ElementAtOrDefault(0), New DoctorDto)
             _FileData = _FileData.Replace("[DoctorName]", DoctorInfo.Salutation.Replace(".", "") & "." & DoctorInfo.DocName.ToString())
             _FileData = _FileData.Replace("[DocQualification]", DoctorInfo.DocQualification.ToString())
             _FileData = _FileData.Replace("[Speciality]", DoctorInfo.Speciality.ToString())
