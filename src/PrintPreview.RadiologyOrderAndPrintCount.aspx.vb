@@ -205,13 +205,13 @@ Partial Public Class EMR_PrintPreview
         Dim dtSecond As New DataTable
         Dim hospital As New HospitalBLL
         Dim Hospitalinfo As String = ""
-        Dim ConsOpBased As String = ""
-        Dim LTStore As String
+        Dim strResultHtml As String = ""
+        Dim strPdCode As String
         Try
 
-            LTStore = ""
+            strPdCode = ""
             If Not IsNothing(Request("PdCode")) Then
-                LTStore = Request("PdCode")
+                strPdCode = Request("PdCode")
             End If
             If (Request("Fdate") <> "" And Request("Tdate") <> "") Or Len(Request("BillNo")) > 0 Then
                 If objGenFunction.ConvertToDate(Request("Fdate"), BaseOPDate, "dd/MM/yyyy") Then
@@ -222,7 +222,7 @@ Partial Public Class EMR_PrintPreview
                     dtLabD = objLabOrder.GetScanResult(Request("PT_NO"), Nothing, Nothing, Request("BillNo").Trim, Request("Serial"), "", "", "", 0, "", 0)
 
                 Else
-                    dtLabD = objLabOrder.GetScanResult(Request("PT_NO"), BaseOPDate, TillOpDate, "", "", LTStore, "", "", 0, "", 0)
+                    dtLabD = objLabOrder.GetScanResult(Request("PT_NO"), BaseOPDate, TillOpDate, "", "", strPdCode, "", "", 0, "", 0)
 
                 End If
             End If
@@ -232,49 +232,49 @@ Partial Public Class EMR_PrintPreview
                 ' in one cell at the top of the html, floating to the right.
 
                 If (Not IsDBNull(dtLabD.Rows(0).Item("DoctorViewRemarks")) Or Not IsDBNull(dtLabD.Rows(0).Item("PatientInformRemarks"))) Then
-                    ConsOpBased = ConsOpBased + "<div style='position:absolute;right:10px; width:50%; float:right;margin-top:-10px'>"
+                    strResultHtml = strResultHtml + "<div style='position:absolute;right:10px; width:50%; float:right;margin-top:-10px'>"
                     If Not IsDBNull(dtLabD.Rows(0).Item("DoctorViewRemarks")) Then
-                        ConsOpBased = ConsOpBased + "    <span class='TLabel'>Doctor Viewed Remarks</span> "
-                        ConsOpBased = ConsOpBased + "    <span class='TValue'>" & Server.HtmlEncode(Trim(dtLabD.Rows(0).Item("DoctorViewRemarks"))) & "</span> "
+                        strResultHtml = strResultHtml + "    <span class='TLabel'>Doctor Viewed Remarks</span> "
+                        strResultHtml = strResultHtml + "    <span class='TValue'>" & Server.HtmlEncode(Trim(dtLabD.Rows(0).Item("DoctorViewRemarks"))) & "</span> "
                     End If
                     If Not IsDBNull(dtLabD.Rows(0).Item("PatientInformRemarks")) Then
-                        If ConsOpBased.ToString.Length > 0 Then
-                            ConsOpBased = ConsOpBased + "<br/>"
+                        If strResultHtml.Length > 0 Then
+                            strResultHtml = strResultHtml + "<br/>"
                         End If
-                        ConsOpBased = ConsOpBased + "    <span class='TLabel'>Patient Informed Remarks</span> "
-                        ConsOpBased = ConsOpBased + "   <span class='TValue'>" & Server.HtmlEncode(Trim(dtLabD.Rows(0).Item("PatientInformRemarks"))) & "</span> "
+                        strResultHtml = strResultHtml + "    <span class='TLabel'>Patient Informed Remarks</span> "
+                        strResultHtml = strResultHtml + "   <span class='TValue'>" & Server.HtmlEncode(Trim(dtLabD.Rows(0).Item("PatientInformRemarks"))) & "</span> "
                     End If
-                    ConsOpBased = ConsOpBased + "</div>"
+                    strResultHtml = strResultHtml + "</div>"
                 End If
                 For tmpI = 0 To (dtLabD.Rows.Count - 1)
 
-                    ConsOpBased = ConsOpBased + "<div class='Radiology' style='margin-bottom: 12px;'>" +
+                    strResultHtml = strResultHtml + "<div class='Radiology' style='margin-bottom: 12px;'>" +
                         "<div class='DateClass' style='color:black;'>Examination Date : " & objGenFunction.GetDateString(dtLabD.Rows(tmpI).Item("SCAN_DATE"), "dd/MM/yyyy") & "</div>" +
                         "</div>"
                     If dtLabD.Rows(tmpI).Item("RESULTFORMATINHTML") = "Y" Then
 
-                        ConsOpBased = ConsOpBased + "" & GetRadiologyResultHtml(dtLabD.Rows(tmpI).Item("SCANDATA"), False)
+                        strResultHtml = strResultHtml + "" & GetRadiologyResultHtml(dtLabD.Rows(tmpI).Item("SCANDATA"), False)
                     Else
 
-                        ConsOpBased = ConsOpBased + "" & ConvertRtfToText(dtLabD.Rows(tmpI).Item("SCANDATA"), True, True)
+                        strResultHtml = strResultHtml + "" & ConvertRtfToText(dtLabD.Rows(tmpI).Item("SCANDATA"), True, True)
                     End If
                     If Not IsDBNull(dtLabD.Rows(tmpI).Item("impression")) Then
-                        ConsOpBased = ConsOpBased + "" & "<div class='ProcTitle' style='color:black;'><b>Impression</b> </div>"
+                        strResultHtml = strResultHtml + "" & "<div class='ProcTitle' style='color:black;'><b>Impression</b> </div>"
                         If dtLabD.Rows(tmpI).Item("RESULTFORMATINHTML") = "Y" Then
 
-                            ConsOpBased = ConsOpBased + "<div class='ProcTitle'>" & GetRadiologyResultHtml(dtLabD.Rows(tmpI).Item("impression"), False) & "</div>"
+                            strResultHtml = strResultHtml + "<div class='ProcTitle'>" & GetRadiologyResultHtml(dtLabD.Rows(tmpI).Item("impression"), False) & "</div>"
                         Else
 
-                            ConsOpBased = ConsOpBased + "<div class='ProcTitle'>" & ConvertRtfToText(dtLabD.Rows(tmpI).Item("impression"), True, True) & "</div>"
+                            strResultHtml = strResultHtml + "<div class='ProcTitle'>" & ConvertRtfToText(dtLabD.Rows(tmpI).Item("impression"), True, True) & "</div>"
                         End If
 
-                        ConsOpBased = ConsOpBased + "<br>"
+                        strResultHtml = strResultHtml + "<br>"
 
                     End If
                 Next
 
             End If
-            LoadRadiologyFormatI = ConsOpBased
+            LoadRadiologyFormatI = strResultHtml
 
         Catch ex As Exception
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
