@@ -105,8 +105,7 @@ Partial Class EMR_PrintPreview
             ''--replaceing the details
 
             Dim objdto As New EMRIPDynamicPageGenerationDto
-            Dim strEdnType As String = sPageToCall
-            objdto.EdnType = strEdnType
+            objdto.EdnType = sPageToCall
             objdto.DoctorCode = strDoctorCode
             objdto.PtNo = sPatientNo
             objdto.IcnSlno = sIcnslno
@@ -131,8 +130,7 @@ Partial Class EMR_PrintPreview
                 objdto.FormAction = "Consultation"
             End If
 
-            Dim Cmodule As String = Request("Cmodule")
-            objdto.CModule = Cmodule
+            objdto.CModule = Request("Cmodule")
 
             objdto.AdmitDate = sAdmitDate
             objdto.FromDate = sFromDate
