@@ -54,8 +54,7 @@ Partial Class EMR_PrintPreview
 
             spTitle.InnerText = "Physiotherapy Note Preview"
 
-            Dim root = Server.MapPath("~")
-            Dim filepath As String = root & "\html\"
+            Dim filepath As String = Server.MapPath("~") & "\html\"
             Dim fileinfo As FileInfo = New FileInfo(filepath & "PhysiotherapyResult.html")
             Dim reader As StreamReader = fileinfo.OpenText()
             ' The template is HTML-decoded before placeholders are replaced, and every inserted
@@ -69,7 +68,7 @@ Partial Class EMR_PrintPreview
                 gen.HospitalInformation(txtHtml, Request("Mhcode"))
             End If
 
-            Dim dtdoctor As New DoctorDto
+            Dim objDoctor As New DoctorDto
             Dim doFun As New DoctorBLL
 
             Dim criteriaDo As New Criteria
@@ -79,19 +78,19 @@ Partial Class EMR_PrintPreview
                 criteriaDo.Add("DoCode", "=", Request("Docode"), "")
                 ' Retrieve(...)(0) takes the first matching doctor. A code with no match throws,
                 ' and the Catch logs it and leaves PrintAreaDiv unset.
-                dtdoctor = doFun.Retrieve(criteriaDo)(0)
-                txtHtml = txtHtml.Replace("[DoctorName]", Server.HtmlEncode(dtdoctor.DocName.ToString()))
-                txtHtml = txtHtml.Replace("[DocQualification]", Server.HtmlEncode(dtdoctor.DocQualification.ToString()))
-                txtHtml = txtHtml.Replace("[Speciality]", Server.HtmlEncode(dtdoctor.Speciality.ToString()))
+                objDoctor = doFun.Retrieve(criteriaDo)(0)
+                txtHtml = txtHtml.Replace("[DoctorName]", Server.HtmlEncode(objDoctor.DocName))
+                txtHtml = txtHtml.Replace("[DocQualification]", Server.HtmlEncode(objDoctor.DocQualification))
+                txtHtml = txtHtml.Replace("[Speciality]", Server.HtmlEncode(objDoctor.Speciality))
 
             End If
             Dim DocRequest As New Criteria
             If Request("ReqDoCode") <> Nothing Then
                 DocRequest.Add("DoCode", "=", Request("ReqDoCode"), "")
-                dtdoctor = doFun.Retrieve(DocRequest)(0)
-                txtHtml = txtHtml.Replace("[RequestDoctorName]", Server.HtmlEncode(dtdoctor.DocName.ToString()))
-                txtHtml = txtHtml.Replace("[RequestDocQualification]", Server.HtmlEncode(dtdoctor.DocQualification.ToString()))
-                txtHtml = txtHtml.Replace("[RequestSpeciality]", Server.HtmlEncode(dtdoctor.Speciality.ToString()))
+                objDoctor = doFun.Retrieve(DocRequest)(0)
+                txtHtml = txtHtml.Replace("[RequestDoctorName]", Server.HtmlEncode(objDoctor.DocName))
+                txtHtml = txtHtml.Replace("[RequestDocQualification]", Server.HtmlEncode(objDoctor.DocQualification))
+                txtHtml = txtHtml.Replace("[RequestSpeciality]", Server.HtmlEncode(objDoctor.Speciality))
 
             End If
 
