@@ -354,7 +354,6 @@ Partial Class EMR_PrintPreview
             retStr = retStr.Replace("[OTHERS]", sbFormatted.ToString())
 
             sbFormatted.Clear()
-            sbFormatted.Clear()
             PrintAreaDiv.InnerHtml = retStr
 
             If strPdf = "Y" Then
