@@ -227,17 +227,17 @@ Cont:
                         ' Continue and 5 Stat. A null or any other code leaves the cell empty.
                         Dim _status As String = ""
                         If Not IsDBNull(dr("Status")) Then
-                            If dr("Status") = 2 Then
+                            If dr("Status") = enumStatus.Continue Then
                                 _status = "Continue"
 
-                            ElseIf dr("Status") = 1 Then
+                            ElseIf dr("Status") = enumStatus.Stop Then
                                 _status = "Stop"
 
-                            ElseIf dr("Status") = 3 Then
+                            ElseIf dr("Status") = enumStatus.StopAfterCourse Then
                                 _status = "Stop After Course"
-                            ElseIf dr("Status") = 4 Then
+                            ElseIf dr("Status") = enumStatus.StatAndContinue Then
                                 _status = "Stat & Continue"
-                            ElseIf dr("Status") = 5 Then
+                            ElseIf dr("Status") = enumStatus.Stat Then
                                 _status = "Stat"
                             Else
                                 _status = ""

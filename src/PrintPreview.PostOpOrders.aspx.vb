@@ -230,15 +230,15 @@ Partial Class EMR_PrintPreview
                         ' the cell blank.
                         Dim Status As String = ""
                         If (Not IsDBNull(dr2("Status"))) Then
-                            If (dr2("Status") = 2) Then
+                            If (dr2("Status") = enumStatus.Continue) Then
                                 Status = "Continue"
-                            ElseIf (dr2("Status") = 1) Then
+                            ElseIf (dr2("Status") = enumStatus.Stop) Then
                                 Status = "Stop"
-                            ElseIf (dr2("Status") = 3) Then
+                            ElseIf (dr2("Status") = enumStatus.StopAfterCourse) Then
                                 Status = "Stop After Course"
-                            ElseIf (dr2("Status") = 4) Then
+                            ElseIf (dr2("Status") = enumStatus.StatAndContinue) Then
                                 Status = "Stat & Continue"
-                            ElseIf (dr2("Status") = 5) Then
+                            ElseIf (dr2("Status") = enumStatus.Stat) Then
                                 Status = "Stat"
                             Else
                                 Status = ""
