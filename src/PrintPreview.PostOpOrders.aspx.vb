@@ -26,9 +26,9 @@ Partial Class EMR_PrintPreview
         Dim objGenFunction As New GenFunction
         Dim dtMultiDosage As New DataTable
         Dim sbPrescDetails As New StringBuilder
-        Dim strTemplName As String = Server.MapPath("~") & "\html\"
+        Dim strTemplPath As String = Server.MapPath("~") & "\html\"
 
-        Dim inf As New FileInfo(strTemplName & "PostOpOrders.html")
+        Dim inf As New FileInfo(strTemplPath & "PostOpOrders.html")
         Dim sr As StreamReader = inf.OpenText()
         ' The template is HTML-decoded before any placeholder is replaced, so text inserted later
         ' is not decoded.
@@ -166,8 +166,8 @@ Partial Class EMR_PrintPreview
                                 dRow_Dosage = dtMultiDosage.Select("ItemCode='" & dr2("ItemCode") & "'", "")
                             End If
 
-                            Dim strquantity As String = ""
                             Dim strfrequency As String = ""
+                            Dim strdose As String = ""
                             Dim Valid As Boolean = True
 
                             If dRow_Dosage IsNot Nothing Then
@@ -178,9 +178,9 @@ Partial Class EMR_PrintPreview
                                     If i1 = 0 Then
                                         ' Columns 7, 3 and 5 are read by position, so the column
                                         ' order of LoadMultiDosage's result must not change.
-                                        strquantity = Server.HtmlEncode(Convert.ToString(r(7))) & " " & Server.HtmlEncode(Convert.ToString(r(3))) & " " & Server.HtmlEncode(Convert.ToString(r(5))) & "<br />"
+                                        strfrequency = Server.HtmlEncode(Convert.ToString(r(7))) & " " & Server.HtmlEncode(Convert.ToString(r(3))) & " " & Server.HtmlEncode(Convert.ToString(r(5))) & "<br />"
                                     Else
-                                        strquantity = strquantity & Server.HtmlEncode(Convert.ToString(r(7))) & "  " & Server.HtmlEncode(Convert.ToString(r(3))) & "  " & Server.HtmlEncode(Convert.ToString(r(5))) & "<br />"
+                                        strfrequency = strfrequency & Server.HtmlEncode(Convert.ToString(r(7))) & "  " & Server.HtmlEncode(Convert.ToString(r(3))) & "  " & Server.HtmlEncode(Convert.ToString(r(5))) & "<br />"
                                     End If
                                     i1 += 1
 
@@ -190,13 +190,13 @@ Partial Class EMR_PrintPreview
                                     If (Val(r("dose")) <= 0) Then
                                         Valid = False
                                     End If
-                                    strfrequency = strfrequency & Server.HtmlEncode(Convert.ToString(r("Dose"))) & "<br />"
+                                    strdose = strdose & Server.HtmlEncode(Convert.ToString(r("Dose"))) & "<br />"
                                 Next
                             End If
                             ' Valid stays True when no multi-dosage rows match, so the dosage cell
                             ' is empty in that case.
                             If (Valid = True) Then
-                                sbPrescDetails.AppendLine("<td class='TableData'>" & strfrequency & "</td>")
+                                sbPrescDetails.AppendLine("<td class='TableData'>" & strdose & "</td>")
                             Else
                                 sbPrescDetails.AppendLine("<td class='TableData'>" & Dosage & "</td>")
                             End If
@@ -209,7 +209,7 @@ Partial Class EMR_PrintPreview
 
                             ' For multi-frequency orders, the per-dose quantity lines fill the
                             ' Frequency column.
-                            sbPrescDetails.AppendLine("<td class='TableData'>" & strquantity & "</td>")
+                            sbPrescDetails.AppendLine("<td class='TableData'>" & strfrequency & "</td>")
                         Else
                             sbPrescDetails.AppendLine("<td class='TableData'>" & Dosage & "</td>")
 
