@@ -29,7 +29,7 @@ Partial Public Class EMR_PrintPreview
         Dim strHtml As New StringBuilder
         Dim genFunction As New GenFunction
         Dim count As Integer
-        Dim HistoryFound = ""
+        Dim strPdfFormat = ""
 
         Dim MyFileStream As FileStream
         Dim MyReader As StreamReader
@@ -43,7 +43,7 @@ Partial Public Class EMR_PrintPreview
 
         strHtml.Append("")
         count = 0
-        HistoryFound = "N"
+        strPdfFormat = "N"
 
 
         Try
@@ -63,7 +63,7 @@ Partial Public Class EMR_PrintPreview
             PatientDetails(strTemplate)
 
             If strTemplate.IndexOf("PDFFORMAT") > 0 Then
-                HistoryFound = "Y"
+                strPdfFormat = "Y"
             End If
 
             'Doctor Details
@@ -235,7 +235,7 @@ Partial Public Class EMR_PrintPreview
             strHtml.Clear()
 
             PrintAreaDiv.InnerHtml = strTemplate
-            If HistoryFound = "Y" Then
+            If strPdfFormat = "Y" Then
                 'Create and Download PDF
                 Dim objPDF As PDFGenerator = New PDFGenerator()
 
