@@ -37,7 +37,7 @@ Partial Public Class EMR_PrintPreview
         Dim dtrowdate As Date = Nothing
         Dim dtdata As DataTable
         Dim dtdataPhysio As DataTable
-        Dim dtdataTreatment As DataTable
+        Dim dtdataDiagnosis As DataTable
         Try
             spTitle.InnerText = ""
             divtitle.Visible = False
@@ -279,10 +279,10 @@ Partial Public Class EMR_PrintPreview
             SourceHtml = SourceHtml.Replace("[Details]", sb.ToString())
             sb.Clear()
 
-            dtdataTreatment = objPhysioSch.GetPhysioTherapyDiagnosis(Request("PhysioCode"))
-            If dtdataTreatment IsNot Nothing AndAlso dtdataTreatment.Rows.Count > 0 Then
+            dtdataDiagnosis = objPhysioSch.GetPhysioTherapyDiagnosis(Request("PhysioCode"))
+            If dtdataDiagnosis IsNot Nothing AndAlso dtdataDiagnosis.Rows.Count > 0 Then
                 Dim diagcheck As Integer = 0
-                For Each row1 As DataRow In dtdataTreatment.Rows
+                For Each row1 As DataRow In dtdataDiagnosis.Rows
 
 
                     If diagcheck > 0 Then
