@@ -15,7 +15,7 @@ Partial Public Class EMR_PrintPreview
         Dim dsGynac As New DataTable
         Dim objPatientBll As New PatientBLL
         Dim drCode As String
-        Dim Class_DOB As New GenFunction
+        Dim objGen As New GenFunction
         Dim objDoctor As DoctorDto
         Dim doctorCriteria As Criteria
         Dim objBLLDoctor As DoctorBLL
@@ -28,7 +28,7 @@ Partial Public Class EMR_PrintPreview
 
         Dim content As String = ""
 
-        Dim var As String = ""
+        Dim strMaritalStatus As String = ""
         Dim strMenstrualHistory As String
         Dim strGender As String
         strGender = ""
@@ -37,7 +37,7 @@ Partial Public Class EMR_PrintPreview
         strObMenstrualHistoryHistory.Append("")
         Dim dsGynacGrid As Integer = 1
         Dim LastAttndDate As New Date
-        Dim ToDat As New Date
+        Dim VisitDate As New Date
         Dim FromDat As New Date
         Dim ToDate As New Date
         Try
@@ -52,7 +52,7 @@ Partial Public Class EMR_PrintPreview
             ' Catch.
             content = Server.HtmlDecode(myreader.ReadToEnd())
             myreader.Close()
-            Class_DOB.HospitalInformation(content, "")
+            objGen.HospitalInformation(content, "")
 
             content = content.Replace("[TITLE]", "Gynecology Summary")
 
@@ -134,8 +134,8 @@ Partial Public Class EMR_PrintPreview
             ' [DoVisit] is filled only when a VisitDate is supplied. It is re-rendered in
             ' dd/MM/yyyy form after parsing.
             If Request("VisitDate") <> Nothing AndAlso Request("VisitDate") <> "" Then
-                Class_DOB.ConvertToDate(Request("VisitDate"), ToDat, "dd/MM/yyyy")
-                content = content.Replace("[DoVisit]", ToDat.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture))
+                objGen.ConvertToDate(Request("VisitDate"), VisitDate, "dd/MM/yyyy")
+                content = content.Replace("[DoVisit]", VisitDate.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture))
             Else
                 content = content.Replace("[DoVisit]", "")
             End If
@@ -143,8 +143,8 @@ Partial Public Class EMR_PrintPreview
             ' There are three modes: DSEARCH reads a range from FromD and ToD, VIEWALL lists every
             ' visit, and anything else loads one visit by visit number and opnkey.
             If Request("EntryFrom") = "DSEARCH" Then
-                Class_DOB.ConvertToDate(Request("FromD"), FromDat, "dd/MM/yyyy")
-                Class_DOB.ConvertToDate(Request("ToD"), ToDate, "dd/MM/yyyy")
+                objGen.ConvertToDate(Request("FromD"), FromDat, "dd/MM/yyyy")
+                objGen.ConvertToDate(Request("ToD"), ToDate, "dd/MM/yyyy")
                 dsGynac = gynacBLL.GetGynacDataByDate(ptno, FromDat, ToDate, docode)
             ElseIf Request("EntryFrom") = "VIEWALL" Then
                 ' All-visits mode passes Date.MinValue for both bounds instead of a range. Keep
@@ -214,11 +214,11 @@ Partial Public Class EMR_PrintPreview
                     ' when every gynecology field below it is null.
                     strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Gynecology History</div></td></tr>")
                     If Not IsDBNull(dsGynac.Rows(k).Item("MS_CODE")) Then
-                        var = ""
+                        strMaritalStatus = ""
                         ' IIf evaluates both of its arms, so GetMarritalstatus runs twice for
                         ' every row with an MS_CODE. A DBNull result prints as an empty value.
-                        var = CStr(IIf(IsDBNull(gynacBLL.GetMarritalstatus(CStr(dsGynac.Rows(k).Item("MS_CODE")))), "", gynacBLL.GetMarritalstatus(CStr(dsGynac.Rows(k).Item("MS_CODE")))))
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>Marital Status</td><td>:</td><td>" & HtmlText(var) & "</td></tr>")
+                        strMaritalStatus = CStr(IIf(IsDBNull(gynacBLL.GetMarritalstatus(CStr(dsGynac.Rows(k).Item("MS_CODE")))), "", gynacBLL.GetMarritalstatus(CStr(dsGynac.Rows(k).Item("MS_CODE")))))
+                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>Marital Status</td><td>:</td><td>" & HtmlText(strMaritalStatus) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("MENSUS")) Then
                         strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Mensus</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("MENSUS")) & "</td></tr>")
