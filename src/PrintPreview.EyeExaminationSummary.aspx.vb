@@ -22,7 +22,7 @@ Partial Public Class EMR_PrintPreview
         Dim InsuranceBLL As New InsuranceBLL
         Dim PatientBLL As New PatientBLL
         Dim HospitalBuilder As New HospitalBLL
-        Dim HospitalInfo As New DataTable
+        Dim PatientInfo As New DataTable
 
         Dim InsuranceList As String = ""
         Dim DoctorInfo As New DataTable
@@ -42,7 +42,7 @@ Partial Public Class EMR_PrintPreview
 
             RunScript("$('#divDashboard').find('br').remove();", True)
 
-            HospitalInfo = PatientBLL.GetPatientById(Request("Pt_No"), "", "", "", "")
+            PatientInfo = PatientBLL.GetPatientById(Request("Pt_No"), "", "", "", "")
 
             Dim OpConsultBLL As New OpConsultBLL
             Dim OpConsultDto As New OpConsultDto
@@ -50,7 +50,7 @@ Partial Public Class EMR_PrintPreview
             DoctorInfo = DoctorBLL.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
             If DoctorInfo.Rows.Count = 0 Then DoctorInfo.Rows.Add(DoctorInfo.NewRow())
 
-            If HospitalInfo.Rows.Count > 0 Then
+            If PatientInfo.Rows.Count > 0 Then
 
                 GenSettings.HospitalInformation(htmlTemplate, "")
 
@@ -61,28 +61,28 @@ Partial Public Class EMR_PrintPreview
 
                 End If
 
-                htmlTemplate = htmlTemplate.Replace("[PatientID]", HospitalInfo.Rows(0)("PT_NO"))
-                htmlTemplate = htmlTemplate.Replace("[PatientName]", Server.HtmlEncode(StrConv(HospitalInfo.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)))
+                htmlTemplate = htmlTemplate.Replace("[PatientID]", PatientInfo.Rows(0)("PT_NO"))
+                htmlTemplate = htmlTemplate.Replace("[PatientName]", Server.HtmlEncode(StrConv(PatientInfo.Rows(0)("PTC_PTNAME"), VbStrConv.ProperCase)))
 
-                If Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD1")) And Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD2")) Then
-                    htmlTemplate = htmlTemplate.Replace("[Address1]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD1").ToString & "," & HospitalInfo.Rows(0)("PTC_LOADD2").ToString))
+                If Not IsDBNull(PatientInfo.Rows(0)("PTC_LOADD1")) And Not IsDBNull(PatientInfo.Rows(0)("PTC_LOADD2")) Then
+                    htmlTemplate = htmlTemplate.Replace("[Address1]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_LOADD1").ToString & "," & PatientInfo.Rows(0)("PTC_LOADD2").ToString))
                 Else
-                    htmlTemplate = htmlTemplate.Replace("[Address1]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD1").ToString & HospitalInfo.Rows(0)("PTC_LOADD2").ToString))
+                    htmlTemplate = htmlTemplate.Replace("[Address1]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_LOADD1").ToString & PatientInfo.Rows(0)("PTC_LOADD2").ToString))
                 End If
 
-                If Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD3")) And Not IsDBNull(HospitalInfo.Rows(0)("PTC_LOADD4")) Then
-                    htmlTemplate = htmlTemplate.Replace("[Address2]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD3").ToString & "," & HospitalInfo.Rows(0)("PTC_LOADD4").ToString))
+                If Not IsDBNull(PatientInfo.Rows(0)("PTC_LOADD3")) And Not IsDBNull(PatientInfo.Rows(0)("PTC_LOADD4")) Then
+                    htmlTemplate = htmlTemplate.Replace("[Address2]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_LOADD3").ToString & "," & PatientInfo.Rows(0)("PTC_LOADD4").ToString))
                 Else
-                    htmlTemplate = htmlTemplate.Replace("[Address2]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOADD3").ToString & HospitalInfo.Rows(0)("PTC_LOADD4").ToString))
+                    htmlTemplate = htmlTemplate.Replace("[Address2]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_LOADD3").ToString & PatientInfo.Rows(0)("PTC_LOADD4").ToString))
 
                 End If
 
-                htmlTemplate = htmlTemplate.Replace("[Sex]", GetGender(HospitalInfo.Rows(0)("PTC_SEX")))
-                htmlTemplate = htmlTemplate.Replace("[Age]", HospitalInfo.Rows(0)("PtAge"))
-                If IsDBNull(HospitalInfo.Rows(0)("PTD_DOB")) Then
+                htmlTemplate = htmlTemplate.Replace("[Sex]", GetGender(PatientInfo.Rows(0)("PTC_SEX")))
+                htmlTemplate = htmlTemplate.Replace("[Age]", PatientInfo.Rows(0)("PtAge"))
+                If IsDBNull(PatientInfo.Rows(0)("PTD_DOB")) Then
                     htmlTemplate = htmlTemplate.Replace("[DOB]", "")
                 Else
-                    htmlTemplate = htmlTemplate.Replace("[DOB]", CDate(HospitalInfo.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture))
+                    htmlTemplate = htmlTemplate.Replace("[DOB]", CDate(PatientInfo.Rows(0)("PTD_DOB")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture))
 
                 End If
 
@@ -92,10 +92,10 @@ Partial Public Class EMR_PrintPreview
                     htmlTemplate = htmlTemplate.Replace("[DoVisit]", "")
                 End If
 
-                htmlTemplate = htmlTemplate.Replace("[Home]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_LOPHONE").ToString))
-                htmlTemplate = htmlTemplate.Replace("[Work]", HospitalInfo.Rows(0)("PT_NO"))
-                htmlTemplate = htmlTemplate.Replace("[Email]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_EMAIL").ToString))
-                htmlTemplate = htmlTemplate.Replace("[Mobile]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_MOBILE").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Home]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_LOPHONE").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Work]", PatientInfo.Rows(0)("PT_NO"))
+                htmlTemplate = htmlTemplate.Replace("[Email]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_EMAIL").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Mobile]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_MOBILE").ToString))
 
                 htmlTemplate = htmlTemplate.Replace("[DoctorName]", DoctorInfo.Rows(0)("SalutAlias").ToString & " " & DoctorInfo.Rows(0)("DocName").ToString)
                 htmlTemplate = htmlTemplate.Replace("[DSALU]", DoctorInfo.Rows(0)("SalutAlias").ToString)
@@ -111,31 +111,31 @@ Partial Public Class EMR_PrintPreview
                 htmlTemplate = htmlTemplate.Replace("[DocQualification]", DoctorInfo.Rows(0)("DocQualification").ToString)
                 htmlTemplate = htmlTemplate.Replace("[Speciality]", DoctorInfo.Rows(0)("DocSpeciality").ToString)
 
-                htmlTemplate = htmlTemplate.Replace("[SourceOfInromation]", Server.HtmlEncode(HospitalInfo.Rows(0)("SOURCEOFINFORMATION").ToString))
+                htmlTemplate = htmlTemplate.Replace("[SourceOfInromation]", Server.HtmlEncode(PatientInfo.Rows(0)("SOURCEOFINFORMATION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Nationality]", Server.HtmlEncode(HospitalInfo.Rows(0)("PTC_NATIONALITY").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Nationality]", Server.HtmlEncode(PatientInfo.Rows(0)("PTC_NATIONALITY").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Religion]", Server.HtmlEncode(HospitalInfo.Rows(0)("RELIGION").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Religion]", Server.HtmlEncode(PatientInfo.Rows(0)("RELIGION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Region]", Server.HtmlEncode(HospitalInfo.Rows(0)("REGION").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Region]", Server.HtmlEncode(PatientInfo.Rows(0)("REGION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Occupation]", Server.HtmlEncode(HospitalInfo.Rows(0)("OCCUPATION").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Occupation]", Server.HtmlEncode(PatientInfo.Rows(0)("OCCUPATION").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[MStatus]", Server.HtmlEncode(HospitalInfo.Rows(0)("MARRITALSTATUS").ToString))
+                htmlTemplate = htmlTemplate.Replace("[MStatus]", Server.HtmlEncode(PatientInfo.Rows(0)("MARRITALSTATUS").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[NextKin]", Server.HtmlEncode(HospitalInfo.Rows(0)("NEXTOFKIN").ToString))
+                htmlTemplate = htmlTemplate.Replace("[NextKin]", Server.HtmlEncode(PatientInfo.Rows(0)("NEXTOFKIN").ToString))
 
-                htmlTemplate = htmlTemplate.Replace("[Relation]", Server.HtmlEncode(HospitalInfo.Rows(0)("KINRELATION").ToString))
+                htmlTemplate = htmlTemplate.Replace("[Relation]", Server.HtmlEncode(PatientInfo.Rows(0)("KINRELATION").ToString))
 
                 htmlTemplate = htmlTemplate.Replace("[PrintDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture))
 
-                Dim Today As String
-                If IsDBNull(HospitalInfo.Rows(0)("PTD_DATE")) Then
-                    Today = ""
+                Dim RegDate As String
+                If IsDBNull(PatientInfo.Rows(0)("PTD_DATE")) Then
+                    RegDate = ""
                 Else
-                    Today = CDate(HospitalInfo.Rows(0)("PTD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+                    RegDate = CDate(PatientInfo.Rows(0)("PTD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
                 End If
-                htmlTemplate = htmlTemplate.Replace("[RegDate]", Today)
+                htmlTemplate = htmlTemplate.Replace("[RegDate]", RegDate)
 
                 htmlTemplate = htmlTemplate.Replace("[UserName]", StrConv(Session("UserName"), VbStrConv.ProperCase))
 
