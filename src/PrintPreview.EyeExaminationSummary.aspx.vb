@@ -86,7 +86,7 @@ Partial Public Class EMR_PrintPreview
 
                 End If
 
-                If CStr(Request("VisitDate")).Trim.Length > 0 Then
+                If Request("VisitDate").Trim.Length > 0 Then
                     htmlTemplate = htmlTemplate.Replace("[DoVisit]", Server.HtmlEncode(Request("VisitDate")))
                 Else
                     htmlTemplate = htmlTemplate.Replace("[DoVisit]", "")

@@ -264,10 +264,7 @@ Cont:
 
         sb.AppendLine("</table>")
 
-        Dim loadHtml As Object
-        loadHtml = sb.ToString
-
-        Return loadHtml
+        Return sb.ToString
 
     End Function
 

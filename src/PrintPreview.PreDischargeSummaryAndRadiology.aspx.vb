@@ -262,7 +262,7 @@ Partial Class EMR_PrintPreview
                         strRtfText = strRtfText & "    <span class='TValue'>" & Server.HtmlEncode(Trim(resultdataTable.Rows(0)("DoctorViewRemarks"))) & "</span> "
                     End If
                     If Not IsDBNull(resultdataTable.Rows(0)("PatientInformRemarks")) Then
-                        If strRtfText.ToString.Length > 0 Then
+                        If strRtfText.Length > 0 Then
                             strRtfText = strRtfText & "<br/>"
                         End If
                         strRtfText = strRtfText & "    <span class='TLabel'>Patient Informed Remarks</span> "
