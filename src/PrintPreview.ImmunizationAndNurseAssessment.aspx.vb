@@ -16,7 +16,7 @@ Partial Public Class EMR_PrintPreview
     Private Sub LoadImmunizationDetails()
         Dim objImmBLL As New ImmunizationBLL
         Dim dtImmList As New DataTable
-        Dim strVachileName As String = ""
+        Dim strHtml As String = ""
         Dim objstrBuilder As New StringBuilder
         Dim previousAge As String = ""
         Dim objGenFunction As New GenFunction
@@ -27,26 +27,26 @@ Partial Public Class EMR_PrintPreview
             Dim htmlPath As String = Server.MapPath("~") + "\html\"
             Dim doc3 As New System.IO.FileInfo(htmlPath & "ImmunizationSlip.html")
             reader = doc3.OpenText
-            strVachileName = Server.HtmlDecode(reader.ReadToEnd())
+            strHtml = Server.HtmlDecode(reader.ReadToEnd())
             reader.Close()
-            objGenFunction.HospitalInformation(strVachileName)
-            PatientDetails(strVachileName)
+            objGenFunction.HospitalInformation(strHtml)
+            PatientDetails(strHtml)
             Dim objDoctor As New DoctorDto
             Dim objDoctorBLL As New DoctorBLL
             Dim objCriteria As New Criteria
             If Request("Docode") <> Nothing Then
                 objCriteria.Add("DoCode", "=", Request("Docode"))
                 objDoctor = If(objDoctorBLL.Retrieve(objCriteria).ElementAtOrDefault(0), New DoctorDto)
-                strVachileName = strVachileName.Replace("[DoctorName]", objDoctor.DocName.ToString)
-                strVachileName = strVachileName.Replace("[DocQualification]", objDoctor.DocQualification.ToString)
-                strVachileName = strVachileName.Replace("[Speciality]", objDoctor.Speciality.ToString)
+                strHtml = strHtml.Replace("[DoctorName]", objDoctor.DocName.ToString)
+                strHtml = strHtml.Replace("[DocQualification]", objDoctor.DocQualification.ToString)
+                strHtml = strHtml.Replace("[Speciality]", objDoctor.Speciality.ToString)
             End If
-            Dim dateformat As New Date
+            Dim visitDate As New Date
             If Request("VisitDate") <> Nothing AndAlso Request("VisitDate") <> "" Then
-                objGenFunction.ConvertToDate(Request("VisitDate"), dateformat, "dd/MM/yyyy")
-                strVachileName = strVachileName.Replace("[DoVisit]", dateformat.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                objGenFunction.ConvertToDate(Request("VisitDate"), visitDate, "dd/MM/yyyy")
+                strHtml = strHtml.Replace("[DoVisit]", visitDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
             Else
-                strVachileName = strVachileName.Replace("[DoVisit]", "")
+                strHtml = strHtml.Replace("[DoVisit]", "")
             End If
             objstrBuilder.Clear()
             Dim objStringWriter As New StringWriter()
@@ -86,9 +86,9 @@ Partial Public Class EMR_PrintPreview
                 Next
                 objstrBuilder.AppendLine("</table>")
             End If
-            strVachileName = strVachileName.Replace("[Details]", objstrBuilder.ToString)
+            strHtml = strHtml.Replace("[Details]", objstrBuilder.ToString)
             objstrBuilder.Clear()
-            PrintAreaDiv.InnerHtml = strVachileName
+            PrintAreaDiv.InnerHtml = strHtml
         Catch ex As Exception
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message _
             & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex)
@@ -112,7 +112,7 @@ Partial Public Class EMR_PrintPreview
         Dim objGenFun As GenFunction
         Dim objVitalsBLL As VitalsBLL
         Dim strBuilder As StringBuilder
-        Dim dateformat As New Date
+        Dim visitDate As New Date
         Dim strPdfFormat As String
         Dim doApproveDocode As String
         Dim html As String
@@ -169,8 +169,8 @@ Partial Public Class EMR_PrintPreview
             End If
 
             If Request("VisitDate") <> Nothing AndAlso Request("VisitDate") <> "" Then
-                objGenFun.ConvertToDate(Request("VisitDate"), dateformat, "dd/MM/yyyy")
-                strActualHtml = strActualHtml.Replace("[DoVisit]", dateformat.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
+                objGenFun.ConvertToDate(Request("VisitDate"), visitDate, "dd/MM/yyyy")
+                strActualHtml = strActualHtml.Replace("[DoVisit]", visitDate.ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture))
             Else
                 strActualHtml = strActualHtml.Replace("[DoVisit]", "")
             End If
