@@ -36,9 +36,9 @@ Partial Class EMR_PrintPreview
 
         Try
             spTitle.InnerText = "Pre-Discharge Summary"
-            Dim TimePath As String
-            TimePath = Server.MapPath("~") & "\html\"
-            Dim templateFile As FileInfo = New FileInfo(TimePath & "PreDischargeSummaryPreview.html")
+            Dim TemplatePath As String
+            TemplatePath = Server.MapPath("~") & "\html\"
+            Dim templateFile As FileInfo = New FileInfo(TemplatePath & "PreDischargeSummaryPreview.html")
             objFileReader = templateFile.OpenText()
             strTemplate = Server.HtmlDecode(objFileReader.ReadToEnd())
             objFileReader.Close()
