@@ -25,8 +25,8 @@ Partial Public Class EMR_PrintPreview
         Try
             spTitle.InnerText = "Immunization"
             Dim htmlPath As String = Server.MapPath("~") + "\html\"
-            Dim doc3 As New System.IO.FileInfo(htmlPath & "ImmunizationSlip.html")
-            reader = doc3.OpenText
+            Dim templateFile As New System.IO.FileInfo(htmlPath & "ImmunizationSlip.html")
+            reader = templateFile.OpenText
             strHtml = Server.HtmlDecode(reader.ReadToEnd())
             reader.Close()
             objGenFunction.HospitalInformation(strHtml)
@@ -143,8 +143,8 @@ Partial Public Class EMR_PrintPreview
             objHospitalSettingsDto = objSettingsBLL.GetHospitalSettings()
             spTitle.InnerText = "Assessment Summary"
             Dim htmlPath As String = Server.MapPath("~") + "\html\"
-            Dim doc3 As New System.IO.FileInfo(htmlPath & "NurseAssessment.html")
-            reader = doc3.OpenText
+            Dim templateFile As New System.IO.FileInfo(htmlPath & "NurseAssessment.html")
+            reader = templateFile.OpenText
             strActualHtml = Server.HtmlDecode(reader.ReadToEnd())
             If strActualHtml.IndexOf("PDFFORMAT") > 0 Then
                 strPdfFormat = "Y"
@@ -180,12 +180,12 @@ Partial Public Class EMR_PrintPreview
             Dim objHtmlTextWriter As New HtmlTextWriter(objStringWriter)
 
             dtAssessment.Clear()
-            Dim dsAssessmentItems As String = ""
+            Dim strAssessmentItems As String = ""
 
 
-            dsAssessmentItems = objCare.EMR_NursesAssessment(Request("pt_no"), doApproveDocode, Request("opn_key"), Request("Mhcode"), Request("CModule"), Request("VisitNo"), Request("VisitDate"), Request("EntryFrom"), Request("FromPrint"))
+            strAssessmentItems = objCare.EMR_NursesAssessment(Request("pt_no"), doApproveDocode, Request("opn_key"), Request("Mhcode"), Request("CModule"), Request("VisitNo"), Request("VisitDate"), Request("EntryFrom"), Request("FromPrint"))
 
-            strActualHtml = strActualHtml.Replace("[Details]", dsAssessmentItems)
+            strActualHtml = strActualHtml.Replace("[Details]", strAssessmentItems)
             strBuilder.Clear()
             PrintAreaDiv.InnerHtml = strActualHtml
             If strPdfFormat = "Y" Then
