@@ -26,7 +26,7 @@ Partial Public Class EMR_PrintPreview
 
         Dim InsuranceList As String = ""
         Dim DoctorInfo As New DataTable
-        Dim GenSettings As New GenFunction
+        Dim objGen As New GenFunction
         Try
 
             spTitle.InnerText = ""
@@ -52,7 +52,7 @@ Partial Public Class EMR_PrintPreview
 
             If PatientInfo.Rows.Count > 0 Then
 
-                GenSettings.HospitalInformation(htmlTemplate, "")
+                objGen.HospitalInformation(htmlTemplate, "")
 
                 If CDbl(Request("er")) = 1 Then
                     htmlTemplate = htmlTemplate.Replace("[Patient Treatment Summary]", "Emergency Record")

@@ -26,7 +26,7 @@ Partial Public Class EMR_PrintPreview
         Dim sb As New StringBuilder()
         Dim oIPPresBll As New IPPrescriptionBLL()
         Dim dtIPData As New DataTable()
-        Dim _tempString As String = ""
+        Dim strTemplate As String = ""
         Dim oGenFunction As New GenFunction()
 
         Dim dtMultiDosage As New DataTable()
@@ -39,7 +39,7 @@ Partial Public Class EMR_PrintPreview
         finfo = New FileInfo(rootPath & "IpInvestigationSlip.html")
 
         Dim oReader As StreamReader = finfo.OpenText()
-        _tempString = Server.HtmlDecode(oReader.ReadToEnd())
+        strTemplate = Server.HtmlDecode(oReader.ReadToEnd())
         oReader.Close()
         sb.AppendLine("<table class='TableData' style='width:100%;'>")
 

@@ -301,11 +301,11 @@ Partial Public Class EMR_PrintPreview
             PrintAreaDiv.InnerHtml = strhtml
             Dim fileName As String
             If IsPdf = "Y" Then
-                Dim objPdfProperties = New PDFGenerator()
-                objPdfProperties.SourceHtmlString = strhtml
+                Dim objPdfGen = New PDFGenerator()
+                objPdfGen.SourceHtmlString = strhtml
                 fileName = "Prescription_" + Request("pt_no") + ".pdf"
-                objPdfProperties.GenerateAndDownloadPdf(fileName, False, False)
-                Dim pdfmessage = objPdfProperties.ErrorString
+                objPdfGen.GenerateAndDownloadPdf(fileName, False, False)
+                Dim pdfmessage = objPdfGen.ErrorString
                 If Trim(pdfmessage).Length > 0 Then
                     objGen.AddToLogFile("GraphicalAssessment:" & pdfmessage, Nothing, "", "")
                     Throw New Exception(pdfmessage)
