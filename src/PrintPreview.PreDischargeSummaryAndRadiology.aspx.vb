@@ -11,10 +11,10 @@ Partial Class EMR_PrintPreview
 
     Public Function LoadPreDischargeSummary()
         Dim objClinicalSummaryBLL As New ClinicalSummaryBLL
-        Dim dtClinicalSummary As DataTable
+        Dim dtSummaryFields As DataTable
         Dim strTemplate As String
         Dim objGenFunction As New GenFunction
-        dtClinicalSummary = New DataTable
+        dtSummaryFields = New DataTable
         Dim objIPConsultBLL As IPConsultBLL
         Dim objIPConsultDto As IPConsultDto
         Dim invBLL As IPInvestigationBLL
@@ -66,25 +66,25 @@ Partial Class EMR_PrintPreview
             Dim queryWriter = New IO.StringWriter()
             Dim htmlWriter = New HtmlTextWriter(queryWriter)
 
-            dtClinicalSummary.Clear()
+            dtSummaryFields.Clear()
             If Request("CvSlno") <> "" Then
                 CvSlno = Request("CvSlno")
             Else
                 CvSlno = Request("TrSlno")
             End If
 
-            dtClinicalSummary = objClinicalSummaryBLL.ClinicalSummaryTemplate()
+            dtSummaryFields = objClinicalSummaryBLL.ClinicalSummaryTemplate()
             dtCS = objClinicalSummaryBLL.GetClinicalSummary(Request("IPNo"), Request("DoCode"), Request("pt_no"), CvSlno, Request("OpnKey"))
 
-            nCtr = dtClinicalSummary.Rows.Count
-            If Not dtClinicalSummary Is Nothing AndAlso dtClinicalSummary.Rows.Count > 0 Then
+            nCtr = dtSummaryFields.Rows.Count
+            If Not dtSummaryFields Is Nothing AndAlso dtSummaryFields.Rows.Count > 0 Then
                 strClinicalSummary.AppendLine("<table class='TableData' style='width:100%;'>")
-                For kIndex As Integer = 0 To dtClinicalSummary.Rows.Count - 1
+                For kIndex As Integer = 0 To dtSummaryFields.Rows.Count - 1
                     If dtCS.Rows.Count > 0 Then
-                        If Not IsDBNull(dtCS.Rows(0)(dtClinicalSummary.Rows(kIndex)("DTC_PREDISDBCOULMNNAME"))) Then
+                        If Not IsDBNull(dtCS.Rows(0)(dtSummaryFields.Rows(kIndex)("DTC_PREDISDBCOULMNNAME"))) Then
                             strClinicalSummary.AppendLine("<tr>")
-                            strClinicalSummary.AppendLine("<td style='font-weight: bold;width: 36%;'>" & dtClinicalSummary.Rows(kIndex).Item("DTC_DISPLAYDESC") & "</td>")
-                            strClinicalSummary.AppendLine("<td>: " & Server.HtmlEncode(dtCS.Rows(0)(dtClinicalSummary.Rows(kIndex)("DTC_PREDISDBCOULMNNAME")).ToString.Trim) & "</td>")
+                            strClinicalSummary.AppendLine("<td style='font-weight: bold;width: 36%;'>" & dtSummaryFields.Rows(kIndex).Item("DTC_DISPLAYDESC") & "</td>")
+                            strClinicalSummary.AppendLine("<td>: " & Server.HtmlEncode(dtCS.Rows(0)(dtSummaryFields.Rows(kIndex)("DTC_PREDISDBCOULMNNAME")).ToString.Trim) & "</td>")
                             strClinicalSummary.AppendLine("</tr>")
                         End If
                     End If
