@@ -26,7 +26,7 @@ Partial Public Class EMR_PrintPreview
         Dim sb As New StringBuilder()
         Dim oIPPresBll As New IPPrescriptionBLL()
         Dim dtIPData As New DataTable()
-        Dim _tempString As String = ""
+        Dim strTemplate As String = ""
         Dim oGenFunction As New GenFunction()
 
         Dim dtMultiDosage As New DataTable()
@@ -39,7 +39,7 @@ Partial Public Class EMR_PrintPreview
         finfo = New FileInfo(rootPath & "IpInvestigationSlip.html")
 
         Dim oReader As StreamReader = finfo.OpenText()
-        _tempString = Server.HtmlDecode(oReader.ReadToEnd())
+        strTemplate = Server.HtmlDecode(oReader.ReadToEnd())
         oReader.Close()
         sb.AppendLine("<table class='TableData' style='width:100%;'>")
 
@@ -227,17 +227,17 @@ Cont:
                         ' Continue and 5 Stat. A null or any other code leaves the cell empty.
                         Dim _status As String = ""
                         If Not IsDBNull(dr("Status")) Then
-                            If dr("Status") = 2 Then
+                            If dr("Status") = enumStatus.Continue Then
                                 _status = "Continue"
 
-                            ElseIf dr("Status") = 1 Then
+                            ElseIf dr("Status") = enumStatus.Stop Then
                                 _status = "Stop"
 
-                            ElseIf dr("Status") = 3 Then
+                            ElseIf dr("Status") = enumStatus.StopAfterCourse Then
                                 _status = "Stop After Course"
-                            ElseIf dr("Status") = 4 Then
+                            ElseIf dr("Status") = enumStatus.StatAndContinue Then
                                 _status = "Stat & Continue"
-                            ElseIf dr("Status") = 5 Then
+                            ElseIf dr("Status") = enumStatus.Stat Then
                                 _status = "Stat"
                             Else
                                 _status = ""
@@ -264,10 +264,7 @@ Cont:
 
         sb.AppendLine("</table>")
 
-        Dim loadHtml As Object
-        loadHtml = sb.ToString
-
-        Return loadHtml
+        Return sb.ToString
 
     End Function
 
