@@ -89,13 +89,13 @@ Public Class PatientFileLabAndRadiologyTests
 
         ' A biopsy without its report after one with it, and a report written in two parts: each
         ' report once, both parts. Picked procedures: only those, or none when none match.
-        Dim lab16 = "Page=LAB&DoCode=TD1&VisitNo=4T1&VisitDate=16/09/2025&PT_NO=TP1&Fdate=16/09/2025&Tdate=16/09/2025&ViewType=G"
-        html = client.GetText(lab16)
+        Dim labBiopsyDay = "Page=LAB&DoCode=TD1&VisitNo=4T1&VisitDate=16/09/2025&PT_NO=TP1&Fdate=16/09/2025&Tdate=16/09/2025&ViewType=G"
+        html = client.GetText(labBiopsyDay)
         Assert.That(html.IndexOf("LN-970001"), [Is].GreaterThan(0).And.EqualTo(html.LastIndexOf("LN-970001")))
         Assert.That(html, Does.Contain("Marrow part one: cellular.").And.Contain("Marrow part two: no blasts."))
-        html = client.GetText(lab16 & "&pdcode=16FH1&Bmcslno=970001")
+        html = client.GetText(labBiopsyDay & "&pdcode=16FH1&Bmcslno=970001")
         Assert.That(html, Does.Contain("LN-970001").And.Not.Contain("Marrow part"))
-        html = client.GetText(lab16 & "&pdcode=16FH9&Bmcslno=970001")
+        html = client.GetText(labBiopsyDay & "&pdcode=16FH9&Bmcslno=970001")
         Assert.That(html, Does.Contain("Marta Lopez").And.Not.Contain("LN-970001"))
     End Sub
 
