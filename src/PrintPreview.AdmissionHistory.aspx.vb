@@ -41,7 +41,6 @@ Partial Public Class EMR_PrintPreview
 
         Dim sAdmittingDoc As String = ""
 
-        strHtml.Append("")
         count = 0
         strPdfFormat = "N"
 

@@ -405,7 +405,7 @@ Partial Class EMR_PrintPreview
                                 htmlStr.AppendLine("</tr>")
                             End If
 
-                            Dim bPhyExam As Boolean = False
+                            Dim bShowSection As Boolean = False
 
                             htmlStr.AppendLine("<tr>")
                             htmlStr.AppendLine("<td colspan='4' style='color: #2196f3; font-size: larger;font-weight: bold;'>Physical Exam</td>")
@@ -522,79 +522,79 @@ Partial Class EMR_PrintPreview
                                 htmlStr.AppendLine("</tr>")
                             End If
 
-                            bPhyExam = False
+                            bShowSection = False
 
                             If Not IsDBNull(ANTROW("US_DATE")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_GESTAGE")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_AMNOFLUID")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_PRESENTATION")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("ANC_MATURITY")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_PLASANTA")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_BPD")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_FL")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_AC")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_EFW")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_CRL")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_PL")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_GS")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_YS")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_NT")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_HC")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_AFI")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_FH")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("ANC_DOPPLER")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("ANC_RATIO")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("ANC_ECTOPIC")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_COMMENTS")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("US_GENDER")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
 
-                            If bPhyExam = True Then
+                            If bShowSection = True Then
 
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td colspan='4' style='color: #2196f3; font-size: larger;font-weight: bold;'>Ultra Sound</td>")
@@ -747,22 +747,22 @@ Partial Class EMR_PrintPreview
 
                             End If
 
-                            bPhyExam = False
+                            bShowSection = False
 
                             If Not IsDBNull(ANTROW("DA_ASSESS")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("AND_PELVICASESDATE")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("DA_ANTENOTES")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
                             If Not IsDBNull(ANTROW("DA_GENETIC")) Then
-                                bPhyExam = True
+                                bShowSection = True
                             End If
 
-                            If bPhyExam = True Then
+                            If bShowSection = True Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td colspan='4' style='color: #2196f3; font-size: larger;font-weight: bold;'>36 Weeks Delivery Assessment</td>")
                                 htmlStr.AppendLine("</tr>")
@@ -807,112 +807,112 @@ Partial Class EMR_PrintPreview
 
                             End If
 
-                            bPhyExam = False
+                            bShowSection = False
 
                             If Not IsDBNull(ANTROW("DT_SMOKE")) AndAlso ANTROW("DT_SMOKE") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_ALCOHOL")) AndAlso ANTROW("DT_ALCOHOL") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_DRUG")) AndAlso ANTROW("DT_DRUG") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_WORKPLAN")) AndAlso ANTROW("DT_WORKPLAN") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_EXERCISE")) AndAlso ANTROW("DT_EXERCISE") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_COITUS")) AndAlso ANTROW("DT_COITUS") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_REST")) AndAlso ANTROW("DT_REST") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_TRAVEL")) AndAlso ANTROW("DT_TRAVEL") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_PREMATURE")) AndAlso ANTROW("DT_PREMATURE") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_PREGNANCY")) AndAlso ANTROW("DT_PREGNANCY") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_PRENATAL")) AndAlso ANTROW("DT_PRENATAL") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_DENTAL")) AndAlso ANTROW("DT_DENTAL") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("ANC_RSKJVD")) AndAlso ANTROW("ANC_RSKJVD") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_BREASTFEED")) AndAlso ANTROW("DT_BREASTFEED") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_NUTRITION")) AndAlso ANTROW("DT_NUTRITION") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_DIET")) AndAlso ANTROW("DT_DIET") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_BREASTCARE")) AndAlso ANTROW("DT_BREASTCARE") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
 
                             If Not IsDBNull(ANTROW("DT_FMCOUNTS")) AndAlso ANTROW("DT_FMCOUNTS") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
 
                             If Not IsDBNull(ANTROW("DT_PAINRELIEF")) AndAlso ANTROW("DT_PAINRELIEF") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_DELIVERYTYPE")) AndAlso ANTROW("DT_DELIVERYTYPE") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_LABOURSUPP")) AndAlso ANTROW("DT_LABOURSUPP") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_EARLYDISCHARGE")) AndAlso ANTROW("DT_EARLYDISCHARGE") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_CIRCUM")) AndAlso ANTROW("DT_CIRCUM") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("DT_ROOM")) AndAlso ANTROW("DT_ROOM") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
                             If Not IsDBNull(ANTROW("ANC_DTOTHER")) AndAlso ANTROW("ANC_DTOTHER") = "Y" Then
-                                bPhyExam = True
+                                bShowSection = True
 
                             End If
 
-                            If bPhyExam = True Then
+                            If bShowSection = True Then
                                 htmlStr.AppendLine("<tr>")
                                 htmlStr.AppendLine("<td colspan='4' style='color: #2196f3; font-size: larger;font-weight: bold;'>Discussion Topics</td>")
                                 htmlStr.AppendLine("</tr>")
@@ -1721,11 +1721,11 @@ Partial Class EMR_PrintPreview
                     InfertilityPath += "                                   " & dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString() & " cm"
                     InfertilityPath += "                               </td>"
                     Dim dBMI As Double = 0
-                    Dim dHtinmt As Double
+                    Dim dHeightSquared As Double
                     If Val(dtinfert.Rows(iLoop).Item("IFN_WEIGHT").ToString()) > 0 And Val(dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString()) > 0 Then
 
-                        dHtinmt = (((Val(dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString())) / 100) * ((Val(dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString())) / 100))
-                        dBMI = Val(dtinfert.Rows(iLoop).Item("IFN_WEIGHT").ToString()) / dHtinmt
+                        dHeightSquared = (((Val(dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString())) / 100) * ((Val(dtinfert.Rows(iLoop).Item("IFN_HEIGHT").ToString())) / 100))
+                        dBMI = Val(dtinfert.Rows(iLoop).Item("IFN_WEIGHT").ToString()) / dHeightSquared
 
                     End If
                     InfertilityPath += "                               <td style='width: 55%;'>"

@@ -133,23 +133,23 @@ Partial Public Class EMR_PrintPreview
 
             Try
 
-                Dim dirInfo As FileInfo
+                Dim fiTemplate As FileInfo
 
                 Dim ReportPath As String = Server.MapPath("~") & "\html\"
 
                 If Request("Email") = "Y" Then
                     Try
-                        dirInfo = New FileInfo(ReportPath & "CertificateMail.html")
-                        sr = dirInfo.OpenText()
+                        fiTemplate = New FileInfo(ReportPath & "CertificateMail.html")
+                        sr = fiTemplate.OpenText()
                     Catch ex As Exception
-                        dirInfo = New FileInfo(ReportPath & "Certificate.html")
-                        sr = dirInfo.OpenText()
+                        fiTemplate = New FileInfo(ReportPath & "Certificate.html")
+                        sr = fiTemplate.OpenText()
                     End Try
 
 
                 Else
-                    dirInfo = New FileInfo(ReportPath & "Certificate.html")
-                    sr = dirInfo.OpenText()
+                    fiTemplate = New FileInfo(ReportPath & "Certificate.html")
+                    sr = fiTemplate.OpenText()
                 End If
 
                 sHTML = Server.HtmlDecode(sr.ReadToEnd())
@@ -343,10 +343,10 @@ Partial Public Class EMR_PrintPreview
             spTitle.InnerText = ""
             Dim StrHtmlString As String = ""
             Dim sr As StreamReader
-            Dim dirInfo As FileInfo
+            Dim fiTemplate As FileInfo
             Dim ReportPath As String = Server.MapPath("~") & "\html\"
-            dirInfo = New FileInfo(ReportPath & "TreatmentSlip.html")
-            sr = dirInfo.OpenText()
+            fiTemplate = New FileInfo(ReportPath & "TreatmentSlip.html")
+            sr = fiTemplate.OpenText()
             StrHtmlString = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()
 

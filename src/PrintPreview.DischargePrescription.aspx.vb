@@ -38,7 +38,6 @@ Partial Public Class EMR_PrintPreview
         Dim firstDate As DateTime
         Dim secondDate As DateTime
 
-        sbDisch.Append("")
         Dim cnt As Integer = 0
         Dim BLL As New IPDischargeBLL
         Dim dtOtherAdvice As New DataTable
@@ -356,7 +355,6 @@ Partial Public Class EMR_PrintPreview
             ' The builder is reused for diagnoses. Without clearing, the prescription HTML would
             ' repeat inside [Diagnosis].
             sbDisch.Clear()
-            sbDisch.Append("")
 
             '----------------Load Discharge Diagnosis ------------------------------
             Dim diag As New DiagnosisBLL
@@ -406,7 +404,6 @@ Partial Public Class EMR_PrintPreview
             Dim dtoAllergiesCon As New DataTable
             Dim dtOtherall As New DataTable
             sbDisch.Clear()
-            sbDisch.Append("")
             ' The D result fills the Allergic to list and the X result fills Other Allergies.
             dtoAllergiesCon = allergies.RetrieveAsDt(Request("PT_NO"), 50, "D")
             dtOtherall = allergies.RetrieveAsDt(Request("PT_NO"), 50, "X")

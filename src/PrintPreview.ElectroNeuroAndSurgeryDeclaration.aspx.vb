@@ -42,13 +42,10 @@ Partial Class EMR_PrintPreview
         Dim Med As String = ""
 
         Dim genFun As New GenFunction
-        myString.Append("")
         intpage = 0
         Dim bPDFFormat As String = "N"
         Dim dtPatientDetails As New DataTable
         Try
-            Dim dssss As DataSet
-            Dim ddd As String
             sPath = Server.MapPath("~") + "\html\"
 
             Dim file As New System.IO.FileInfo(sPath + "ElectroNeurophysiology.htm")
@@ -196,14 +193,11 @@ Partial Class EMR_PrintPreview
         Dim Med As String = ""
         Dim divhtm As New StringBuilder
         Dim genFun As New GenFunction
-        divhtm.Append("")
         intpage = 0
         Dim bPDFFormat As String = "N"
         Dim dtPatientDetails As New DataTable
         Try
 
-            Dim dssss As DataSet
-            Dim ddd As String
             sPath = Server.MapPath("~") + "\html\"
 
             Dim file As New System.IO.FileInfo(sPath + "SurgeryDeclarationForm.htm")

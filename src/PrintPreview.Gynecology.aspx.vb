@@ -33,8 +33,7 @@ Partial Public Class EMR_PrintPreview
         Dim strGender As String
         strGender = ""
         strMenstrualHistory = ""
-        Dim strObMenstrualHistoryHistory As New StringBuilder
-        strObMenstrualHistoryHistory.Append("")
+        Dim sbVisitDetails As New StringBuilder
         Dim dsGynacGrid As Integer = 1
         Dim LastAttndDate As New Date
         Dim VisitDate As New Date
@@ -162,29 +161,29 @@ Partial Public Class EMR_PrintPreview
                     If Request("EntryFrom") = "DSEARCH" Or Request("EntryFrom") = "VIEWALL" Then
                         ' A null VSD_DATE gives an empty heading, because CDate would throw on
                         ' DBNull.
-                        strObMenstrualHistoryHistory.AppendLine("<br/><br/>" & "<div class='SubText'>" & If(IsDBNull(dsGynac.Rows(k).Item("VSD_DATE")), "", CDate(dsGynac.Rows(k).Item("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div>" & "<br />")
+                        sbVisitDetails.AppendLine("<br/><br/>" & "<div class='SubText'>" & If(IsDBNull(dsGynac.Rows(k).Item("VSD_DATE")), "", CDate(dsGynac.Rows(k).Item("VSD_DATE")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</div>" & "<br />")
                     End If
 
-                    strObMenstrualHistoryHistory.AppendLine("<table style='width:80%;margin-top:10px;'>")
+                    sbVisitDetails.AppendLine("<table style='width:80%;margin-top:10px;'>")
                     ' A field row is written only when its column is non-null. An empty string
                     ' still produces a row with a blank value.
                     If Not IsDBNull(dsGynac.Rows(k).Item("OPC_COMPLAINT")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Complaint </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OPC_COMPLAINT")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Complaint </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OPC_COMPLAINT")) & "</td></tr>")
                     End If
 
                     ' OPC_OUTSIDEINV and CURRMEDI print under these labels. The column-to-label
                     ' pairing exists only here.
                     If Not IsDBNull(dsGynac.Rows(k).Item("OPC_OUTSIDEINV")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>History of Present Complaints </td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OPC_OUTSIDEINV")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>History of Present Complaints </td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OPC_OUTSIDEINV")) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("CURRMEDI")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Past Medical History </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("CURRMEDI")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Past Medical History </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("CURRMEDI")) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("GYC_FINDINGS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Findings </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("GYC_FINDINGS")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Findings </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("GYC_FINDINGS")) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("GYC_MEDICINES")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Medicines </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("GYC_MEDICINES")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Medicines </td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("GYC_MEDICINES")) & "</td></tr>")
                     End If
 
                     ' Every column named in these tests must exist in the table, even when its
@@ -192,123 +191,123 @@ Partial Public Class EMR_PrintPreview
                     ' short-circuit, so all five lookups run. The heading is written only when at
                     ' least one value is present, so an empty Obst History section never prints.
                     If Not IsDBNull(dsGynac.Rows(k).Item("G_VALUE")) Or Not IsDBNull(dsGynac.Rows(k).Item("A_VALUE")) Or Not IsDBNull(dsGynac.Rows(k).Item("P_VALUE")) Or Not IsDBNull(dsGynac.Rows(k).Item("ALIVE")) Or Not IsDBNull(dsGynac.Rows(k).Item("OBST_OTHERS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Obst History</div></td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Obst History</div></td></tr>")
                         If Not IsDBNull(dsGynac.Rows(k).Item("G_VALUE")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>G</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("G_VALUE")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;'>G</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("G_VALUE")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("A_VALUE")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>A</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("A_VALUE")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;'>A</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("A_VALUE")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("P_VALUE")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>P</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("P_VALUE")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;'>P</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("P_VALUE")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("ALIVE")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>Alive</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("ALIVE")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;'>Alive</td><td>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("ALIVE")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("OBST_OTHERS")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Others</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OBST_OTHERS")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Others</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OBST_OTHERS")) & "</td></tr>")
                         End If
                     End If
 
                     ' Unlike the other sections, this heading is always written, so it prints even
                     ' when every gynecology field below it is null.
-                    strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Gynecology History</div></td></tr>")
+                    sbVisitDetails.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Gynecology History</div></td></tr>")
                     If Not IsDBNull(dsGynac.Rows(k).Item("MS_CODE")) Then
                         strMaritalStatus = ""
                         ' IIf evaluates both of its arms, so GetMarritalstatus runs twice for
                         ' every row with an MS_CODE. A DBNull result prints as an empty value.
                         strMaritalStatus = CStr(IIf(IsDBNull(gynacBLL.GetMarritalstatus(CStr(dsGynac.Rows(k).Item("MS_CODE")))), "", gynacBLL.GetMarritalstatus(CStr(dsGynac.Rows(k).Item("MS_CODE")))))
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>Marital Status</td><td>:</td><td>" & HtmlText(strMaritalStatus) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;'>Marital Status</td><td>:</td><td>" & HtmlText(strMaritalStatus) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("MENSUS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Mensus</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("MENSUS")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Mensus</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("MENSUS")) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("LMP")) Then
                         ' The outer null check is what keeps CDate away from DBNull, because IIf
                         ' evaluates both arms even when the test is true. The date is formatted
                         ' with the invariant culture and is not passed through HtmlText.
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td>L M P </td><td>:</td><td>" & IIf(IsDBNull(dsGynac.Rows(k).Item("LMP")), "", CDate(dsGynac.Rows(k).Item("LMP")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td>L M P </td><td>:</td><td>" & IIf(IsDBNull(dsGynac.Rows(k).Item("LMP")), "", CDate(dsGynac.Rows(k).Item("LMP")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & "</td></tr>")
                     End If
 
                     If Not IsDBNull(dsGynac.Rows(k).Item("CONTACEPTION")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Contraception</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("CONTACEPTION")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Contraception</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("CONTACEPTION")) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("PGH_OTHERS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Others</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("PGH_OTHERS")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Others</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("PGH_OTHERS")) & "</td></tr>")
                     End If
 
                     ' Remarks gets its own heading, and that heading is written only when
                     ' SPECIAL_COMMENTS has a value.
                     If Not IsDBNull(dsGynac.Rows(k).Item("SPECIAL_COMMENTS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Remarks</div></td></tr>")
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Remarks</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("SPECIAL_COMMENTS")) & "</td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Remarks</div></td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Remarks</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("SPECIAL_COMMENTS")) & "</td></tr>")
                     End If
                     If Not IsDBNull(dsGynac.Rows(k).Item("LOCALEXAM")) Or Not IsDBNull(dsGynac.Rows(k).Item("PLAN_TREATMENT")) Or Not IsDBNull(dsGynac.Rows(k).Item("OTHER_REPORTS")) Or Not IsDBNull(dsGynac.Rows(k).Item("US_FINDINGS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>History & Findings</div></td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>History & Findings</div></td></tr>")
                         If Not IsDBNull(dsGynac.Rows(k).Item("LOCALEXAM")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Local Exam</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("LOCALEXAM")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Local Exam</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("LOCALEXAM")) & "</td></tr>")
                         End If
 
                         If Not IsDBNull(dsGynac.Rows(k).Item("PLAN_TREATMENT")) Then
                             ' PLAN_TREATMENT is printed under the "Past Surgical History" label.
                             ' The pairing exists only here.
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Past Surgical History</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("PLAN_TREATMENT")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Past Surgical History</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("PLAN_TREATMENT")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("OTHER_REPORTS")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Previous Investigation Reports</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OTHER_REPORTS")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Previous Investigation Reports</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("OTHER_REPORTS")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("US_FINDINGS")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Ultrasound Findings</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("US_FINDINGS")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Ultrasound Findings</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("US_FINDINGS")) & "</td></tr>")
                         End If
                     End If
 
                     ' The Family History heading prints only when at least one of these four
                     ' columns has a value.
                     If Not IsDBNull(dsGynac.Rows(k).Item("DM")) Or Not IsDBNull(dsGynac.Rows(k).Item("HT")) Or Not IsDBNull(dsGynac.Rows(k).Item("MALIGNANCY")) Or Not IsDBNull(dsGynac.Rows(k).Item("FH_OTHERS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Family History</div></td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Family History</div></td></tr>")
                         If Not IsDBNull(dsGynac.Rows(k).Item("DM")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Diabetes Mellitus</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("DM")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Diabetes Mellitus</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("DM")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("HT")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Hypertension</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("HT")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Hypertension</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("HT")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("MALIGNANCY")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Malignancy</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("MALIGNANCY")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Malignancy</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("MALIGNANCY")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("FH_OTHERS")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Others</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("FH_OTHERS")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;vertical-align:top;'>Others</td><td>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("FH_OTHERS")) & "</td></tr>")
                         End If
                     End If
 
                     ' The Social History heading follows the same rule, printing only when at
                     ' least one of these five columns has a value.
                     If Not IsDBNull(dsGynac.Rows(k).Item("BLOOD_DISORDER")) Or Not IsDBNull(dsGynac.Rows(k).Item("BLOOD_GROUP")) Or Not IsDBNull(dsGynac.Rows(k).Item("RH")) Or Not IsDBNull(dsGynac.Rows(k).Item("SMOKING")) Or Not IsDBNull(dsGynac.Rows(k).Item("SH_OTHERS")) Then
-                        strObMenstrualHistoryHistory.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Social History</div></td></tr>")
+                        sbVisitDetails.AppendLine("<tr><td colspan='3'><div class='PrintSubTitle'>Social History</div></td></tr>")
                         If Not IsDBNull(dsGynac.Rows(k).Item("BLOOD_DISORDER")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='vertical-align:top;'>Blood Disorder</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("BLOOD_DISORDER")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='vertical-align:top;'>Blood Disorder</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("BLOOD_DISORDER")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("BLOOD_GROUP")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>Blood Group</td><td style='vertical-align:top;'>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("BLOOD_GROUP")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;'>Blood Group</td><td style='vertical-align:top;'>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("BLOOD_GROUP")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("RH")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='width:25%;'>Rh</td><td style='vertical-align:top;'>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("RH")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='width:25%;'>Rh</td><td style='vertical-align:top;'>:</td><td>" & HtmlText(dsGynac.Rows(k).Item("RH")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("SMOKING")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='vertical-align:top;'>Smoking</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("SMOKING")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='vertical-align:top;'>Smoking</td><td style='vertical-align:top;'>:</td><td  style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("SMOKING")) & "</td></tr>")
                         End If
                         If Not IsDBNull(dsGynac.Rows(k).Item("SH_OTHERS")) Then
-                            strObMenstrualHistoryHistory.AppendLine("<tr><td style='vertical-align:top;'>Others</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("SH_OTHERS")) & "</td></tr>")
+                            sbVisitDetails.AppendLine("<tr><td style='vertical-align:top;'>Others</td><td style='vertical-align:top;'>:</td><td style='word-wrap:break-word;max-width:80%;white-space:normal;vertical-align:top;'>" & HtmlText(dsGynac.Rows(k).Item("SH_OTHERS")) & "</td></tr>")
                         End If
                     End If
-                    strObMenstrualHistoryHistory.AppendLine("</table>")
+                    sbVisitDetails.AppendLine("</table>")
                 Next
             End If
 
             ' All visit tables replace [Details] in one step. When no rows come back, the
             ' placeholder becomes an empty string.
-            content = content.Replace("[Details]", strObMenstrualHistoryHistory.ToString)
-            strObMenstrualHistoryHistory.Clear()
-            strObMenstrualHistoryHistory.Clear()
+            content = content.Replace("[Details]", sbVisitDetails.ToString)
+            sbVisitDetails.Clear()
+            sbVisitDetails.Clear()
             ' The output is assigned only after every replacement succeeds. Any earlier exception
             ' leaves PrintAreaDiv as it was.
             PrintAreaDiv.InnerHtml = content

@@ -21,7 +21,6 @@ Partial Public Class EMR_PrintPreview
         Dim previousAge As String = ""
         Dim objGenFunction As New GenFunction
         Dim reader As StreamReader
-        objstrBuilder.Append("")
         Try
             spTitle.InnerText = "Immunization"
             Dim htmlPath As String = Server.MapPath("~") + "\html\"

@@ -23,7 +23,6 @@ Partial Public Class EMR_PrintPreview
         Dim strFile As String
         Dim sbDoc As New System.Text.StringBuilder
         Dim genFun As New GenFunction
-        sbDoc.Append("")
 
         Dim strDate, strDateEng As String
         Dim strEMRFilter As String = ""
@@ -179,7 +178,6 @@ Partial Public Class EMR_PrintPreview
         Dim strFile As String
         Dim sbDoc As New System.Text.StringBuilder
         Dim genFun As New GenFunction
-        sbDoc.Append("")
 
         Dim strDate, strDateEng As String
         Dim strEMRFilter As String = ""

@@ -41,7 +41,6 @@ Partial Class EMR_PrintPreview
         Dim lstrFilter As String = "", lstrGroup As String = ""
         Dim fstbDet As New System.Text.StringBuilder
         Dim objGenFun As New GenFunction
-        fstbDet.Append("")
         Dim lintSlNo As Integer = 0
         Dim strPDF As String = "N"
         Try

@@ -203,7 +203,6 @@ Partial Class EMR_PrintPreview
                             Case "H", "J", "K"
                                 SerResult = SerResult & NIXString(rowcount)
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 HPDATA = oLabResultBLL.GetHistopathology(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 For i = 0 To HPDATA.Rows.Count - 1
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
@@ -231,7 +230,6 @@ Partial Class EMR_PrintPreview
                                 SerResult = SerResult & NIXString(rowcount)
                                 dtMicro = oLabResultBLL.GetMicrobiology(RowFiltered(ctrcnt)("BMC_SLNO"), RowFiltered(ctrcnt)("BMC_CNT").ToString)
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtMicro.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     strHisto.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicro.Rows(0)("MIC_DESC") & "<br />")
@@ -275,7 +273,6 @@ Partial Class EMR_PrintPreview
                                 SerResult = SerResult & NIXString(rowcount)
                                 dtglucose = oLabResultBLL.GetGlucoseToleranceTest(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtglucose.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     dtResult = CDate(dtglucose.Rows(0)("BMD_COLL"))
@@ -307,7 +304,6 @@ Partial Class EMR_PrintPreview
                                 SerResult = SerResult & NIXString(rowcount)
                                 dtDeferent = oLabResultBLL.GetDifferentialCountResult(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtDeferent.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     strHisto.Append("<table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>")
@@ -340,7 +336,6 @@ Partial Class EMR_PrintPreview
                                 SerResult = SerResult & NIXString(rowcount)
                                 dtMicro = oLabResultBLL.GetMicrobiology(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtMicro.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     strHisto.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicro.Rows(0)("MIC_DESC") & "<br />")
@@ -363,7 +358,6 @@ Partial Class EMR_PrintPreview
                                 SerResult = SerResult & NIXString(rowcount)
                                 dtMicro = oLabResultBLL.GetMicrobiology(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtMicro.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     strHisto.Append("<div class='ReportHeader'>Investigation:</div>" & dtMicro.Rows(0)("MIC_DESC") & "<br />")
@@ -395,7 +389,6 @@ Partial Class EMR_PrintPreview
                                 FreeFormResult = String.Empty
                                 dtFreeForm = oLabResultBLL.GetFreeFormResult(RowFiltered(ctrcnt)("BMC_SLNO"))
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtFreeForm.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     FreeFormResult = IIf(IsDBNull(dtFreeForm.Rows(0)("FREEFORMRESULT")), "", dtFreeForm.Rows(0)("FREEFORMRESULT"))
@@ -414,7 +407,6 @@ Partial Class EMR_PrintPreview
                                 dtformatedResult = oLabResultBLL.GetFormatedFormResult(RowFiltered(ctrcnt)("BMC_SLNO"), RowFiltered(ctrcnt)("BMC_CNT").ToString, RowFiltered(ctrcnt)("pd_code").ToString, RowFiltered(ctrcnt)("tsc_pdcodesub").ToString)
                                 strHisto.Clear()
 
-                                strHisto.Append("")
                                 If dtformatedResult.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     For i = 0 To dtformatedResult.Rows.Count - 1
@@ -458,7 +450,6 @@ Partial Class EMR_PrintPreview
                                 Dim strStool As String = String.Empty
                                 dtformatedResult = oLabResultBLL.GetStoolTestResult(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 strHisto.Clear()
-                                strHisto.Append("")
                                 If dtformatedResult.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))
                                     strStool = strStool & " <table class='TableData FS11 TableDataHover' width='100%' border='0' cellspacing='0' cellpadding='5' bgcolor='#FFFFFF'><tbody>"
@@ -492,7 +483,6 @@ Partial Class EMR_PrintPreview
                                 Dim strSemen As String = String.Empty
                                 dtformatedResult = oLabResultBLL.GetSemenAnalysis(RowFiltered(ctrcnt)("BMC_SLNO"), "")
                                 strHisto.Clear()
-                                strHisto.Append("")
 
                                 If dtformatedResult.Rows.Count > 0 Then
                                     strHisto.Append(Categorize(ProcedureCode, TestGroup, RowFiltered(ctrcnt)("PGC_DESC"), RowFiltered(ctrcnt)("BMD_DATE"), RowFiltered(ctrcnt)("PDC_PRINT")))

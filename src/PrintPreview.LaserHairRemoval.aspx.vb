@@ -39,7 +39,6 @@ Partial Public Class EMR_PrintPreview
         Dim clsDoctor As New DoctorBLL
         Dim dtTemp As New DataTable
         Dim dtTreatmentTempSection As New DataTable
-        sb.Append("")
 
         Try
             spTitle.InnerText = "Laser Hair Removal"
@@ -121,56 +120,56 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 strDetails = String.Empty
-                Dim strlabdeat As String = String.Empty
+                Dim strAnswer As String = String.Empty
                 ' Only an exact "Y" shows Yes; DBNull, "N", lowercase "y" or anything else show
-                ' No. strlabdeat is always set here, so the test below always passes and the row
+                ' No. strAnswer is always set here, so the test below always passes and the row
                 ' is always emitted.
                 If Not IsDBNull(dtTemp.Rows(0)("PREGNENT")) AndAlso dtTemp.Rows(0)("PREGNENT").ToString = "Y" Then
-                    strlabdeat = "Yes"
+                    strAnswer = "Yes"
                 Else
-                    strlabdeat = "No"
+                    strAnswer = "No"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "</tr><td>Pregnancy:</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "</tr><td>Pregnancy:</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
-                strlabdeat = String.Empty
+                strAnswer = String.Empty
                 If Not IsDBNull(dtTemp.Rows(0)("ABNORMAL_BLEEDING")) AndAlso dtTemp.Rows(0)("ABNORMAL_BLEEDING").ToString = "Y" Then
-                    strlabdeat = "Yes"
+                    strAnswer = "Yes"
                 Else
-                    strlabdeat = "No"
+                    strAnswer = "No"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "<tr><td>Bleeding Abnormality:</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "<tr><td>Bleeding Abnormality:</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
-                strlabdeat = String.Empty
+                strAnswer = String.Empty
                 If Not IsDBNull(dtTemp.Rows(0)("PSORIASIS")) AndAlso dtTemp.Rows(0)("PSORIASIS").ToString = "Y" Then
-                    strlabdeat = "Yes"
+                    strAnswer = "Yes"
                 Else
-                    strlabdeat = "No"
+                    strAnswer = "No"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "<tr><td>Psoriasis:</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "<tr><td>Psoriasis:</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
-                strlabdeat = String.Empty
+                strAnswer = String.Empty
                 ' Y maps to Stable and N to UnStable; DBNull or any other value shows None. As
                 ' with the Yes/No flags, this row is always emitted, so strDetails is never empty
                 ' at the General Information check.
                 If Not dtTemp.Rows(0)("DIABETES") Is DBNull.Value Then
                     If dtTemp.Rows(0)("DIABETES").ToString = "Y" Then
-                        strlabdeat = "Stable"
+                        strAnswer = "Stable"
                     ElseIf dtTemp.Rows(0)("DIABETES").ToString = "N" Then
-                        strlabdeat = "UnStable"
+                        strAnswer = "UnStable"
                     Else
-                        strlabdeat = "None"
+                        strAnswer = "None"
                     End If
                 Else
-                    strlabdeat = "None"
+                    strAnswer = "None"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "<tr><td>H/O Diabetes :</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "<tr><td>H/O Diabetes :</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
                 Dim lab As String = String.Empty
@@ -318,50 +317,50 @@ Partial Public Class EMR_PrintPreview
                 End If
 
                 strDetails = String.Empty
-                Dim strlabdeat As String = String.Empty
+                Dim strAnswer As String = String.Empty
                 If Not IsDBNull(dtTemp.Rows(0)("PREGNENT")) AndAlso dtTemp.Rows(0)("PREGNENT").ToString = "Y" Then
-                    strlabdeat = "Yes"
+                    strAnswer = "Yes"
                 Else
-                    strlabdeat = "No"
+                    strAnswer = "No"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "</tr><td>Pregnancy:</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "</tr><td>Pregnancy:</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
-                strlabdeat = String.Empty
+                strAnswer = String.Empty
                 If Not IsDBNull(dtTemp.Rows(0)("ABNORMAL_BLEEDING")) AndAlso dtTemp.Rows(0)("ABNORMAL_BLEEDING").ToString = "Y" Then
-                    strlabdeat = "Yes"
+                    strAnswer = "Yes"
                 Else
-                    strlabdeat = "No"
+                    strAnswer = "No"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "<tr><td>Bleeding Abnormality:</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "<tr><td>Bleeding Abnormality:</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
-                strlabdeat = String.Empty
+                strAnswer = String.Empty
                 If Not IsDBNull(dtTemp.Rows(0)("PSORIASIS")) AndAlso dtTemp.Rows(0)("PSORIASIS").ToString = "Y" Then
-                    strlabdeat = "Yes"
+                    strAnswer = "Yes"
                 Else
-                    strlabdeat = "No"
+                    strAnswer = "No"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "<tr><td>Psoriasis:</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "<tr><td>Psoriasis:</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
-                strlabdeat = String.Empty
+                strAnswer = String.Empty
                 If Not dtTemp.Rows(0)("DIABETES") Is DBNull.Value Then
                     If dtTemp.Rows(0)("DIABETES").ToString = "Y" Then
-                        strlabdeat = "Stable"
+                        strAnswer = "Stable"
                     ElseIf dtTemp.Rows(0)("DIABETES").ToString = "N" Then
-                        strlabdeat = "UnStable"
+                        strAnswer = "UnStable"
                     Else
-                        strlabdeat = "None"
+                        strAnswer = "None"
                     End If
                 Else
-                    strlabdeat = "None"
+                    strAnswer = "None"
                 End If
-                If strlabdeat <> String.Empty Then
-                    strDetails = strDetails + "<tr><td>H/O Diabetes :</td><td><b>" + strlabdeat + "</b></td></tr>"
+                If strAnswer <> String.Empty Then
+                    strDetails = strDetails + "<tr><td>H/O Diabetes :</td><td><b>" + strAnswer + "</b></td></tr>"
                 End If
 
                 Dim lab As String = String.Empty

@@ -38,14 +38,13 @@ Partial Class EMR_PrintPreview
 
         ''1.Loading Template
         Dim strPath As String
-        Dim strRead As System.IO.StreamReader 'To Read File Data
+        Dim srTemplate As System.IO.StreamReader 'To Read File Data
         Dim strDate As String = ""
         Dim strAddress1 As String = ""
         Dim strAddress2 As String = ""
         Dim Code As String = ""
         Dim strLastHead As String = ""
 
-        sbFormatted.Append("")
         intCnt = 0
         strPdf = "N"
 
@@ -53,9 +52,9 @@ Partial Class EMR_PrintPreview
         Try
             strPath = Server.MapPath("~") + "\html\"
             Dim fiTemplate As New IO.FileInfo(strPath + "MicrobiologyRequest.htm")
-            strRead = fiTemplate.OpenText()
-            retStr = Server.HtmlDecode(strRead.ReadToEnd)
-            strRead.Close()
+            srTemplate = fiTemplate.OpenText()
+            retStr = Server.HtmlDecode(srTemplate.ReadToEnd)
+            srTemplate.Close()
             objGenFun.HospitalInformation(retStr, "")
             PatientDetails(retStr)
 
@@ -220,14 +219,13 @@ Partial Class EMR_PrintPreview
 
         ''1.Loading Template
         Dim strPath As String
-        Dim strRead As System.IO.StreamReader 'To Read File Data
+        Dim srTemplate As System.IO.StreamReader 'To Read File Data
         Dim strDate As String = ""
         Dim strAddress1 As String = ""
         Dim strAddress2 As String = ""
         Dim Code As String = ""
         Dim strLastHead As String = ""
 
-        sbFormatted.Append("")
         intCnt = 0
         strPdf = "N"
 
@@ -235,9 +233,9 @@ Partial Class EMR_PrintPreview
         Try
             strPath = Server.MapPath("~") + "\html\"
             Dim fiTemplate As New IO.FileInfo(strPath + "MRIRequestForm.htm")
-            strRead = fiTemplate.OpenText()
-            retStr = Server.HtmlDecode(strRead.ReadToEnd)
-            strRead.Close()
+            srTemplate = fiTemplate.OpenText()
+            retStr = Server.HtmlDecode(srTemplate.ReadToEnd)
+            srTemplate.Close()
             objGenFun.HospitalInformation(retStr, "")
             PatientDetails(retStr)
 

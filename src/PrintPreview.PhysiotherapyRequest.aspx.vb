@@ -32,7 +32,6 @@ Partial Public Class EMR_PrintPreview
         Dim Indent As String = ""
         Dim StrIndentGap As String = ""
         Dim sb As New System.Text.StringBuilder
-        sb.Append("")
         Dim linecount As Integer = 1
         Dim dtrowdate As Date = Nothing
         Dim dtdata As DataTable

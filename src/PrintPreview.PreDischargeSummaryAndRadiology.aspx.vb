@@ -25,7 +25,6 @@ Partial Class EMR_PrintPreview
         Dim objGenFunc As GenFunction
         Dim objFileReader As StreamReader
         strClinicalSummary = New System.Text.StringBuilder
-        strClinicalSummary.Append("")
         Dim CvSlno As String = ""
         ipPresBLL = New IPPrescriptionBLL
         objIPConsultDto = New IPConsultDto

@@ -15,7 +15,7 @@ Partial Public Class EMR_PrintPreview
         Dim dtScreen As New Data.DataTable
         Dim strScreenText As String = ""
         Dim strScreenHTML As New System.Text.StringBuilder
-        Dim strCommonMethod As New GenFunction
+        Dim objGen As New GenFunction
 
         Dim strPeriod As String
         Dim DoctorSettings As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto
@@ -24,7 +24,7 @@ Partial Public Class EMR_PrintPreview
         Dim PrintFieldslst As PrintField
         Dim intItms As Integer = 0
         Dim strPdfStatus As String = "N"
-        Dim strBG As String = ""
+        Dim strDischargeLabel As String = ""
 
         Dim PrintTables As PrintTable
 
@@ -42,10 +42,10 @@ Partial Public Class EMR_PrintPreview
             reader = fi.OpenText()
             strScreenText = Server.HtmlDecode(reader.ReadToEnd())
             reader.Close()
-            strCommonMethod.HospitalInformation(strScreenText, "")
+            objGen.HospitalInformation(strScreenText, "")
             PatientDetails(strScreenText)
 
-            PrintTals = strCommonMethod.GetPrintTable(strScreenText)
+            PrintTals = objGen.GetPrintTable(strScreenText)
             If strScreenText.IndexOf("PDFFORMAT") > 0 Or Request("PrintPDF") = "Y" Then
                 strPdfStatus = "Y"
             End If
@@ -98,7 +98,7 @@ Partial Public Class EMR_PrintPreview
 
             If OpConsult.ReviewDate <> Nothing Then
                 strScreenText = strScreenText.Replace("[ReviewDateHead]", "Review On")
-                strScreenText = strScreenText.Replace("[ReviewDate]", strCommonMethod.GetDateString(OpConsult.ReviewDate, "dd/MM/yyyy"))
+                strScreenText = strScreenText.Replace("[ReviewDate]", objGen.GetDateString(OpConsult.ReviewDate, "dd/MM/yyyy"))
 
                 tok = prescription.GetToken(Request("DoCode"), Request("PT_NO"), OpConsult.ReviewDate)
                 If tok <> "" Then
@@ -342,34 +342,34 @@ Partial Public Class EMR_PrintPreview
                             dblDosage = 0
                         End If
                         If row("DISCMEDICINE") = "Y" Then
-                            strBG = "<label class='ClsPrescdisMedicine'>(Discharge medicine)</label>"
+                            strDischargeLabel = "<label class='ClsPrescdisMedicine'>(Discharge medicine)</label>"
                         Else
-                            strBG = ""
+                            strDischargeLabel = ""
                         End If
                         strScreenHTML.AppendLine("<tr>")
                         strScreenHTML.AppendLine("<td class='TableData EMRPrescSlno'>" & count & IIf(row("ExternalMedicine") = "Y", "<span style='color:red;text-align:right;font-weight:bold;'> E </span>", "") & "</td>")
                         If Request("BrandOnlyinPrint") = "Y" Then
                             If blnUppercase Then
-                                strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label>" & strBG & "</td>")
+                                strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label>" & strDischargeLabel & "</td>")
                             Else
-                                strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label>" & strBG & "</td>")
+                                strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label>" & strDischargeLabel & "</td>")
                             End If
 
                         ElseIf HSetting.chkGenericnameonly Then
-                            strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label>" & strBG & "</td>")
+                            strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;align:left;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label>" & strDischargeLabel & "</td>")
                         Else
                             If HSetting.CheckMedGen Then
 
                                 If blnUppercase Then
-                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & ")</label>" & strBG & "</td>")
+                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & ")</label>" & strDischargeLabel & "</td>")
                                 Else
-                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & ")</label>" & strBG & "</td>")
+                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescGeneric'>" & StrConv(row("GenericName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescBrand'> (" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & ")</label>" & strDischargeLabel & "</td>")
                                 End If
                             Else
                                 If blnUppercase Then
-                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.Uppercase) & ")</label>" & strBG & "</td>")
+                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.Uppercase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.Uppercase) & ")</label>" & strDischargeLabel & "</td>")
                                 Else
-                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.ProperCase) & ")</label>" & strBG & "</td>")
+                                    strScreenHTML.AppendLine("<td class='TableData EMRPrescMed' style='white-space:normal;'><label class='EMRPrescBrand'>" & StrConv(row("MedicineName"), VbStrConv.ProperCase) & "</label><label class='EMRPrescGeneric'> (" & StrConv(row("GenericName"), VbStrConv.ProperCase) & ")</label>" & strDischargeLabel & "</td>")
                                 End If
                             End If
                         End If
@@ -688,7 +688,7 @@ Partial Public Class EMR_PrintPreview
                 End If
                 strScreenText = strScreenText.Replace("[PoweredBy]", "Powered By Brarenor")
 
-                Dim strVisitDate As String = strCommonMethod.GetDateString(OpConsult.VisitDate, "dd/MM/yyyy")
+                Dim strVisitDate As String = objGen.GetDateString(OpConsult.VisitDate, "dd/MM/yyyy")
                 Dim PDFGenerator As New Cylaza.Sysatro.PdfGenerator.PDFGenerator
                 PDFGenerator.SourceHtmlString = strScreenText
                 Dim strFileName = "Prescription_" & Request("pt_no") & ".pdf"
@@ -697,14 +697,14 @@ Partial Public Class EMR_PrintPreview
                 Dim strpdfError As String = PDFGenerator.ErrorString
                 If Trim(strpdfError).Length > 0 Then
 
-                    strCommonMethod.AddToLogFile("Precription PDF : " & strpdfError, Nothing, "", "")
+                    objGen.AddToLogFile("Precription PDF : " & strpdfError, Nothing, "", "")
 
                 End If
                 Dim pdfStream = New System.IO.MemoryStream(Pdfbytes)
                 Dim strMailStatus As String = ""
 
                 If Request("PatMailID") <> "" Then
-                    If strCommonMethod.SendAttachedMail(Request("PatMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText, "", "", True, pdfStream, strFileName) Then
+                    If objGen.SendAttachedMail(Request("PatMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText, "", "", True, pdfStream, strFileName) Then
                         strMailStatus = "PRESCEMAILSENT"
                     Else
                         strMailStatus = "PRESCEMAILERROR"
@@ -714,7 +714,7 @@ Partial Public Class EMR_PrintPreview
                 If Request("PharmacyMailID") <> "" Then
                     Dim pharmacyPdfStream = New System.IO.MemoryStream(Pdfbytes)
 
-                    If strCommonMethod.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText, "", "", True, pharmacyPdfStream, strFileName) AndAlso strMailStatus <> "PRESCEMAILERROR" Then
+                    If objGen.SendAttachedMail(Request("PharmacyMailID"), "Prescription_Patient ID  : " & Request("pt_no") & "_" & strVisitDate, strScreenText, "", "", True, pharmacyPdfStream, strFileName) AndAlso strMailStatus <> "PRESCEMAILERROR" Then
                         strMailStatus = "PRESCEMAILSENT"
                     Else
                         strMailStatus = "PRESCEMAILERROR"
@@ -736,7 +736,7 @@ Partial Public Class EMR_PrintPreview
                     PDFGenerator.GenerateAndDownloadPdf(strFileName, False, False)
                     Dim strpdfError As String = PDFGenerator.ErrorString
                     If Trim(strpdfError).Length > 0 Then
-                        strCommonMethod.AddToLogFile("LoadPrescriptionDetails:" & strpdfError, Nothing, "", "")
+                        objGen.AddToLogFile("LoadPrescriptionDetails:" & strpdfError, Nothing, "", "")
                         Throw New Exception(strpdfError)
                     End If
                 Else
@@ -744,7 +744,7 @@ Partial Public Class EMR_PrintPreview
                 End If
             End If
         Catch ex As Exception
-            strCommonMethod.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
     End Sub

@@ -91,14 +91,14 @@ Partial Public Class EMR_PrintPreview
                     PageSource = PageSource.Replace("[MOBILE]", "")
                 End If
 
-                Dim Address3 As String = ""
+                Dim strAddress As String = ""
                 If Not IsDBNull(adoRs.Rows(0).Item("ptc_loadd1")) Then
-                    Address3 = adoRs.Rows(0).Item("ptc_loadd1")
+                    strAddress = adoRs.Rows(0).Item("ptc_loadd1")
                 End If
                 If Not IsDBNull(adoRs.Rows(0).Item("ptc_loadd3")) Then
-                    Address3 = (Address3 + ",") & adoRs.Rows(0).Item("ptc_loadd3")
+                    strAddress = (strAddress + ",") & adoRs.Rows(0).Item("ptc_loadd3")
                 End If
-                PageSource = PageSource.Replace("[ADDRESS]", Server.HtmlEncode(Address3))
+                PageSource = PageSource.Replace("[ADDRESS]", Server.HtmlEncode(strAddress))
                 If Not IsDBNull(adoRs.Rows(0).Item("eec_dvrsph")) Then
                     If Convert.ToDecimal(adoRs.Rows(0).Item("eec_dvrsph").ToString()) > 0 Then
                         PageSource = PageSource.Replace("[SPHDVR]", "+" + Convert.ToDecimal(adoRs.Rows(0).Item("eec_dvrsph")).ToString("0.00"))
@@ -300,7 +300,7 @@ Partial Public Class EMR_PrintPreview
         Dim adoRs As New DataTable
         Dim PageSource As String = ""
         Dim sttime1 As String = ""
-        Dim adoRs1 As New DataTable
+        Dim dtDoctor As New DataTable
         Dim objDR As New DoctorBLL
         Dim objSettings As SettingsBLL = New SettingsBLL()
         Dim GF As New GenFunction
@@ -321,8 +321,8 @@ Partial Public Class EMR_PrintPreview
             adoRs = objP.GetPatientById(Request("Pt_No"), "", "", "", "")
             Dim objOpConsultBLL As OpConsultBLL = New OpConsultBLL()
             Dim objOpConsultDto As OpConsultDto = New OpConsultDto()
-            adoRs1 = objDR.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
-            If adoRs1.Rows.Count = 0 Then adoRs1.Rows.Add(adoRs1.NewRow())
+            dtDoctor = objDR.GetDatatable("A.DO_CODE = '" & Replace(Request("DoCode"), "'", "''") & "'", "", "", "")
+            If dtDoctor.Rows.Count = 0 Then dtDoctor.Rows.Add(dtDoctor.NewRow())
 
             If adoRs.Rows.Count > 0 Then
                 GF.HospitalInformation(PageSource, "")
@@ -363,17 +363,17 @@ Partial Public Class EMR_PrintPreview
                 PageSource = PageSource.Replace("[Email]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_EMAIL").ToString()))
                 PageSource = PageSource.Replace("[Mobile]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_MOBILE").ToString()))
 
-                PageSource = PageSource.Replace("[DoctorName]", adoRs1.Rows(0).Item("SalutAlias").ToString() & " " & adoRs1.Rows(0).Item("DocName").ToString())
-                PageSource = PageSource.Replace("[DSALU]", adoRs1.Rows(0).Item("SalutAlias").ToString())
-                PageSource = PageSource.Replace("[MEDICALOFFICER]", adoRs1.Rows(0).Item("DocName").ToString())
-                PageSource = PageSource.Replace("[DEPARTMENT]", adoRs1.Rows(0).Item("DocSpeciality").ToString())
-                Dim pdLabelSetting As String = objSettings.GetDoctorSettings(adoRs1.Rows(0).Item("DoCode").ToString).DefaultDocLabel
+                PageSource = PageSource.Replace("[DoctorName]", dtDoctor.Rows(0).Item("SalutAlias").ToString() & " " & dtDoctor.Rows(0).Item("DocName").ToString())
+                PageSource = PageSource.Replace("[DSALU]", dtDoctor.Rows(0).Item("SalutAlias").ToString())
+                PageSource = PageSource.Replace("[MEDICALOFFICER]", dtDoctor.Rows(0).Item("DocName").ToString())
+                PageSource = PageSource.Replace("[DEPARTMENT]", dtDoctor.Rows(0).Item("DocSpeciality").ToString())
+                Dim pdLabelSetting As String = objSettings.GetDoctorSettings(dtDoctor.Rows(0).Item("DoCode").ToString).DefaultDocLabel
                 If (pdLabelSetting.Length <= 0) Then
                     pdLabelSetting = "Doctor"
                 End If
                 PageSource = PageSource.Replace("[Doctor Label]", pdLabelSetting)
-                PageSource = PageSource.Replace("[DocQualification]", adoRs1.Rows(0).Item("DocQualification").ToString())
-                PageSource = PageSource.Replace("[Speciality]", adoRs1.Rows(0).Item("DocSpeciality").ToString())
+                PageSource = PageSource.Replace("[DocQualification]", dtDoctor.Rows(0).Item("DocQualification").ToString())
+                PageSource = PageSource.Replace("[Speciality]", dtDoctor.Rows(0).Item("DocSpeciality").ToString())
                 PageSource = PageSource.Replace("[SourceOfInromation]", Server.HtmlEncode(adoRs.Rows(0).Item("SOURCEOFINFORMATION").ToString()))
                 PageSource = PageSource.Replace("[Nationality]", Server.HtmlEncode(adoRs.Rows(0).Item("PTC_NATIONALITY").ToString()))
                 PageSource = PageSource.Replace("[Religion]", Server.HtmlEncode(adoRs.Rows(0).Item("RELIGION").ToString()))

@@ -156,7 +156,6 @@ Partial Class EMR_PrintPreview
             Dim oAlgy As New AllergiesBLL
             Dim dtOtherAll As New DataTable
             stbDiagnosis.Clear()
-            stbDiagnosis.Append("")
             recPatient = oAlgy.RetrieveAsDt(Request("PT_NO"), 50, "D")
             dtOtherAll = oAlgy.RetrieveAsDt(Request("PT_NO"), 50, "X")
             Dim sNo As Integer
@@ -375,7 +374,6 @@ Partial Class EMR_PrintPreview
         Dim strTempName As String = ""
 
         Dim sb As New StringBuilder
-        sb.Append("")
         Try
 
             Me.spTitle.InnerText = "Patient Files"
